@@ -223,7 +223,4 @@ Partial Module mDic
     ''' Doubles single quotes so the text can sit inside a quoted SQL literal. For example, O'Neil
     ''' becomes O''Neil.
     ''' </summary>
-    Private Function _SqlNiz(ByVal sNiz As String) As String
-        Return Replace(sNiz, "'", "''")
-    End Function
 End Module
