@@ -269,7 +269,7 @@ Partial Module mDic
         Application.DoEvents()
         ' Each "tecajnica" element has a datum attribute and one child per currency, with an
         ' "oznaka" attribute and the rate as its text.
-        oDic.Load("ftp://ftp.bsi.si/dtecbs-l.xml")
+        oDic.Load(My.Settings.TecajnicaURL)
         _aDNodes = oDic.GetElementsByTagName("tecajnica")
         Pocakaj.Text = "Nalagam tečaje..."
         Application.DoEvents()

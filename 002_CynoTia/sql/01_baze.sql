@@ -1,0 +1,9 @@
+-- The databases of the HDABase letters: P company, D dictionary, I print layouts, C target.
+IF NOT EXISTS (SELECT name FROM sys.databases WHERE name = 'CYNOTIA') CREATE DATABASE CYNOTIA
+GO
+IF NOT EXISTS (SELECT name FROM sys.databases WHERE name = 'CYNOTIADIC') CREATE DATABASE CYNOTIADIC
+GO
+IF NOT EXISTS (SELECT name FROM sys.databases WHERE name = 'CYNOTIAIZPISI') CREATE DATABASE CYNOTIAIZPISI
+GO
+IF NOT EXISTS (SELECT name FROM sys.databases WHERE name = 'CYNOTIACILJ') CREATE DATABASE CYNOTIACILJ
+GO

@@ -1,0 +1,51 @@
+Namespace My
+    ''' <summary>
+    ''' The start: MDIParent is the main form; Startup copies the settings into AppVars and reads
+    ''' the GLOBNAST cache, VAT rates, home currency, user and company names.
+    ''' </summary>
+    Partial Friend Class MyApplication
+
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.CynoTia.My.Forms.MDIParent
+        End Sub
+
+        Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            With My.Settings
+                AppVars._gsBaza = .Baza
+                AppVars._gsDic = .Dic
+                AppVars._gsIzpisi = .Izpisi
+                AppVars._gsMaster = .Master
+                AppVars._gsCilj = .Cilj
+                AppVars._gsUporabnik = .Uporabnik
+                AppVars._gsLetoGK = .LetoGK
+                AppVars._gsLetoDK = .LetoGK
+                AppVars._gsPotDoIzpisov = .PotDoIzpisov
+                AppVars._gsProvider = .Provider
+                AppVars._gnVelikostFonta = Val(.VelikostFonta)
+                AppVars._gsTipPrevoda = .TipPrevoda
+            End With
+            IO.Directory.CreateDirectory(AppVars._gsPotDoIzpisov)
+            AppVars._gobjGlobnNastDT = New DataTable
+            mDic._MyFillDataTable(AppVars._gobjGlobnNastDT, "P", "select * from globnast", 120)
+            AppVars._gnDdvV = AppVars._VARGLOB("DDVV", "N")
+            AppVars._gnDdvN = AppVars._VARGLOB("DDVN", "N")
+            AppVars._gDomValuta = AppVars._VARGLOB("DOMVALUTA", "S")
+            Using objHDA As New HDABase("P", 120)
+                objHDA._sSQL = "SELECT NAZIV FROM UPORABNIK WHERE UPORABNIK=@UPORABNIK"
+                objHDA._OpenConnection()
+                objHDA._InitializeCommand()
+                objHDA._AddParameter("@UPORABNIK", "VARCHAR", -1, AppVars._gsUporabnik)
+                AppVars._gsNazivUporabnik = JeNul(objHDA._cobjComm.ExecuteScalar, "").ToString
+                objHDA._sSQL = "SELECT NAZIV FROM PROGINF"
+                AppVars._gsOpisNaziva = JeNul(objHDA._Izvedi_Sql, "").ToString
+            End Using
+        End Sub
+    End Class
+End Namespace

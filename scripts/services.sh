@@ -1,0 +1,24 @@
+#!/usr/bin/env bash
+# Starts (or stops) what the program needs on this machine: MariaDB with the SQL Server stand-in,
+# the schema and seed data of 002_CynoTia/sql, and CUPS with the cups-pdf printer "PDF".
+set -euo pipefail
+cd "$(dirname "$0")/.."
+sql=002_CynoTia/sql
+case "${1:-start}" in
+start)
+  bash stubs/SqlServer/sqlserver.sh start
+  bash stubs/SqlServer/sqlserver.sh load $sql/01_baze.sql master
+  bash stubs/SqlServer/sqlserver.sh load $sql/02_podjetje.sql CYNOTIA
+  bash stubs/SqlServer/sqlserver.sh load $sql/03_slovar.sql CYNOTIADIC
+  if ! lpstat -r >/dev/null 2>&1; then
+    mkdir -p /run/cups && cupsd
+    for i in $(seq 1 20); do lpstat -r >/dev/null 2>&1 && break; sleep 0.5; done
+  fi
+  lpstat -p PDF >/dev/null 2>&1 ||
+    lpadmin -p PDF -E -v cups-pdf:/ -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd
+  lpadmin -d PDF
+  ;;
+stop)
+  bash stubs/SqlServer/sqlserver.sh stop || true
+  ;;
+esac
