@@ -504,6 +504,67 @@ Public Class HDABase
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Fills _objDataTable from _sSQL on this instance's connection, as _FillDataSet does: any
+    ''' earlier command (and its parameters) is dropped and a new one built from _sSQL.
+    ''' </summary>
+    Public Sub _FillDataTable(ByRef _objDataTable As DataTable)
+        Do
+            Try
+                Try
+                    If Not _cobjComm Is Nothing Then
+                        _cobjComm.Dispose()
+                        _cobjComm = Nothing
+                    End If
+
+                    If Not _cobjCommOleDB Is Nothing Then
+                        _cobjCommOleDB.Dispose()
+                        _cobjCommOleDB = Nothing
+                    End If
+
+                    _OpenConnection()
+                    _InitializeCommand()
+                    _InitializeDataAdapter()
+
+                    If _sTipBaze = "A" Or _sTipBaze = "B" Or _sTipBaze = "E" Then
+                        _objDataAdapOleDB.Fill(_objDataTable)
+                    Else
+                        _objDataAdap.Fill(_objDataTable)
+                    End If
+
+                Catch ex As SqlException
+                    HLovilecNapak._HisLog(ex.Number.ToString & "-error number:" & ex.Message & "/" & ex.ToString(), False)
+                    If mDic._MojMsg("NAPAKA NA MREŽI: _FillDataTable (SQL)", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                        Continue Do
+                    Else
+                        Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
+                    End If
+                Catch ex As Exception
+                    HLovilecNapak._HisLog(ex.ToString, False)
+                    If mDic._MojMsg("NAPAKA NA MREŽI: _FillDataTable", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                        Continue Do
+                    Else
+                        Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
+                    End If
+                End Try
+            Finally
+                If Not _cobjComm Is Nothing Then
+                    _cobjComm.Dispose()
+                    _cobjComm = Nothing
+                    _objDataAdap.Dispose()
+                    _objDataAdap = Nothing
+                End If
+                If Not _cobjCommOleDB Is Nothing Then
+                    _cobjCommOleDB.Dispose()
+                    _cobjCommOleDB = Nothing
+                    _objDataAdapOleDB.Dispose()
+                    _objDataAdapOleDB = Nothing
+                End If
+            End Try
+            Exit Do
+        Loop
+    End Sub
+
     'Metoda, ki polni podani DataTable
     Public Sub _FillDataTableParm(ByRef _objDataTable As DataTable)
         Do

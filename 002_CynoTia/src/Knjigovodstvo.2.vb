@@ -13,7 +13,7 @@ Imports DGVPrinterHelper
 Partial Module Knjigovodstvo
     Public Sub _TabOBRDDVTXT(ByVal frm As Form)
 
-        Using D As New SOLTEBEXBase("P", 120)
+        Using D As New HDABase("P", 120)
             If D._JeTabela("OBRDDVTXT" & _gsUporabnik, "P") Then
                 D._BrisiTabelo("OBRDDVTXT" & _gsUporabnik, "P")
             End If
@@ -35,13 +35,13 @@ Partial Module Knjigovodstvo
         Dim _sQ2 As String = Replace(_Sestavi_sql("P_OBRDDVTXT", "P2_FORMA", frm, 0), "SELECT", "")
         Select Case _sKjTabela
             Case "I", "A"
-                Using D As New SOLTEBEXBase("P", 120)
+                Using D As New HDABase("P", 120)
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & " SELECT * FROM Izhod OB " & _sQ1
                     D._ExecuteStoredProcedure()
                 End Using
             Case "V"
 
-                Using D As New SOLTEBEXBase("P", 120)
+                Using D As New HDABase("P", 120)
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & _
                     " SELECT CAST('V' As varchar(1)) As Kaj, CAST('PR' As varchar(2)) As Tip, Info, Opis, Sklic, Knjizeno, Dur As Izstavljeno, CONVERT(datetime, '01.' + RIGHT('0'+LTRIM(STR(DavcnoObdOB)),2) + '.' + RIGHT(LTRIM(STR(DavcnoLetoOB)),2)) As Dur, Valuta, NULL As Placilo, " & _
                     "Konto, Stranka, Analitika, Racun, CAST(0 as float) As ZDDV, CAST(0 as float) As Oprosti, CAST(0 as float) As Izvoz, CAST(0 as float) As PraveOp, Deviza, CAST(0 as float) As DZnesek, TujN As ZavN, TujV As ZavV, CAST(0 as float) As KonN, CAST(0 as float) As KonV, CAST(0 as float) As OsnZN, " & _
@@ -52,7 +52,7 @@ Partial Module Knjigovodstvo
                             
             Case "E"
 
-                Using D As New SOLTEBEXBase("P", 120)
+                Using D As New HDABase("P", 120)
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & _
                     " SELECT CAST('E' As varchar(1)) As Kaj, CAST('PR' As varchar(2)) As Tip, Info, Opis, Sklic, Knjizeno, Dur As Izstavljeno, CONVERT(datetime, '01.' + RIGHT('0'+LTRIM(STR(DavcnoObdOB)),2) + '.' + RIGHT(LTRIM(STR(DavcnoLetoOB)),2)) As Dur, Valuta, NULL As Placilo, " & _
                     "Konto, Stranka, Analitika, Racun, CAST(0 as float) As ZDDV, CAST(0 as float) As Oprosti, CAST(0 as float) As Izvoz, CAST(0 as float) As PraveOp, Deviza, CAST(0 as float) As DZnesek, EUN As ZavN, EUV As ZavV, CAST(0 as float) As KonN, CAST(0 as float) As KonV, CAST(0 as float) As OsnZN, " & _
@@ -62,7 +62,7 @@ Partial Module Knjigovodstvo
 
             Case ""
 
-                Using D As New SOLTEBEXBase("P", 120)
+                Using D As New HDABase("P", 120)
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & " SELECT * FROM Izhod OB " & _sQ1
                     D._ExecuteStoredProcedure()
 
@@ -105,7 +105,7 @@ Partial Module Knjigovodstvo
 
         _sPogoj = Mid(UCase(_sSQL1), InStr(UCase(_sSQL1), "WHERE"), Len(UCase(_sSQL1)) - InStr(UCase(_sSQL1), "WHERE") + 1)
 
-        Using D As New SOLTEBEXBase("P", 120)
+        Using D As New HDABase("P", 120)
             If D._JeTabela("PMTZVALUTACIJO" & _gsUporabnik, "P") Then D._BrisiTabelo("PMTZVALUTACIJO" & _gsUporabnik, "P")
 
             If _VrniVred_RadionButton(0, "P_RadioButton2", frm) Then
@@ -135,7 +135,7 @@ Partial Module Knjigovodstvo
             D._ExecuteStoredProcedure()
         End Using
 
-        Using D As New SOLTEBEXBase("P", 120)
+        Using D As New HDABase("P", 120)
             If _VrniVred_RadionButton(0, "P_RadioButton2", frm) Then
                 D._sSQL = _sSQL1 & " ORDER BY Stranka, Konto, Sklic, Breme DESC, Dur"
             Else
@@ -208,7 +208,7 @@ Partial Module Knjigovodstvo
 
                     If _sStranka <> Row("Stranka").ToString Then
                         If _dTotalSaldo <> 0 Then
-                            Using D As New SOLTEBEXBase("P", 120)
+                            Using D As New HDABase("P", 120)
                                 D._sSQL = "UPDATE PmtZValutacijo" & _gsUporabnik & " SET Zamuda=" & Round(_dTotalZamude / _dTotalSaldo, 0) & ", MaxZamuda=" & _iMaxZamuda & " WHERE Stranka='" & Replace(_sStranka, "'", "''") & "'"
                                 D._ExecuteStoredProcedure()
                             End Using
@@ -264,7 +264,7 @@ Partial Module Knjigovodstvo
                 _dTotalSaldo += _dSklicSaldo
             End If
 
-            Using D As New SOLTEBEXBase("P", 120)
+            Using D As New HDABase("P", 120)
                 If _dTotalSaldo <> 0 Then
                     D._sSQL = "UPDATE PmtZValutacijo" & _gsUporabnik & " SET Zamuda=" & Round(_dTotalZamude / _dTotalSaldo, 0) & ", MaxZamuda=" & _iMaxZamuda & " WHERE Stranka='" & Replace(_sStranka, "'", "''") & "'"
                     D._ExecuteStoredProcedure()

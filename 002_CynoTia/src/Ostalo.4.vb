@@ -27,7 +27,7 @@ Partial Module Ostalo
         Try
             ' Caption and size come from the first row with tip 'P_Forma'. If there is no such
             ' row, the form keeps its own defaults.
-            Using _oDB As New HDABase("D", _HDataTip.FOX)
+            Using _oDB As New HDABase("D")
                 _oDB._sSQL = "select * from TISK_OVOJNICA where tip='P_Forma'"
                 _oDB._FillDataReader()
                 If _oDB._objDataReader.HasRows Then
@@ -64,7 +64,7 @@ Partial Module Ostalo
 
                 Dim dtOVOJ As New DataTable
 
-                Using _oDB As New HDABase("P", _HDataTip.FOX)
+                Using _oDB As New HDABase("P")
                     ' Single quotes are doubled so the code stays inside the SQL string literal.
                     _oDB._sSQL = "select * from sif_ovojnic where sifra='" & Replace(mDic._VAR("TISK_OVOJ_SIFRA", _objForm, Nothing), "'", "''") & "'"
                     _oDB._FillDataTable(dtOVOJ)
@@ -131,7 +131,7 @@ Partial Module Ostalo
                     "  where upper(spremenljivka)='TISK_OVOJ_FONTH';update globnast set vrednost=" & _Ovojnica_SqlStevilo(mDic._VAR("TISK_OVOJ_SIFRA", _objForm, Nothing)) & _
                     "  where upper(spremenljivka)='TISK_OVOJ_SIFRA';update globnast set vrednost=" & _
                     IIf(mDic._VrniVred_ChekBox(0, "P_CheckBox1", _objForm), 1, 0) & "  where upper(spremenljivka)='TISK_OVOJ_LANDSCAPE';"
-                    Using _oDB As New HDABase("P", _HDataTip.FOX)
+                    Using _oDB As New HDABase("P")
                         _oDB._sSQL = _sSqlVar
 
                         _oDB._ExecuteStoredProcedure()
