@@ -198,7 +198,7 @@ Public Class HiText
 
     ''' <summary>The code-list table: _Sifrant up to "$"; none when it starts with "_".</summary>
     Private Function _Tabela() As String
-        Dim s As String = Replace(Split(_Sifrant, "$")(0), "<<RTZAMENJAVA1>>", _sRTZamenjava1)
+        Dim s As String = Split(_Sifrant, "$")(0).Replace("<<RTZAMENJAVA1>>", _sRTZamenjava1)
         Return If(s.StartsWith("_"), "", s)
     End Function
 
@@ -280,7 +280,7 @@ Public Class HiText
                 f3._sSifrantDIC = _Tabela()
                 f3._sVrniPolje = Split(_VrniPolje, ";")(0)
                 f3._sVrniOpis = _VrniOpis
-                f3._sSql = Replace(_Select, "<<RTZAMENJAVA1>>", _sRTZamenjava1)
+                f3._sSql = _Select.Replace("<<RTZAMENJAVA1>>", _sRTZamenjava1)
                 f3._sOrderBy = _F3Orderby
                 f3._sTipStranke = _sTipStrankePolje
                 f3._objTmpHiText = Me
