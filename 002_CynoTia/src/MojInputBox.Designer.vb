@@ -29,6 +29,9 @@ Partial Class MojInputBox
         '
         'RichTextBox1
         '
+        Me.RichTextBox1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.RichTextBox1.BackColor = System.Drawing.SystemColors.Control
         Me.RichTextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.RichTextBox1.Font = New System.Drawing.Font("Arial", 10.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
@@ -90,7 +93,7 @@ Partial Class MojInputBox
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me._CancelButton
-        Me.ClientSize = New System.Drawing.Size(420, 140)
+        Me.ClientSize = New System.Drawing.Size(420, 146)
         Me.Controls.Add(Me.TableLayoutPanel1)
         Me.Controls.Add(Me._objTextBox)
         Me.Controls.Add(Me.RichTextBox1)

@@ -21,7 +21,7 @@ Public Class RTBDataGridViewCell
         If _sVsebina.StartsWith("{\rtf") Then
             If _objRTB Is Nothing Then _objRTB = New RichTextBox
             _objRTB.Rtf = _sVsebina
-            _sVsebina = _objRTB.Text
+            _sVsebina = _objRTB.Text.TrimEnd(vbCr, vbLf)
         End If
         Return _sVsebina
     End Function

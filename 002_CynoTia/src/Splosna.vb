@@ -35,17 +35,17 @@ Public Class Splosna
         Try
             If Not _Azuriraj_SAMOForma("P_Forma") Then _Azuriraj_SAMOForma("F4_Forma")
             Using _hDa As New HDABase("D", 120)
-                _hDa._sSQL = "select distinct tip from " & _sTabelaDic
+                _hDa._sSQL = "select distinct tip from " & _sTabelaDic & " order by tip"
                 _hDa._FillDataTable(_dtTipi)
             End Using
             For Each _dr As DataRow In _dtTipi.Rows
                 _aTipi.Add(_dr(0).ToString.ToUpper)
             Next
             _Nalozi_HiText(IIf(_aTipi.Contains("P_HITEXT") Or Not _aTipi.Contains("F4_POLJE"), "P_HiText", "F4_Polje"), _sTabelaDic, Me, False, Nothing, _objPanelZgornji, Nothing)
-            For Each _sTip As String In _aTipi
+            For Each _dr As DataRow In _dtTipi.Rows
                 ' A group's frame row is named like its boxes with "GroupBox" before the number.
-                If _sTip Like "P_CHECKBOX#*" Then _Nalozi_Check(_sTip, _sTabelaDic, Me, _sTip.Replace("P_CHECKBOX", "P_CheckBoxGroupBox"), _objPanelZgornji)
-                If _sTip Like "P_RADIOBUTTON#*" Then _Nalozi_Option(_sTip, _sTabelaDic, Me, _sTip.Replace("P_RADIOBUTTON", "P_RadioButtonGroupBox"), _objPanelZgornji)
+                If UCase(_dr(0)) Like "P_CHECKBOX#*" Then _Nalozi_Check(_dr(0), _sTabelaDic, Me, "P_CheckBoxGroupBox" & Mid(_dr(0), 11), _objPanelZgornji)
+                If UCase(_dr(0)) Like "P_RADIOBUTTON#*" Then _Nalozi_Option(_dr(0), _sTabelaDic, Me, "P_RadioButtonGroupBox" & Mid(_dr(0), 14), _objPanelZgornji)
             Next
             If _aTipi.Contains("P_COMBO") Then _Nalozi_Combo("P_Combo", _sTabelaDic, Me, _objPanelZgornji)
             If _aTipi.Contains("DOK_COMBO") Then _Nalozi_Combo("Dok_Combo", _sTabelaDic, Me, _objPanelZgornji)
