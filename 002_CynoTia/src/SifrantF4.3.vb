@@ -38,7 +38,7 @@ Partial Public Class SifrantF4
     ''' strip here in MouseDown takes effect for this same click. A new strip is built on every
     ''' mouse down, and only a right click assigns it.
     ''' </summary>
-    Private Sub _objRacuniDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objRacuniDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objRacuniDGV.MouseDown
         Dim objContextRacuniDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextPredogledRacunaMenuItem As ToolStripMenuItem
 
@@ -66,7 +66,7 @@ Partial Public Class SifrantF4
 
 #Region "DATAGRID for Predracuni"
 
-    Private Sub _objPredRacuniDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objPredRacuniDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objPredRacuniDGV.MouseDown
         Dim objContextPredracunDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextPredogledPreRacunaMenuItem As ToolStripMenuItem
 
@@ -89,7 +89,7 @@ Partial Public Class SifrantF4
 
 #Region "DATAGRID for Dobavnice"
 
-    Private Sub _objDobavniceDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objDobavniceDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objDobavniceDGV.MouseDown
         Dim objContextDobavniceDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextPredogledDobavniceMenuItem As ToolStripMenuItem
 
@@ -112,7 +112,7 @@ Partial Public Class SifrantF4
 
 #Region "DATAGRID for Ponudbe"
 
-    Private Sub _objPonudbeDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objPonudbeDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objPonudbeDGV.MouseDown
         Dim objContextPonudbeDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextPredogledPonudbeMenuItem As ToolStripMenuItem
 
@@ -140,7 +140,7 @@ Partial Public Class SifrantF4
     ''' clicked column ascending, and Ascending sorts it descending. So after an ascending sort on
     ''' one column, clicking a different column sorts it descending first.
     ''' </summary>
-    Private Sub _objKontaktiDGV_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
+    Private Sub _objKontaktiDGV_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles _objKontaktiDGV.ColumnHeaderMouseClick
         If _objKontaktiDGV.SortOrder = SortOrder.None Then
             _objKontaktiDGV.Sort(_objKontaktiDGV.Columns(e.ColumnIndex), System.ComponentModel.ListSortDirection.Ascending)
         ElseIf _objKontaktiDGV.SortOrder = SortOrder.Descending Then
@@ -150,7 +150,7 @@ Partial Public Class SifrantF4
         End If
     End Sub
 
-    Private Sub _objKontaktiDGV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub _objKontaktiDGV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles _objKontaktiDGV.KeyDown
 
         ' F4 opens the contact lookup. When a row is current, it passes that row's SIFRA_KONTAKTA.
         ' When no row is current, for example on an empty grid, it passes an empty key.
@@ -165,7 +165,7 @@ Partial Public Class SifrantF4
         End If
     End Sub
 
-    Private Sub _objKontaktiDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objKontaktiDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objKontaktiDGV.MouseDown
         Dim objContextKontaktiDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextModifyKontaktMenuItem As ToolStripMenuItem
 
@@ -257,7 +257,7 @@ Partial Public Class SifrantF4
     ''' <summary>
     ''' The sort toggle matches the contacts grid and has the same whole-grid SortOrder behaviour.
     ''' </summary>
-    Private Sub _objNormativiDGV_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
+    Private Sub _objNormativiDGV_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles _objNormativiDGV.ColumnHeaderMouseClick
         If _objNormativiDGV.SortOrder = SortOrder.None Then
             _objNormativiDGV.Sort(_objNormativiDGV.Columns(e.ColumnIndex), System.ComponentModel.ListSortDirection.Ascending)
         ElseIf _objNormativiDGV.SortOrder = SortOrder.Descending Then
@@ -267,11 +267,11 @@ Partial Public Class SifrantF4
         End If
     End Sub
 
-    Private Sub _objNormativiDGV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub _objNormativiDGV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles _objNormativiDGV.KeyDown
 
     End Sub
 
-    Private Sub _objNormativiDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub _objNormativiDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objNormativiDGV.MouseDown
         Dim objContextNormativDGVStrip As ContextMenuStrip = New ContextMenuStrip()
         Dim objContextModifyNormativiMenuItem As ToolStripMenuItem
 

@@ -19,7 +19,7 @@ Partial Public Class SifrantF4
     ''' shown. Other buttons leave the previous menu assigned.
     ''' </summary>
     Private Sub _objNalogDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objNalogDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -46,7 +46,7 @@ Partial Public Class SifrantF4
     ''' Same pattern as the order grid: a fresh preview menu is built on each right press.
     ''' </summary>
     Private Sub _objIzdajaMDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objIzdajaMDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -73,7 +73,7 @@ Partial Public Class SifrantF4
     ''' Same pattern as the order grid: a fresh preview menu is built on each right press.
     ''' </summary>
     Private Sub _objIzdajaPDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objIzdajaPDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -100,7 +100,7 @@ Partial Public Class SifrantF4
     ''' Same pattern as the order grid: a fresh preview menu is built on each right press.
     ''' </summary>
     Private Sub _objPrejemBDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objPrejemBDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -127,7 +127,7 @@ Partial Public Class SifrantF4
     ''' Same pattern as the order grid: a fresh preview menu is built on each right press.
     ''' </summary>
     Private Sub _objPrejemPDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objPrejemPDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -154,7 +154,7 @@ Partial Public Class SifrantF4
     ''' Same pattern as the order grid: a fresh preview menu is built on each right press.
     ''' </summary>
     Private Sub _objPrejemMDGV_MouseDown(ByVal sender As Object, _
-                                       ByVal e As System.Windows.Forms.MouseEventArgs)
+                                       ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objPrejemMDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 
@@ -610,7 +610,7 @@ Partial Public Class SifrantF4
         Next
     End Sub
 
-    Private Sub _objSuper_rabatiDGV_ColumnHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
+    Private Sub _objSuper_rabatiDGV_ColumnHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles _objSuper_rabatiDGV.ColumnHeaderMouseClick
         ' SortOrder belongs to the whole grid, not to the clicked column. Example: the grid is
         ' sorted ascending by one column and the user clicks another header; the new column is
         ' then sorted descending, not ascending.
@@ -628,7 +628,7 @@ Partial Public Class SifrantF4
         End If
     End Sub
 
-    Private Sub _objSuper_rabatiDGV_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub _objSuper_rabatiDGV_KeyDown(sender As Object, e As KeyEventArgs) Handles _objSuper_rabatiDGV.KeyDown
         ' F4 and Enter both open the lookup. With a current row, its SIFRA_RABATA value is passed
         ' on, so the bound item must allow indexing by column name, as a DataRowView does. Without
         ' a current row, an empty value is passed.
@@ -664,7 +664,7 @@ Partial Public Class SifrantF4
     ''' rabat from the overview of its calculation.
     ''' </summary>
     Private Sub _objSuper_rabatiDGV_MouseDown(ByVal sender As Object, _
-                                              ByVal e As System.Windows.Forms.MouseEventArgs)
+                                              ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objSuper_rabatiDGV.MouseDown
         Dim _PopUpItem As System.Windows.Forms.ToolStripMenuItem
         Dim _PopUp As New System.Windows.Forms.ContextMenuStrip
 

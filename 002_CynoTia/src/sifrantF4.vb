@@ -224,7 +224,7 @@ Partial Public Class SifrantF4
             If _sTabeladic = "BLAGO" And Not AppVars._VARGLOB("LIPAR", "L", Nothing, False) = True Then
                 mDic._VrniHitext("CENIK3", Me, "HiText")._Opis = "Cenik3:"
                 If AppVars._gsTipPrevoda <> "" Then
-                    mDic._VrniHitext("CENIK3", Me, "HiText")._Opis = _PrevodBesed("Cenik3:", AppVars._gsTipPrevoda)
+                    mDic._VrniHitext("CENIK3", Me, "HiText")._Opis = Prevodi._Prevedi("Cenik3:")
                 End If
 
             End If
@@ -512,6 +512,10 @@ Partial Public Class SifrantF4
                                 mDic._NaloziDataGridView("F3_Stolpec", "ODPRTEPOSAVKE", _objOdprtePosDGV, Nothing, Nothing, Nothing, "")
                             End If
 
+                        ElseIf e.TabPages(i).Text = "Datoteke" Then
+                            ' The record's attached files (DATOTEKE_BINARY); _Napolni fills the grid.
+                            _objDatotekeDGV = New DataGridView With {.Name = "_objDatotekeDGV", .Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
+                            e.TabPages(i).Controls.Add(_objDatotekeDGV)
                         End If
                     Next
                 End If
