@@ -173,7 +173,7 @@ Partial Public Class SifrantF3Parcialno
                                                 Dim _sDelniPogojDokGlave As String = ""
                                                 Dim _sFormaSelect As String
                                                 Dim Sql As String
-                                                _Skupni_pogoj(t_Forma, , _sDelniPogojDokGlave)
+                                                _Skupni_pogoj(t_Forma, "<<>>", _sDelniPogojDokGlave, "", "")
 
                                                 _objDataGridView.SuspendLayout()
                                                 _sFormaSelect = _VrniSqlSelectFormatDataGrid("F3_Stolpec", _sSifrant)

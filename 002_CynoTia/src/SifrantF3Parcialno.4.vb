@@ -34,7 +34,7 @@ Partial Public Class SifrantF3Parcialno
 
     End Sub
 
-    Private Sub _objDataGridView_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub _objDataGridView_KeyPress(sender As Object, e As KeyPressEventArgs) Handles _objDataGridView.KeyPress
         Select Case e.KeyChar
             ' Only these eight letters are appended to the search text; other keys are left to the
             ' grid.

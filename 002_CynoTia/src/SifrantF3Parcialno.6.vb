@@ -553,7 +553,7 @@ Partial Public Class SifrantF3Parcialno
         End If
         _objDataGridView.Focus()
     End Sub
-    Private Sub BindingNavigatorMoveFirstItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BindingNavigatorMoveFirstItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BindingNavigatorMoveFirstItem.Click
         _objDataGridView._Position = 0
         _objDataGridView.Focus()
     End Sub
