@@ -10,7 +10,7 @@ Partial Public Class SplosnaRTF
     ''' Toggles bold on the selection. Italic and underline are carried over, but any other style
     ''' flag is dropped.
     ''' </summary>
-    Private Sub _objTSBBold_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objTSBBold_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objTSBBold.Click
 
         Dim c() As Control
 
@@ -54,7 +54,7 @@ Partial Public Class SplosnaRTF
     ''' <summary>
     ''' Toggles italic the same way the bold button does, keeping bold and underline.
     ''' </summary>
-    Private Sub _objTSBItalic_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objTSBItalic_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objTSBItalic.Click
 
         Dim c() As Control
 
@@ -92,7 +92,7 @@ Partial Public Class SplosnaRTF
 
 #Region "**************** comboBox - IME FONTA *********************"
 
-    Private Sub _objTSCBImeFonta_DropDownClosed(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objTSCBImeFonta_DropDownClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objTSCBImeFonta.DropDownClosed
 
         Dim c() As Control
 
@@ -133,7 +133,7 @@ Partial Public Class SplosnaRTF
 #End Region
 #Region "**************** comboBox - VELIKOST FONTA *********************"
 
-    Private Sub _objTSCBVelikostFonta_DropDownClosed(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objTSCBVelikostFonta_DropDownClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objTSCBVelikostFonta.DropDownClosed
 
         Dim c() As Control
 
@@ -173,7 +173,7 @@ Partial Public Class SplosnaRTF
 #End Region
 
 #Region "**************** datoteka NOVA *********************"
-    Private Sub _objTSBDatoteka_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objTSBDatoteka_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objTSBDatoteka.Click
 
         Dim c As Control()
         Dim openFileDialog1 As New OpenFileDialog
@@ -197,7 +197,7 @@ Partial Public Class SplosnaRTF
 #End Region
 #Region "**************** datoteka V DATOTEKO *********************"
 
-    Private Sub _objVDatoteko_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objVDatoteko_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objVDatoteko.Click
 
         Dim c As Control()
         Dim saveFileDialog1 As New SaveFileDialog
@@ -225,7 +225,7 @@ Partial Public Class SplosnaRTF
 #End Region
 #Region "**************** primer *********************"
 
-    Private Sub _objPrimer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objPrimer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objPrimer.Click
 
         ' The sample window is modal. It is closed and disposed once it returns.
         With New Prikazi_Primer
@@ -239,7 +239,7 @@ Partial Public Class SplosnaRTF
 #End Region
 #Region "**************** širina stolpca *********************"
 
-    Private Sub _objSirinaStolpca_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objSirinaStolpca_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objSirinaStolpca.Click
 
         Dim c = Me.Controls.Find("RichTextBox", True)
         If c.Length > 0 Then
@@ -284,7 +284,7 @@ Partial Public Class SplosnaRTF
 #End Region
 #Region "**************** dodaj bullets *********************"
 
-    Private Sub _objBullets_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _objBullets_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _objBullets.Click
 
         Dim c = Me.Controls.Find("RichTextBox", True)
         If c.Length > 0 Then

@@ -18,7 +18,11 @@ Partial Public Class uvozOSfrm
     Friend WithEvents _objServerjiCBox As System.Windows.Forms.ComboBox
     Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
 
-    Private Sub UvozEKfrm_Load(sender As Object, e As EventArgs)
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    Private Sub UvozEKfrm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim dtInstances As New System.Data.DataTable
         ' False makes SMO search the whole network, not only local instances, so loading can be
         ' slow.
@@ -37,8 +41,11 @@ Partial Public Class uvozOSfrm
         TextBox2.Text = "naziv1_ek"
 
     End Sub
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Uvozi_EKizDBF()
+    End Sub
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        _KreirajBazo(TextBox2.Text)
     End Sub
 
 End Class
