@@ -280,9 +280,47 @@ Partial Module Ostalo
     End Function
 
 
+    ''' <summary>
+    ''' Shows the balance of customer (K: asset accounts) or supplier (D: liability accounts)
+    ''' _sSifraS from the open-item rows (Tip 'S') of the working year in KNJ: per account, or with
+    ''' _bOdprte each open item, an account and reference whose balance is not zero.
+    ''' </summary>
     Public Sub _Pregled_Saldakontov(ByVal _sTip As String, ByVal _sSifraS As String, Optional ByVal _bOdprte As Boolean = False)
+        Dim _objFrmGrid As New SplosnaGrid
+        Dim _sOd As String = " FROM KNJ k JOIN KONTO" & Right(_gsLetoGK, 2) & " kn ON k.Konto=kn.Konto WHERE k.Tip='S' AND k.Leto=@l AND k.Stranka=@s AND kn.AktivniPasivni=@a GROUP BY k.Konto"
+        Try
+            _objFrmGrid._objTmpDT = New DataTable
+            Using _objHDA As New HDABase("P", 120)
+                If _bOdprte Then
+                    _objHDA._sSQL = "SELECT k.Konto, k.Sklic, MIN(k.Dur) AS Dur, MIN(k.Valuta) AS Valuta, SUM(k.Breme) AS Breme, SUM(k.Dobro) AS Dobro, SUM(k.Breme)-SUM(k.Dobro) AS Saldo" & _sOd & ", k.Sklic HAVING ROUND(SUM(k.Breme)-SUM(k.Dobro),2)<>0 ORDER BY k.Konto, MIN(k.Dur)"
+                Else
+                    _objHDA._sSQL = "SELECT k.Konto, SUM(k.Breme) AS Breme, SUM(k.Dobro) AS Dobro, SUM(k.Breme)-SUM(k.Dobro) AS Saldo" & _sOd & " ORDER BY k.Konto"
+                End If
+                _objHDA._InitializeCommand()
+                _objHDA._AddParameter("@l", "NVARCHAR", -1, CStr(_gsLetoGK))
+                _objHDA._AddParameter("@s", "NVARCHAR", -1, _sSifraS)
+                _objHDA._AddParameter("@a", "NVARCHAR", -1, IIf(_sTip = "K", "A", "P"))
+                _objHDA._FillDataReaderParam()
+                _objFrmGrid._objTmpDT.Load(_objHDA._objDataReader)
+                _objFrmGrid._sLastSql = _objHDA._sSQL
+            End Using
 
-
+            _objFrmGrid._objBindingSource.DataSource = _objFrmGrid._objTmpDT
+            _objFrmGrid._objDataGridView.DataSource = _objFrmGrid._objBindingSource.DataSource
+            _objFrmGrid._objDataGridView.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
+            For Each _sStolpec As String In {"Breme", "Dobro", "Saldo"}
+                _objFrmGrid._objDataGridView.Columns(_sStolpec).DefaultCellStyle.Format = "###,##0.00"
+            Next
+            _objFrmGrid.Text = _Prevedi(IIf(_sTip = "K", "Saldakonti kupca ", "Saldakonti dobavitelja ")) & _sSifraS
+            _objFrmGrid._objPanelSpodnji.Height = 20
+            _objFrmGrid.ShowDialog()
+        Catch ex As Exception
+            _HisLog(ex.Message & "/" & ex.ToString, False)
+        Finally
+            _objFrmGrid.Dispose()
+            _objFrmGrid.Close()
+            _objFrmGrid = Nothing
+        End Try
     End Sub
 
 
