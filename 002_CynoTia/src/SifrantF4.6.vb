@@ -193,13 +193,13 @@ Partial Public Class SifrantF4
     End Function
 
     ''' <summary>
-    ''' The files of the record shown, from DATOTEKE_BINARY.
+    ''' The files of the record shown, from DATOTEKE_BINARY; none for a record without a code.
     ''' </summary>
     Private Sub _NaloziDatoteke()
         If _objDatotekeDGV Is Nothing Then Exit Sub
         Dim dt As New DataTable
         Using h As New HDABase("P", 120)
-            _SqlKljuc(h, "SELECT [FILE], EXT, SIZE, CREATED, OPOMBA, [PATH] FROM DATOTEKE_BINARY WHERE " & _DatotekeKljuc() & "=@k ORDER BY [FILE]", mDic._VAR(_KljucPolje(), Me))
+            _SqlKljuc(h, "SELECT [FILE], EXT, SIZE, CREATED, OPOMBA, [PATH] FROM DATOTEKE_BINARY WHERE " & _DatotekeKljuc() & "=@k AND @k<>'' ORDER BY [FILE]", mDic._VAR(_KljucPolje(), Me))
             dt.Load(h._objDataReader)
         End Using
         _objDatotekeDGV.DataSource = dt
@@ -224,6 +224,7 @@ Partial Public Class SifrantF4
     Private Sub _objDatotekeDGVMouseClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim sKljuc As String = mDic._VAR(_KljucPolje(), Me) & ""
         Dim sDatoteka As String = ""
+        If sKljuc = "" Then Exit Sub
         If _objDatotekeDGV.CurrentRow IsNot Nothing Then sDatoteka = _objDatotekeDGV.CurrentRow.Cells("FILE").Value.ToString
         Try
             Select Case CType(DirectCast(sender, ToolStripMenuItem).Tag, Integer)
