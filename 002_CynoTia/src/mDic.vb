@@ -756,7 +756,7 @@ Partial Module mDic
                         objHiText.Location = New System.Drawing.Point(objHiText.Location.X, objHiText.Location.Y * 1.5)
                         objHiText._uGumb.Height = objHiText._uGumb.Height * 1.5
                         objHiText._uGumb.Width = objHiText._uGumb.Width * 1.5
-                        objHiText._uTextBox.Font = New Font(objHiText._uTextBox.Font.Name, objHiText._uTextBox.Font.Size * 1.5, objHiText._uTextBox.Font.Style)
+                        objHiText._uTextBox.Font = New Font(objHiText._uTextBox.Font.Name, CSng(objHiText._uTextBox.Font.Size * 1.5), objHiText._uTextBox.Font.Style)
                         objHiText._uTextBox.Width = objHiText._uTextBox.Width * 1.5
                     End If
 
