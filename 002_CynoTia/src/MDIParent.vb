@@ -70,6 +70,7 @@ Public Class MDIParent
                     Dim objSifrant As New SifrantF3Parcialno
                     objSifrant._sSifrant = _sIme
                     objSifrant._sSifrantDIC = _sIme
+                    If _sIme.ToUpper = "STRANKE" Then objSifrant._sImeSifre = "SIFRA"
                     objSifrant.MdiParent = Me
                     objSifrant.Show()
                 End If
