@@ -7,11 +7,11 @@ sql=002_CynoTia/sql
 case "${1:-start}" in
 start)
   bash stubs/SqlServer/sqlserver.sh start
-  bash stubs/SqlServer/sqlserver.sh load $sql/01_baze.sql master
-  bash stubs/SqlServer/sqlserver.sh load $sql/02_podjetje.sql CYNOTIA
-  bash stubs/SqlServer/sqlserver.sh load $sql/03_slovar.sql CYNOTIADIC
-  bash stubs/SqlServer/sqlserver.sh load $sql/04_sifranti_podjetje.sql CYNOTIA
-  bash stubs/SqlServer/sqlserver.sh load $sql/05_sifranti_slovar.sql CYNOTIADIC
+  # Each script names its database before ".sql": NN_name.DATABASE.sql, loaded in name order.
+  for f in $sql/*.sql; do
+    db=${f%.sql}; db=${db##*.}
+    bash stubs/SqlServer/sqlserver.sh load "$f" "$db"
+  done
   if ! lpstat -r >/dev/null 2>&1; then
     mkdir -p /run/cups && cupsd
     for i in $(seq 1 20); do lpstat -r >/dev/null 2>&1 && break; sleep 0.5; done
