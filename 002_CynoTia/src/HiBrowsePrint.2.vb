@@ -20,10 +20,9 @@ Partial Public Class HiBrowsePrint
             _nDY = -e.PageSettings.HardMarginY * 0.254
         End If
         e.Graphics.PageUnit = GraphicsUnit.Millimeter
-        ' Nothing may be drawn outside the user's page margins.
-        Dim _nSir As Single = IIf(e.PageSettings.Landscape, 297, 210), _nDol As Single = IIf(e.PageSettings.Landscape, 210, 297)
-        e.Graphics.SetClip(New RectangleF(_nRobLevi - 3 + _nDX, _nDY, _nSir - _nRobLevi - _nRobDesni + 6, _nDol - _nRobSpodaj + 3))
-        _NarisiStran(e.Graphics, _objMojDT, _nCurrentPage, _nFontFaktor, _nDX, _nDY)
+        ' Mono's printer surface places text in points, whatever the page unit, and takes font
+        ' sizes as pixels of 96 to the inch.
+        _NarisiStran(e.Graphics, _objMojDT, _nCurrentPage, _nFontFaktor, _nDX, _nDY, IIf(Type.GetType("Mono.Runtime") Is Nothing, 0, 72 / 25.4F))
         _nCurrentPage += 1
         e.HasMorePages = _nCurrentPage <= _nToPage
     End Sub
@@ -36,9 +35,11 @@ Partial Public Class HiBrowsePrint
     ''' "[|]font;size;bold;italic;underline;background;foreground[|];width;borders".
     ''' </summary>
     Public Shared Sub _NarisiStran(ByVal g As Graphics, ByVal _objDT As DataTable, ByVal _nStran As Integer,
-                                   Optional ByVal _nFontFaktor As Single = 1, Optional ByVal _nDX As Single = 0, Optional ByVal _nDY As Single = 0)
+                                   Optional ByVal _nFontFaktor As Single = 1, Optional ByVal _nDX As Single = 0, Optional ByVal _nDY As Single = 0,
+                                   Optional ByVal _nEnotNaMm As Single = 0)
         If _objDT Is Nothing Then Exit Sub
         Dim _objPen As New Pen(Color.Black, 0.1)
+        ' Text (_Besedilo) is placed in pixels with the shift added; the rest is moved here.
         g.TranslateTransform(_nDX, _nDY)
         For Each dr As DataRow In _objDT.Select("Page=" & _nStran)
             Dim y As Single = JeNul(dr("CurrentY"), 0), h As Single = JeNul(dr("MaxHeight"), 0)
@@ -91,15 +92,7 @@ Partial Public Class HiBrowsePrint
                         If a(4) = "True" Then st = st Or FontStyle.Underline
                         Dim f As New Font(a(0), CSng(Math.Max(Val(Replace(a(1), ",", ".")), 1) * _nFontFaktor), st)
                         Dim fc As Color = IIf(a(6) = "", Color.Black, ColorTranslator.FromWin32(CInt(Val(a(6)))))
-                        Dim v() As String = Split(_sCol, vbCrLf)
-                        ' The first line sits on the row's tallest first line; the rest follow it.
-                        Dim _nH0 As Single = _TextHeight(g, v(0), f)
-                        Dim y0 As Single = y + IIf(_nCRLF > _nH0, _nCRLF - _nH0, 0)
-                        For z As Integer = 0 To UBound(v)
-                            Dim w As Single = _TextWidth(g, v(z), f)
-                            Dim tx As Single = IIf(dr("PorC" & k).ToString = "D", cx - w, IIf(dr("PorC" & k).ToString = "C", cx - w / 2, cx))
-                            _Print(g, v(z), f, fc, tx, y0 + z * _nH0)
-                        Next
+                        _Besedilo(g, Split(_sCol, vbCrLf), f, fc, cx + _nDX, y + _nDY, _nCRLF, dr("PorC" & k).ToString, _nEnotNaMm)
                         f.Dispose()
                     End If
                     ' Bars: a leading "|" at the cell's own anchor, a trailing one at the neighbour's.
@@ -121,6 +114,45 @@ Partial Public Class HiBrowsePrint
         g.TranslateTransform(-_nDX, -_nDY)
         _objPen.Dispose()
     End Sub
+
+    ''' <summary>
+    ''' Writes the lines of a cell from its anchor x (mm, by the alignment L, D or C), the first one
+    ''' on the row's tallest first line. Text is measured and drawn in device pixels, which GDI+ and
+    ''' Mono's libgdiplus place alike (the latter ignores the page unit for text).
+    ''' </summary>
+    Private Shared Sub _Besedilo(ByVal g As Graphics, ByVal v() As String, ByVal f As Font, ByVal fc As Color, ByVal x As Single, ByVal y As Single, ByVal _nCRLF As Single, ByVal _sPor As String, ByVal k As Single)
+        Dim _eEnota As GraphicsUnit = g.PageUnit, _nMerilo As Single = g.PageScale
+        ' Text goes in device pixels (k to the millimetre), which GDI+ and libgdiplus place alike.
+        Dim kf As Single = IIf(k = 0, _nMerilo, 0.75F)
+        If k = 0 Then k = g.DpiX / 25.4F * IIf(_eEnota = GraphicsUnit.Millimeter, _nMerilo, 1)
+        Dim fz As Font = IIf(kf <> 1, New Font(f.FontFamily, f.Size * kf, f.Style), f)
+        Dim m As Drawing2D.Matrix = g.Transform
+        g.ResetTransform()
+        g.PageUnit = GraphicsUnit.Pixel
+        g.PageScale = 1
+        g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+        Dim sf As StringFormat = StringFormat.GenericTypographic
+        Dim b As New SolidBrush(fc)
+        Dim _nH0 As Single = _Mera(IIf(v(0) = "", " ", v(0)), f).Height
+        Dim y0 As Single = y + IIf(_nCRLF > _nH0, _nCRLF - _nH0, 0)
+        For z As Integer = 0 To UBound(v)
+            Dim w As Single = _Mera(v(z), f).Width
+            Dim tx As Single = IIf(_sPor = "D", x - w, IIf(_sPor = "C", x - w / 2, x))
+            g.DrawString(v(z), fz, b, tx * k, (y0 + z * _nH0) * k, sf)
+        Next
+        b.Dispose()
+        g.PageUnit = _eEnota
+        g.PageScale = _nMerilo
+        g.Transform = m
+    End Sub
+
+    Private Shared _objMerilo As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+
+    ''' <summary>Size of the text in millimetres, measured in pixels of 96 to the inch.</summary>
+    Private Shared Function _Mera(ByVal s As String, ByVal f As Font) As SizeF
+        Dim z As SizeF = _objMerilo.MeasureString(s, f, New PointF(0, 0), StringFormat.GenericTypographic)
+        Return New SizeF(z.Width * 25.4F / _objMerilo.DpiX, z.Height * 25.4F / _objMerilo.DpiY)
+    End Function
 
     ''' <summary>The FontC fields without the bars, always at least nine.</summary>
     Private Shared Function _FontPolja(ByVal _sFontC As String) As String()
@@ -172,7 +204,10 @@ Partial Public Class HiBrowsePrint
         Try
             Return bw.Write(_sNiz)
         Catch ex As Exception
-            Return Nothing
+            ' A number whose check digit is wrong for EAN-13 is written in Code 128.
+            If bw.Format <> ZXing.BarcodeFormat.EAN_13 Then Return Nothing
+            bw.Format = ZXing.BarcodeFormat.CODE_128
+            Return bw.Write(_sNiz)
         End Try
     End Function
 End Class

@@ -70,7 +70,7 @@ Public Class cPDF
     Public _objGPicture1 As Graphics
 
     Private Const MM As Single = 72 / 25.4F
-    Private _objForm As New Form
+    Private _objSlikaMer As New Bitmap(1, 1)
     Private _objStrani As New List(Of StringBuilder)
     Private _objPisave As New List(Of String)
     Private _objSlike As New List(Of String)
@@ -93,8 +93,13 @@ Public Class cPDF
     Public Sub PDFLoadAFM()
     End Sub
 
+    ''' <summary>
+    ''' The measuring Graphics has 25.4 pixels to the inch, so a pixel is a millimetre: libgdiplus
+    ''' measures text in pixels whatever the page unit, GDI+ in the page unit.
+    ''' </summary>
     Public Sub PDFInit()
-        _objGPicture1 = _objForm.CreateGraphics
+        _objSlikaMer.SetResolution(25.4, 25.4)
+        _objGPicture1 = Graphics.FromImage(_objSlikaMer)
         _objGPicture1.PageUnit = GraphicsUnit.Millimeter
     End Sub
 
@@ -160,7 +165,7 @@ Public Class cPDF
     End Sub
 
     ''' <summary>Writes the text from (x, y), the top of the line, in the current font and colour.</summary>
-    Public Sub PDFCell2(ByVal _sBesedilo As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single, ByVal _sPovezava As String)
+    Public Sub PDFCell2(ByVal _sBesedilo As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Object, ByVal _sPovezava As String)
         Dim _nOsnova As Single = y + _nVelikost * 0.9F / MM
         Dim t As New StringBuilder
         For Each c As Char In _sBesedilo
@@ -227,7 +232,7 @@ Public Class cPDF
             w("trailer" & vbLf & "<< /Size " & (o.Count + 1) & " /Root 1 0 R /Info 3 0 R >>" & vbLf & "startxref" & vbLf & x & vbLf & "%%EOF" & vbLf)
         End Using
         _objGPicture1.Dispose()
-        _objForm.Dispose()
+        _objSlikaMer.Dispose()
         If PDFView Then
             Try
                 Process.Start(PDFFileName)
