@@ -93,12 +93,8 @@ Public Class cPDF
     Public Sub PDFLoadAFM()
     End Sub
 
-    ''' <summary>
-    ''' The measuring Graphics has 25.4 pixels to the inch, so a pixel is a millimetre: libgdiplus
-    ''' measures text in pixels whatever the page unit, GDI+ in the page unit.
-    ''' </summary>
+    ''' <summary>Text is measured in millimetres on a bitmap's Graphics.</summary>
     Public Sub PDFInit()
-        _objSlikaMer.SetResolution(25.4, 25.4)
         _objGPicture1 = Graphics.FromImage(_objSlikaMer)
         _objGPicture1.PageUnit = GraphicsUnit.Millimeter
     End Sub
