@@ -23,7 +23,7 @@ Public Class GrafiForma
             If _objDicDT.Rows.Count = 0 Then Exit Sub
             Dim _nZap As Integer = 1 + IIf(_bPoPosolovalncah, 1, 0) + IIf(_bZalPoMesecGrup, 2, 0)
             Dim r() As DataRow = _objDicDT.Select("zapst=" & _nZap)
-            Dim _objDicDR As DataRow = IIf(r.Length > 0, r(0), _objDicDT.Rows(0))
+            Dim _objDicDR As DataRow = If(r.Length > 0, r(0), _objDicDT.Rows(0))
             Dim _sSQL As String = _objDicDR("c_select").ToString
             _sSQL = Replace(Replace(_sSQL, "<<Wpogoj>>", _sWhere), "<<pogoj>>", _sWhere)
             _sSQL = Replace(_sSQL, "<<DODATUM>>", _sDoDatum, , , CompareMethod.Text)
@@ -33,7 +33,7 @@ Public Class GrafiForma
 
             Dim p As ZedGraph.GraphPane = ZedGraphControl1.GraphPane
             p.Title.Text = AppVars._gsOpisNaziva & " - " & Me.Text
-            p.XAxis.Title.Text = IIf(_objDT.Columns.Count > 0, _objDT.Columns(0).ColumnName, "")
+            p.XAxis.Title.Text = If(_objDT.Columns.Count > 0, _objDT.Columns(0).ColumnName, "")
             p.YAxis.Title.Text = ""
             p.XAxis.Type = ZedGraph.AxisType.Text
             Dim _sOznake As New List(Of String), _objVrste As New Dictionary(Of String, Dictionary(Of String, Double))
@@ -45,7 +45,7 @@ Public Class GrafiForma
                     If _bPivot And c <> 2 Then Continue For
                     Dim s As String = IIf(_bPivot, dr(1).ToString, _objDT.Columns(c).ColumnName)
                     If Not _objVrste.ContainsKey(s) Then _objVrste(s) = New Dictionary(Of String, Double)
-                    _objVrste(s)(x) = IIf(_objVrste(s).ContainsKey(x), _objVrste(s)(x), 0) + Val(JeNul(dr(c), 0).ToString.Replace(",", "."))
+                    _objVrste(s)(x) = If(_objVrste(s).ContainsKey(x), _objVrste(s)(x), 0) + Val(JeNul(dr(c), 0).ToString.Replace(",", "."))
                 Next
             Next
             p.XAxis.Scale.TextLabels = _sOznake.ToArray

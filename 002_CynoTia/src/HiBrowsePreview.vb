@@ -89,7 +89,7 @@ Public Class HiBrowsePreview
             a._nStran = _nStran
             a._nVrstica = _objMojDT.Rows.IndexOf(dr)
             a._nStolpec = _nStolpec
-            a._sVsebina = IIf(_nStolpec > 0, dr("Col" & _nStolpec).ToString, "")
+            a._sVsebina = If(_nStolpec > 0, dr("Col" & _nStolpec).ToString, "")
             a._sStatus = dr("Status").ToString
             a._objDR = dr
             RaiseEvent HBPPCellClick(Me, a)

@@ -39,7 +39,7 @@ Public Class SplosnaRTFTabelaOblika
                     Return m.Value
                 End If
                 k += 1
-                Return IIf(k <= _objSirineDT.Rows.Count, "\cellx" & _aRob(k), m.Value)
+                Return If(k <= _objSirineDT.Rows.Count, "\cellx" & _aRob(k), m.Value)
             End Function)
         Me.Tag = "SHRANI"
         Me.Hide()
