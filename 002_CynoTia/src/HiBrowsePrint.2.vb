@@ -120,7 +120,7 @@ Partial Public Class HiBrowsePrint
     ''' on the row's tallest first line. Text is measured and drawn in device pixels, which GDI+ and
     ''' Mono's libgdiplus place alike (the latter ignores the page unit for text).
     ''' </summary>
-    Private Shared Sub _Besedilo(ByVal g As Graphics, ByVal v() As String, ByVal f As Font, ByVal fc As Color, ByVal x As Single, ByVal y As Single, ByVal _nCRLF As Single, ByVal _sPor As String, ByVal k As Single)
+    Friend Shared Sub _Besedilo(ByVal g As Graphics, ByVal v() As String, ByVal f As Font, ByVal fc As Color, ByVal x As Single, ByVal y As Single, ByVal _nCRLF As Single, ByVal _sPor As String, ByVal k As Single)
         Dim _eEnota As GraphicsUnit = g.PageUnit, _nMerilo As Single = g.PageScale
         ' Text goes in device pixels (k to the millimetre), which GDI+ and libgdiplus place alike.
         Dim kf As Single = IIf(k = 0, _nMerilo, 0.75F)

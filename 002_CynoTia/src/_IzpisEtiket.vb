@@ -48,7 +48,9 @@ Public Class _IzpisEtiket
     Private Sub _IzpisiStran(ByVal sender As Object, ByVal e As PrintPageEventArgs)
         Dim g As Graphics = e.Graphics
         g.PageUnit = GraphicsUnit.Millimeter
-        g.TranslateTransform(-e.PageSettings.HardMarginX * 0.254F, -e.PageSettings.HardMarginY * 0.254F)
+        ' Places are taken from the paper's edge; Mono's printer surface places text in points.
+        Dim dx As Single = -e.PageSettings.HardMarginX * 0.254F, dy As Single = -e.PageSettings.HardMarginY * 0.254F
+        Dim k As Single = IIf(Type.GetType("Mono.Runtime") Is Nothing, 0, 72 / 25.4F)
         Dim _nSirLista As Single = e.PageSettings.PaperSize.Width * 0.254F, _nVisLista As Single = e.PageSettings.PaperSize.Height * 0.254F
         Dim _nSir As Single = Math.Max(_Mera("sirinaetikete"), 1), _nVis As Single = Math.Max(_Mera("visinaetikete"), 1)
         Dim _nStolpcev As Integer = Math.Max(1, Int((_nSirLista - _Mera("levirob") - _Mera("desnirob") + _Mera("vodoravnirazmak")) / (_nSir + _Mera("vodoravnirazmak"))))
@@ -60,7 +62,7 @@ Public Class _IzpisEtiket
                 Dim x0 As Single = _Mera("levirob") + s * (_nSir + _Mera("vodoravnirazmak"))
                 Dim y0 As Single = _Mera("zgornjirob") + v * (_nVis + _Mera("navpicnirazmak"))
                 For Each p As DataRow In _objPoljaDT.Rows
-                    Dim r As New RectangleF(x0 + CSng(JeNul(p("levo"), 0)), y0 + CSng(JeNul(p("vrh"), 0)), CSng(JeNul(p("sirina"), 0)), CSng(JeNul(p("visina"), 0)))
+                    Dim r As New RectangleF(x0 + dx + CSng(JeNul(p("levo"), 0)), y0 + dy + CSng(JeNul(p("vrh"), 0)), CSng(JeNul(p("sirina"), 0)), CSng(JeNul(p("visina"), 0)))
                     Dim _sTip As String = p("tip").ToString.ToUpper, _sVsebina As String = p("vsebina").ToString
                     If _sTip <> "TEKST" AndAlso dr.Table.Columns.Contains(_sVsebina) Then _sVsebina = dr(_sVsebina).ToString
                     If _sTip = "EAN" Or _sTip = "QR" Then
@@ -70,7 +72,7 @@ Public Class _IzpisEtiket
                         Dim a() As String = Split(p("font").ToString & ";;", ";")
                         Dim st As FontStyle = IIf(a(2).ToUpper.Contains("B"), FontStyle.Bold, 0) Or IIf(a(2).ToUpper.Contains("I"), FontStyle.Italic, 0) Or IIf(a(2).ToUpper.Contains("U"), FontStyle.Underline, 0)
                         Using f As New Font(IIf(a(0) = "", "Arial", a(0)).ToString, CSng(IIf(Val(a(1)) > 0, Val(a(1)), 8)), st)
-                            g.DrawString(_sVsebina, f, Brushes.Black, r)
+                            HiBrowsePrint._Besedilo(g, Split(_sVsebina, vbCrLf), f, Color.Black, r.X, r.Y, 0, "L", k)
                         End Using
                     End If
                 Next
