@@ -61,6 +61,7 @@ Module HiBrowseModul
         _objFormGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         _objStrSiz = _objFormGraphics.MeasureString(_sNiz, _objDrawFont, _objPoint, objFormat)
         objFormat.Dispose() : objFormat = Nothing : _objPoint = Nothing
+        _objStrSiz = _VEnotahStrani(_objFormGraphics, _objStrSiz)
         Return _objStrSiz.Width
     End Function
 
@@ -75,9 +76,19 @@ Module HiBrowseModul
         ' An empty string is measured as one space, so the result is a line height instead of 0.
         _objStrSiz = _objFormGraphics.MeasureString(IIf(_sNiz = "", " ", _sNiz), _objDrawFont, _objPoint, objFormat)
         objFormat.Dispose() : objFormat = Nothing : _objPoint = Nothing
+        _objStrSiz = _VEnotahStrani(_objFormGraphics, _objStrSiz)
         Return _objStrSiz.Height
     End Function
    
+    ' Mono measures text in pixels even when the page unit is millimetres; this turns such a
+    ' size into millimetres, as the layout expects.
+    Private Function _VEnotahStrani(ByVal _objFormGraphics As Graphics, ByVal _objStrSiz As SizeF) As SizeF
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
+            Return New SizeF(_objStrSiz.Width * 25.4F / _objFormGraphics.DpiX, _objStrSiz.Height * 25.4F / _objFormGraphics.DpiY)
+        End If
+        Return _objStrSiz
+    End Function
+
 #End Region
 
 #Region "Metode FOR RICH TEXT BOX"
@@ -95,6 +106,7 @@ Module HiBrowseModul
         _objFormGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         _objStrSiz = _objFormGraphics.MeasureString(_sNiz, _objDrawFont, _objPoint, objFormat)
         objFormat.Dispose() : objFormat = Nothing : _objPoint = Nothing
+        _objStrSiz = _VEnotahStrani(_objFormGraphics, _objStrSiz)
         Return _objStrSiz.Width
     End Function
 
@@ -111,6 +123,7 @@ Module HiBrowseModul
         _objFormGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         _objStrSiz = _objFormGraphics.MeasureString(_sNiz, _objDrawFont, _objPoint, objFormat)
         objFormat.Dispose() : objFormat = Nothing : _objPoint = Nothing
+        _objStrSiz = _VEnotahStrani(_objFormGraphics, _objStrSiz)
         Return _objStrSiz.Height
     End Function
 
