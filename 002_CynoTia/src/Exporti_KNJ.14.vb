@@ -40,6 +40,7 @@ Partial Module Exporti_KNJ
         g.PageUnit = GraphicsUnit.Millimeter
 
         Try
+            If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then PdfSharp.Fonts.GlobalFontSettings.FontResolver = New PdfPisave
 
             _HisLogiranjeSpremb("Kreiram PDF v mapo " & _sIme_PDF)
             Dim fiDat As New IO.FileInfo(_sIme_PDF)
@@ -156,7 +157,7 @@ Partial Module Exporti_KNJ
                     End If
 
                     If Not objImg Is Nothing Then
-                        Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                        Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                         ' CurrentX2 is passed as the width and MaxHeight as the height.
                         pdfGraphics.DrawImage(XImage, objRow("CXC1"), dRowDelta, objRow("CurrentX2"), objRow("MaxHeight"))
                         XImage.Dispose()
@@ -172,7 +173,7 @@ Partial Module Exporti_KNJ
                     Arr = Split(objRow("Col" & 1), ";")
                     objImg = _VrniSlikoFromBlago(Arr(1), False)
                     If Not objImg Is Nothing Then
-                        Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                        Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                         pdfGraphics.DrawImage(XImage, objRow("CXC1"), dRowDelta, objRow("CurrentX2"), CSng(objRow("Fontc1")))
                         XImage.Dispose()
                         XImage = Nothing
@@ -183,7 +184,7 @@ Partial Module Exporti_KNJ
                         Arr = Split(objRow("Col" & 2), ";")
                         objImg = _VrniSlikoFromBlago(Arr(1), False)
                         If Not objImg Is Nothing Then
-                            Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                            Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                             pdfGraphics.DrawImage(XImage, objRow("CXC2"), dRowDelta, objRow("CurrentX2"), CSng(objRow("Fontc2")))
                             XImage.Dispose()
                             XImage = Nothing
@@ -195,7 +196,7 @@ Partial Module Exporti_KNJ
                         Arr = Split(objRow("Col" & 3), ";")
                         objImg = _VrniSlikoFromBlago(Arr(1), False)
                         If Not objImg Is Nothing Then
-                            Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                            Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                             pdfGraphics.DrawImage(XImage, objRow("CXC3"), dRowDelta, objRow("CurrentX2"), CSng(objRow("Fontc3")))
                             XImage.Dispose()
                             XImage = Nothing
@@ -212,7 +213,7 @@ Partial Module Exporti_KNJ
                     Arr = Split(objRow("Col" & 2), ";")
                     objImg = _VrniSlikoFromLogotipi(Arr(1), False)
                     If Not objImg Is Nothing Then
-                        Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                        Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                         pdfGraphics.DrawImage(XImage, objRow("CXC" & 2), dRowDelta, objRow("CurrentX2"), objRow("maxheight"))
                         XImage.Dispose()
                         XImage = Nothing
@@ -313,16 +314,16 @@ Partial Module Exporti_KNJ
                             End If
                             'zapišem tekst
                             Arr = Split(Replace(objRow("FontC" & i), "|", ""), ";")
-                            Dim stl As PdfSharp.Drawing.XFontStyle = New PdfSharp.Drawing.XFontStyle()
-                            stl = PdfSharp.Drawing.XFontStyle.Regular
+                            Dim stl As PdfSharp.Drawing.XFontStyleEx = New PdfSharp.Drawing.XFontStyleEx()
+                            stl = PdfSharp.Drawing.XFontStyleEx.Regular
                             If Arr(2) = "True" Then
-                                stl = stl Or PdfSharp.Drawing.XFontStyle.Bold
+                                stl = stl Or PdfSharp.Drawing.XFontStyleEx.Bold
                             End If
                             If Arr(3) = "True" Then
-                                stl = stl Or PdfSharp.Drawing.XFontStyle.Italic
+                                stl = stl Or PdfSharp.Drawing.XFontStyleEx.Italic
                             End If
                             If Arr(4) = "True" Then
-                                stl = stl Or PdfSharp.Drawing.XFontStyle.Underline
+                                stl = stl Or PdfSharp.Drawing.XFontStyleEx.Underline
                             End If
                             Dim xstl As FontStyle = New FontStyle()
                             xstl = FontStyle.Regular
@@ -379,7 +380,7 @@ Partial Module Exporti_KNJ
                                     curW = objImg.Width * curH / objImg.Height
                                 End If
                                 If Not objImg Is Nothing Then
-                                    Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                                    Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                                     pdfGraphics.DrawImage(XImage, dColDelta + 60, dRowDelta - objRow("MaxHeight"), curW, curH)
                                     XImage.Dispose()
                                     XImage = Nothing
@@ -398,7 +399,7 @@ Partial Module Exporti_KNJ
                                     curW = objImg.Width * curH / objImg.Height
                                 End If
                                 If Not objImg Is Nothing Then
-                                    Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                                    Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                                     pdfGraphics.DrawImage(XImage, dColDelta + 60, dRowDelta, curW, curH)
                                     XImage.Dispose()
                                     XImage = Nothing
@@ -459,7 +460,7 @@ Partial Module Exporti_KNJ
                                             aW = Arr(7)
                                         End If
                                         If Not objImg Is Nothing Then
-                                            Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                                            Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                                             pdfGraphics.DrawImage(XImage, dColDelta + Arr(7) / 2 - aW / 2, dRowDelta + objRow("MaxHeight") / 2 - aH / 2, aW, aH)
                                             XImage.Dispose()
                                             XImage = Nothing
@@ -484,7 +485,7 @@ Partial Module Exporti_KNJ
                                     Dim aH As Single = objRow("MaxHeight")
                                     Dim aW As Single = Arr(7)
                                     If Not objImg Is Nothing Then
-                                        Dim XImage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromGdiPlusImage(objImg)
+                                        Dim XImage As PdfSharp.Drawing.XImage = _XImageIzSlike(objImg)
                                         pdfGraphics.DrawImage(XImage, dColDelta + Arr(7) / 2 - aW / 2, dRowDelta + objRow("MaxHeight") / 2 - aH / 2, aW, aH)
                                         XImage.Dispose()
                                         XImage = Nothing

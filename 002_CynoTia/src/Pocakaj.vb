@@ -10,7 +10,7 @@ Public Class Pocakaj
 
     Declare Function mciSendString Lib "winmm.dll" Alias _
        "mciSendString" (ByVal lpstrCommand As String, _
-       ByVal lpstrReturnString As String, _
+       <MarshalAs(UnmanagedType.LPStr)> ByVal lpstrReturnString As String, _
        ByVal uReturnLength As Integer, _
        ByVal hwndCallback As Integer) As Integer
 

@@ -10,16 +10,46 @@ Namespace Preverba
 ''' </summary>
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>
 Public Delegate Sub PreveriNajemCompletedEventHandler(ByVal sender As Object, ByVal e As PreveriNajemCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class PreveriNajemCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
 End Namespace
 
 Namespace com.inetis.ddv
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0")>
 Public Delegate Sub IsciCompletedEventHandler(ByVal sender As Object, ByVal e As IsciCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.3752.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class IsciCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
 End Namespace
 
 Namespace si.ajpes.www
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0")>
 Public Delegate Sub PreveriZastopnikaCompletedEventHandler(ByVal sender As Object, ByVal e As PreveriZastopnikaCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class PreveriZastopnikaCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
 End Namespace
 
 Namespace si.ajpes.www1
@@ -33,4 +63,34 @@ Public Delegate Sub PrsDataFindCompletedEventHandler(ByVal sender As Object, ByV
 Public Delegate Sub PrsDataGetCompletedEventHandler(ByVal sender As Object, ByVal e As PrsDataGetCompletedEventArgs)
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0")>
 Public Delegate Sub PrsDataModCompletedEventHandler(ByVal sender As Object, ByVal e As PrsDataModCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class PrsDataFindCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class PrsDataGetCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1038.0"), System.Diagnostics.DebuggerStepThroughAttribute(), System.ComponentModel.DesignerCategoryAttribute("code")>
+Partial Public Class PrsDataModCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    Private results() As Object
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+End Class
 End Namespace
