@@ -131,7 +131,7 @@ Partial Module Exporti_KNJ
             End If
             ' Excel is left visible with the workbook open for the user.
             _objAplikacij.Visible = True
-            Marshal.ReleaseComObject(_objAplikacij)
+            If Marshal.IsComObject(_objAplikacij) Then Marshal.ReleaseComObject(_objAplikacij)
             System.Threading.Thread.CurrentThread.CurrentCulture = _objOldCI
 
             _objAplikacij = Nothing

@@ -151,7 +151,7 @@ Shrani:
             _sOutputFileName = _wwe.FullName
 
             _wwe.Close()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(appe)
+            If System.Runtime.InteropServices.Marshal.IsComObject(appe) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(appe)
             System.Threading.Thread.CurrentThread.CurrentCulture = culture
             appe = Nothing
             Dim PRoc() As Process = System.Diagnostics.Process.GetProcessesByName("EXCEL")

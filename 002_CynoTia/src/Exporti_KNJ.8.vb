@@ -216,7 +216,7 @@ Partial Module Exporti_KNJ
 
             _objWordDokumenat.SaveAs(_sOutputFileName)
             ' The document is released before the saved file is opened by its default application.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_objWordDokumenat)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_objWordDokumenat) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_objWordDokumenat)
 
             Dim _objProcess As New System.Diagnostics.Process
             _objProcess.StartInfo.FileName = _sOutputFileName

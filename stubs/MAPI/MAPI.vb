@@ -37,6 +37,7 @@ Namespace Global.SendFileTo
             _objSporocilo.From = New MailAddress(Environment.UserName & "@" & Environment.MachineName)
             _objSporocilo.Subject = strSubject
             _objSporocilo.Body = strBody
+            _objSporocilo.BodyEncoding = New Text.UTF8Encoding(False)
             Dim objSmtp As New SmtpClient()
             objSmtp.DeliveryMethod = SmtpDeliveryMethod.SpecifiedPickupDirectory
             objSmtp.PickupDirectoryLocation = sMapa

@@ -79,6 +79,9 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             objSporocilo.Subject = Subject
             objSporocilo.IsBodyHtml = BodyFormat = OlBodyFormat.olFormatHTML
             objSporocilo.Body = If(objSporocilo.IsBodyHtml, HTMLBody, Body)
+            objSporocilo.BodyEncoding = New Text.UTF8Encoding(False)
+            ' The pickup file leaves out blind copies: they are kept in a header of their own.
+            If objSporocilo.Bcc.Count > 0 Then objSporocilo.Headers.Add("X-Bcc", objSporocilo.Bcc.ToString())
             objSporocilo.Priority = If(Importance = OlImportance.olImportanceHigh, MailPriority.High, If(Importance = OlImportance.olImportanceLow, MailPriority.Low, MailPriority.Normal))
             For Each sDatoteka As String In Attachments._aDatoteke
                 objSporocilo.Attachments.Add(New Attachment(sDatoteka))
