@@ -294,19 +294,19 @@ Partial Module Exporti_KNJ
                             ' at the previous one's. No line is drawn past the last column or
                             ' before the first.
                             If _Left(objRow("FontC" & i), 1) = "|" Then
-                                Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColor.FromName("Black"), 0.1)
+                                Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColors.Black, 0.1)
                                 pdfGraphics.DrawLine(myPen, objRow("CXC" & i), dRowDelta, objRow("CXC" & i), dRowDelta + objRow("MaxHeight"))
                             End If
                             If _Right(objRow("FontC" & i), 1) = "|" Then
                                 If objRow("PorC" & i).ToString.ToUpper = "L" Then
                                     If i < objRow("MaxCol") Then
 
-                                        Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColor.FromName("Black"), 0.1)
+                                        Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColors.Black, 0.1)
                                         pdfGraphics.DrawLine(myPen, objRow("CXC" & i + 1), dRowDelta, objRow("CXC" & i + 1), dRowDelta + objRow("MaxHeight"))
                                     End If
                                 Else
                                     If i > 1 Then
-                                        Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColor.FromName("Black"), 0.1)
+                                        Dim myPen As PdfSharp.Drawing.XPen = New PdfSharp.Drawing.XPen(PdfSharp.Drawing.XColors.Black, 0.1)
                                         pdfGraphics.DrawLine(myPen, objRow("CXC" & i - 1), dRowDelta, objRow("CXC" & i - 1), dRowDelta + objRow("MaxHeight"))
                                     End If
                                 End If
