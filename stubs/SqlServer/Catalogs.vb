@@ -25,13 +25,13 @@ Public Module Catalogs
             "WHEN c.DATA_TYPE IN ('blob','mediumblob','longblob') THEN 'varbinary' WHEN c.DATA_TYPE='datetime' THEN 'datetime' ELSE c.DATA_TYPE END"
     End Function
 
-    Function Columns(db As String) As String
+    Function Columns(db As String, sys As Boolean) As String
         Return "(SELECT c.TABLE_SCHEMA AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, c.TABLE_NAME, c.COLUMN_NAME, c.ORDINAL_POSITION, c.COLUMN_DEFAULT, c.IS_NULLABLE, " &
             SqlType() & " AS DATA_TYPE, CASE WHEN c.DATA_TYPE IN ('text','mediumtext','longtext','blob','mediumblob','longblob') THEN -1 ELSE c.CHARACTER_MAXIMUM_LENGTH END AS CHARACTER_MAXIMUM_LENGTH, " &
             "c.CHARACTER_OCTET_LENGTH, c.NUMERIC_PRECISION, c.NUMERIC_SCALE, c.DATETIME_PRECISION, c.CHARACTER_SET_NAME, c.COLLATION_NAME, " &
-            "c.COLUMN_NAME AS name, " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS object_id, " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS id, c.ORDINAL_POSITION AS column_id, c.ORDINAL_POSITION AS colid, " &
+            "c.COLUMN_NAME AS name " & If(sys, ", " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS object_id, " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS id, c.ORDINAL_POSITION AS column_id, c.ORDINAL_POSITION AS colid, " &
             "COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS max_length, COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS length, c.NUMERIC_PRECISION AS `precision`, c.NUMERIC_SCALE AS scale, " &
-            "(c.IS_NULLABLE='YES') AS is_nullable, (c.EXTRA LIKE '%auto_increment%') AS is_identity FROM information_schema.COLUMNS c WHERE c.TABLE_SCHEMA=" & Q(db) & ")"
+            "(c.IS_NULLABLE='YES') AS isnullable, (c.EXTRA LIKE '%auto_increment%') AS is_identity ", "") & "FROM information_schema.COLUMNS c WHERE c.TABLE_SCHEMA=" & Q(db) & ")"
     End Function
 
     ''' <summary>A dotted catalog name (sysobjects, sys.objects, db..sysobjects, db.INFORMATION_SCHEMA.COLUMNS, ...) as a derived table.</summary>
@@ -48,7 +48,8 @@ Public Module Catalogs
             Case "sys.procedures" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='P')"
             Case "sys.synonyms"
                 Return "(SELECT m.name, m.params AS base_object_name, " & Oid("m.db", "m.name") & " AS object_id, 'SN' AS type FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND m.kind='SN')"
-            Case "syscolumns", "sys.columns", "information_schema.columns" : Return Columns(db)
+            Case "syscolumns", "sys.columns" : Return Columns(db, True)
+            Case "information_schema.columns" : Return Columns(db, False)
             Case "information_schema.tables"
                 Return "(SELECT TABLE_SCHEMA AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, TABLE_NAME, IF(TABLE_TYPE='VIEW','VIEW','BASE TABLE') AS TABLE_TYPE FROM information_schema.TABLES WHERE TABLE_SCHEMA=" & Q(db) & ")"
             Case "sys.indexes", "sysindexes"

@@ -363,6 +363,8 @@ Public Class Engine
 
     ' ---------------------------------------------------------------- results
     Sub Send(s As String)
+        Dim fw = s.TrimStart().Split(" "c)(0).ToLowerInvariant()
+        Dim counted = fw = "insert" OrElse fw = "update" OrElse fw = "delete" OrElse fw = "replace" OrElse s.Contains(" AS SELECT ") AndAlso fw = "create"
         Try
             Using cmd As New MySqlCommand(s, Conn), rd = cmd.ExecuteReader()
                 Do
@@ -372,7 +374,7 @@ Public Class Engine
                         If W IsNot Nothing Then W.Done(DoneToken, If(NoCount, 1, &H11), &HC1, n)
                     Else
                         LastCount = Math.Max(rd.RecordsAffected, 0)
-                        If W IsNot Nothing AndAlso Not NoCount Then W.Done(DoneToken, &H11, &HC3, LastCount)
+                        If W IsNot Nothing AndAlso Not NoCount AndAlso counted Then W.Done(DoneToken, &H11, &HC3, LastCount)
                     End If
                 Loop While rd.NextResult()
             End Using
@@ -447,7 +449,7 @@ Public Class Engine
                     Exec("RENAME TABLE `" & o.Split("."c).Last() & "` TO `" & nw & "`")
                 End If
             Case Else
-                Dim db = If(nameToks.Count >= 3 AndAlso Not nameToks(0).Is("."), nameToks(0).T, Nothing)
+                Dim db = If(nameToks.Count >= 4 AndAlso Not nameToks(0).Is("."), nameToks(0).T, Nothing)
                 RunRpc(name, args, db, outs)
         End Select
     End Sub

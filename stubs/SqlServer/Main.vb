@@ -32,6 +32,9 @@ Module Program
                 "CREATE TABLE IF NOT EXISTS master.standin_modules (db VARCHAR(64), name VARCHAR(128), kind VARCHAR(2), params LONGTEXT, body LONGTEXT, PRIMARY KEY (db, name))", c)
             cmd.ExecuteNonQuery()
         End Using
+        If args.Length >= 2 AndAlso args(0) = "--rewrite" Then
+            Console.WriteLine(New Engine(Nothing).Sql(Rw.Lex(args(1)))) : Return 0
+        End If
         If args.Length >= 2 AndAlso args(0) = "--load" Then Return Load(args(1), If(args.Length > 2, args(2), "master"))
         Dim l As New TcpListener(IPAddress.Loopback, 1433)
         l.Start()

@@ -33,7 +33,7 @@ End Class
 
 Public Module Rw
     Function Lex(sql As String) As List(Of Tok)
-        Dim r As New List(Of Tok), i = 0, n = sql.Length, sp = False
+        Dim r As New List(Of Tok), i = 0, n = sql.Length, sp = True
         While i < n
             Dim c = sql(i)
             If Char.IsWhiteSpace(c) Then
@@ -178,8 +178,8 @@ Public Module Rw
     Function Rewrite(t As List(Of Tok), eng As Engine) As List(Of Tok)
         t = Names(t, eng)
         t = Funcs(t)
-        t = Plus(t)
         t = Top(t)
+        t = Plus(t)
         t = Statement(t)
         Return t
     End Function
@@ -429,6 +429,9 @@ Public Module Rw
             If k.Is("+", "-") AndAlso cur.Count > 0 Then
                 seg.Add(cur) : ops.Add(k.T) : cur = New List(Of Tok) : i += 1 : Continue While
             End If
+            If cur.Count > 0 AndAlso Not cur(cur.Count - 1).Is("*", "/", "%", "||", "&", "|", "^", "~") AndAlso Not k.Is("*", "/", "%", "||", "&", "|", "^") Then
+                flush() ' two operands in a row (an alias): a new segment
+            End If
             Dim e = UnitEnd(u, i)
             cur.AddRange(Sub_(u, i, e)) : i = e + 1
         End While
@@ -441,7 +444,7 @@ Public Module Rw
         For i = 0 To t.Count - 2
             If t(i).Is("top") AndAlso i > 0 AndAlso t(i - 1).Is("select", "distinct", "update", "delete", "all") Then
                 Dim nEnd = If(t(i + 1).Is("("), CloseOf(t, i + 1), i + 1)
-                Dim n = Render(Sub_(t, i + 1, nEnd))
+                Dim n = Render(If(t(i + 1).Is("("), Sub_(t, i + 2, nEnd - 1), Sub_(t, i + 1, nEnd)))
                 Dim pct = nEnd + 1 < t.Count AndAlso t(nEnd + 1).Is("percent")
                 If pct Then nEnd += 1
                 Dim withTies = nEnd + 2 < t.Count AndAlso t(nEnd + 1).Is("with") AndAlso t(nEnd + 2).Is("ties")
@@ -454,8 +457,13 @@ Public Module Rw
                     If d = 0 AndAlso (t(j).Is("union", ";")) Then e = j : Exit For
                 Next
                 Dim r = Sub_(t, 0, i - 1)
+                ' a LIMIT subquery after IN needs a derived table around it in MariaDB
+                Dim st = t.FindLastIndex(i, Function(x) x.Is("select"))
+                Dim wrap = st >= 2 AndAlso t(st - 1).Is("(") AndAlso t(st - 2).Is("in", "any", "all", "some") AndAlso Not pct
+                If wrap Then r.InsertRange(st, Lex("SELECT * FROM ("))
                 r.AddRange(Sub_(t, nEnd + 1, e - 1))
                 If Not pct Then r.AddRange(Lex(" LIMIT " & n))
+                If wrap Then r.AddRange(Lex(") AS _top" & i))
                 r.AddRange(Sub_(t, e, t.Count - 1))
                 Return Top(r)
             End If
@@ -504,6 +512,7 @@ Public Module Rw
         ElseIf f.Is("drop") AndAlso t.Count > 2 AndAlso t(1).Is("index") Then
             ' DROP INDEX t.ix  /  DROP INDEX ix ON t
             If t.Count >= 5 AndAlso t(3).Is(".") Then Return Lex("DROP INDEX " & t(4).Out(False) & " ON " & t(2).Out(False))
+            Return Clean(t)
         End If
         Return t
     End Function
