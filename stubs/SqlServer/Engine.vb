@@ -400,6 +400,7 @@ Public Class Engine
                 Case 1062 : num = 2627 : msg = "Violation of PRIMARY KEY constraint. Cannot insert duplicate key. (" & msg & ")"
                 Case 1050, 1007 : num = 2714 : msg = "There is already an object named in the database. (" & msg & ")"
                 Case 1049 : num = 911
+                Case 1051 : num = 3701
                 Case 1064 : num = 102 : msg = "Incorrect syntax. (" & msg & ")"
                 Case Else : num = 50000 + me_.Number
             End Select
@@ -455,6 +456,14 @@ Public Class Engine
     End Sub
 
     Sub RunRpc(name As String, pars As List(Of KeyValuePair(Of String, Object)), Optional db As String = Nothing, Optional outs As List(Of String()) = Nothing)
+        If Text.RegularExpressions.Regex.IsMatch(name.Trim(), "[\s(;]") AndAlso Not name.Trim().StartsWith("[") Then
+            ' a whole statement sent as the procedure name (CommandType.StoredProcedure): run it as a batch
+            For Each p In pars
+                If p.Key IsNot Nothing AndAlso p.Key <> "" Then SetVar(If(p.Key.StartsWith("@"), p.Key, "@" & p.Key), p.Value)
+            Next
+            RunBatch(name)
+            Return
+        End If
         Dim nm = name.Replace("[", "").Replace("]", "").Split("."c).Last()
         If nm.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
             For x = 2 To pars.Count - 1
