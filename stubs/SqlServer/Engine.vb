@@ -447,7 +447,8 @@ Public Class Engine
                     Dim p = o.Split("."c)
                     Exec("ALTER TABLE `" & p(p.Length - 2) & "` RENAME COLUMN `" & p(p.Length - 1) & "` TO `" & nw & "`")
                 Else
-                    Exec("RENAME TABLE `" & o.Split("."c).Last() & "` TO `" & nw & "`")
+                    Dim p = o.Split("."c)
+                    Exec("RENAME TABLE " & If(p.Length > 2, "`" & p(0) & "`.", "") & "`" & p.Last() & "` TO " & If(p.Length > 2, "`" & p(0) & "`.", "") & "`" & nw & "`")
                 End If
             Case Else
                 Dim db = If(nameToks.Count >= 4 AndAlso Not nameToks(0).Is("."), nameToks(0).T, Nothing)

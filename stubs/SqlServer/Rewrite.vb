@@ -195,6 +195,9 @@ Public Module Rw
                     If(v = "version", "'Microsoft SQL Server 2008 R2 (stand-in)'", If(v = "servername", "'STANDIN'", If(v = "spid", "CONNECTION_ID()", "0"))))))
                 r.AddRange(Lex(rep)) : r(r.Count - 1).Sp = k.Sp : i += 1 : Continue While
             End If
+            If k.Is("db_name") AndAlso i + 2 < t.Count AndAlso t(i + 1).Is("(") AndAlso t(i + 2).Is(")") Then
+                r.Add(New Tok("S"c, eng.DbName, k.Sp)) : i += 3 : Continue While
+            End If
             If k.Is("scope_identity", "ident_current") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then
                 r.Add(New Tok("W"c, "LAST_INSERT_ID", k.Sp)) : r.Add(New Tok("O"c, "(", False)) : i = CloseOf(t, i + 1) : r.Add(New Tok("O"c, ")", False)) : i += 1 : Continue While
             End If
@@ -294,7 +297,7 @@ Public Module Rw
                         If ai > 0 AndAlso inner(ai + 1).K = "W"c Then
                             Dim tn = inner(ai + 1).T, targ = If(ai + 2 < inner.Count AndAlso inner(ai + 2).Is("("), Render(Sub_(inner, ai + 3, CloseOf(inner, ai + 2) - 1)), Nothing)
                             Dim mt = MapType(tn, targ, True)
-                            If mt IsNot Nothing Then rep = "CAST(" & Render(Sub_(inner, 0, ai - 1)) & " AS " & mt & ")"
+                            If mt IsNot Nothing Then rep = CastTo(Render(Sub_(inner, 0, ai - 1)), mt)
                         End If
                     Case "convert"
                         If a.Count >= 2 AndAlso a(0).Count > 0 AndAlso a(0)(0).K = "W"c Then
@@ -307,7 +310,7 @@ Public Module Rw
                                 ElseIf mt.StartsWith("DATE") AndAlso DateStyles.ContainsKey(style) Then
                                     rep = "CAST(STR_TO_DATE(" & s(1) & ", '" & DateStyles(style) & "') AS " & mt & ")"
                                 Else
-                                    rep = "CAST(" & s(1) & " AS " & mt & ")"
+                                    rep = CastTo(s(1), mt)
                                 End If
                             End If
                         End If
@@ -327,6 +330,12 @@ Public Module Rw
             r.Add(k) : i += 1
         End While
         Return r
+    End Function
+
+    ''' <summary>CAST, reading d.m.y strings as SQL Server does with a Slovenian login.</summary>
+    Private Function CastTo(x As String, mt As String) As String
+        If Not mt.StartsWith("DATE") OrElse x.TrimStart().StartsWith("`") OrElse Regex.IsMatch(x.Trim(), "^[\w.`]+$") Then Return "CAST(" & x & " AS " & mt & ")"
+        Return "CAST(IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{2,4}', STR_TO_DATE(" & x & ", IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{4}', '%d.%m.%Y', '%d.%m.%y')), " & x & ") AS " & mt & ")"
     End Function
 
     ''' <summary>End index of the operand unit starting at i: a token, a call, a group, a dotted name, CASE..END.</summary>
@@ -423,7 +432,7 @@ Public Module Rw
         i = 0
         While i < u.Count
             Dim k = u(i)
-            If (k.K = "W"c AndAlso Bound.Contains(k.T) AndAlso Not (i + 1 < u.Count AndAlso u(i + 1).Is("("))) OrElse k.Is(",", "=", "<", ">", "<=", ">=", "<>", "!=", ";", ":=") Then
+            If (k.K = "W"c AndAlso Bound.Contains(k.T) AndAlso Not k.Is("case") AndAlso Not (i + 1 < u.Count AndAlso u(i + 1).Is("("))) OrElse k.Is(",", "=", "<", ">", "<=", ">=", "<>", "!=", ";", ":=") Then
                 flush() : r.Add(k) : i += 1 : Continue While
             End If
             If k.Is("+", "-") AndAlso cur.Count > 0 Then
