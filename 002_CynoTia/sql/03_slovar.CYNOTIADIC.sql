@@ -45,5 +45,6 @@ INSERT INTO MENU VALUES
     ('FIFO', 'Preračun FIFO cen', 'OSTALO', 1, '', 1, 0, 1, 0, 0),
     ('PLACE', 'Plače', 'OSTALO', 2, '', 1, 0, 1, 0, 0),
     ('NADGRADI', 'Nadgradnja programa', 'OSTALO', 3, '', 1, 0, 1, 0, 0),
-    ('POMOC', 'Pomoč', 'OSTALO', 4, '', 1, 0, 1, 0, 0)
+    ('POMOC', 'Pomoč', 'OSTALO', 4, '', 1, 0, 1, 0, 0),
+    ('ORODJA', 'Orodna vrstica', 'ToolStrip', 1, '', 1, 0, 1, 0, 0)
 GO
