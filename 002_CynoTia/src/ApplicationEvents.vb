@@ -18,6 +18,11 @@ Namespace My
         End Sub
 
         Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            _NaloziNastavitve()
+        End Sub
+
+        ''' <summary>Copies the settings into AppVars and reads what the program keeps in memory.</summary>
+        Friend Shared Sub _NaloziNastavitve()
             With My.Settings
                 AppVars._gsBaza = .Baza
                 AppVars._gsDic = .Dic
