@@ -21,6 +21,11 @@ Namespace My
             _NaloziNastavitve()
         End Sub
 
+        Private Sub MyApplication_UnhandledException(ByVal sender As Object, ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs) Handles Me.UnhandledException
+            HLovilecNapak._HisLog(e.Exception.ToString, False)
+            e.ExitApplication = False
+        End Sub
+
         ''' <summary>Copies the settings into AppVars and reads what the program keeps in memory.</summary>
         Friend Shared Sub _NaloziNastavitve()
             With My.Settings
