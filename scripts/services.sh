@@ -12,6 +12,7 @@ start)
     db=${f%.sql}; db=${db##*.}
     bash stubs/SqlServer/sqlserver.sh load "$f" "$db"
   done
+  mkdir -p /tmp/CynoTia && cp $sql/dtecbs-l.xml /tmp/CynoTia/
   if ! lpstat -r >/dev/null 2>&1; then
     mkdir -p /run/cups && cupsd
     for i in $(seq 1 20); do lpstat -r >/dev/null 2>&1 && break; sleep 0.5; done
