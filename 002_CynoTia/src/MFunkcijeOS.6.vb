@@ -253,7 +253,7 @@ Partial Module MFunkcijeOS
             End If
         Else
             If _ForForm._objOSDIDGV._Filter = "" Then
-                _sqlstring = _ForForm._objOSDIDGV._ImeTabele
+                _sqlstring = "select * from " & _ForForm._objOSDIDGV._ImeTabele
             Else
                 _sqlstring = "Select * from (" & _ForForm._objOSDIDGV._ImeTabele & ") where " & _ForForm._objOSDIDGV._Filter
             End If
@@ -261,7 +261,7 @@ Partial Module MFunkcijeOS
         If _sqlstring <> "" Then
             Using _hda As HDABase = New HDABase("P", 120)
                 _hda._sSQL = " if exists (select * from oblikeetiket where opisetikete='NalepkaOS') " & _
-                 " update oblikaetiket set virpodatkov='" & Replace(_sqlstring, "'", "''") & "'"
+                 " update oblikeetiket set virpodatkov='" & Replace(_sqlstring, "'", "''") & "'"
                 _hda._ExecuteStoredProcedure()
             End Using
 
