@@ -55,8 +55,9 @@ IF NOT EXISTS (SELECT * FROM UVOZI_IZ_MDB WHERE TIP = 'P_Button')
 INSERT INTO UVOZI_IZ_MDB (TIP, ZAPST, OPIS) VALUES ('P_Button', 1, 'Naprej'), ('P_Button', 2, 'Prekini')
 GO
 -- IZPISNALEPK: MFunkcijeOS._IzpisNalepk over SplosnaHiBrowseFrm: the assets (the SELECT must give
--- SIFRAOS); the buttons whose caption holds "Tiskaj" print the chosen rows or all of them with the
--- layout NalepkaOS (08_os.CYNOTIA.sql).
+-- SIFRAOS and stay short: wrapped in the printed selection it goes to OBLIKEETIKET.VIRPODATKOV,
+-- nvarchar(500)); the buttons whose caption holds "Tiskaj" print the chosen rows or all of them
+-- with the layout NalepkaOS (08_os.CYNOTIA.sql).
 IF OBJECT_ID('IZPISNALEPK') IS NULL
 CREATE TABLE IZPISNALEPK (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
     ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
@@ -71,7 +72,7 @@ INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS, WIDTH, HEIGHT) VALUES ('P_Forma', 1, 
 GO
 IF NOT EXISTS (SELECT * FROM IZPISNALEPK WHERE TIP = 'F3_Forma')
 INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS, C_SELECT) VALUES
-    ('F3_Forma', 1, 'Osnovna sredstva', 'SELECT SIFRAOS, NAZIVOS1, NAZIVOS2, DATAKTIV, NABVREDNOST FROM REGISTEROS')
+    ('F3_Forma', 1, 'Osnovna sredstva', 'SELECT * FROM REGISTEROS')
 GO
 IF NOT EXISTS (SELECT * FROM IZPISNALEPK WHERE TIP = 'F3_Stolpec')
 INSERT INTO IZPISNALEPK (TIP, ZAPST, DATAFIELD, OPIS, WIDTH) VALUES
