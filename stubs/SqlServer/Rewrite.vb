@@ -359,6 +359,7 @@ Public Module Rw
 
     Private Function Kind(term As List(Of Tok)) As Char ' S string, N number, ? unknown
         If term.Count = 0 Then Return "?"c
+        If term.Count = 2 AndAlso term(0).Is("-", "+") AndAlso term(1).K = "N"c Then Return "N"c
         If term.Count = 1 Then Return If(term(0).K = "S"c, "S"c, If(term(0).K = "N"c, "N"c, "?"c))
         If term(0).Is("(") AndAlso CloseOf(term, 0) = term.Count - 1 Then Return Kind(Sub_(term, 1, term.Count - 2))
         If term.Any(Function(x) x.Is("*", "/", "%")) Then Return "N"c
@@ -438,7 +439,7 @@ Public Module Rw
             If k.Is("+", "-") AndAlso cur.Count > 0 Then
                 seg.Add(cur) : ops.Add(k.T) : cur = New List(Of Tok) : i += 1 : Continue While
             End If
-            If cur.Count > 0 AndAlso Not cur(cur.Count - 1).Is("*", "/", "%", "||", "&", "|", "^", "~") AndAlso Not k.Is("*", "/", "%", "||", "&", "|", "^") Then
+            If cur.Count > 0 AndAlso Not cur(cur.Count - 1).Is("*", "/", "%", "||", "&", "|", "^", "~", "+", "-") AndAlso Not k.Is("*", "/", "%", "||", "&", "|", "^") Then
                 flush() ' two operands in a row (an alias): a new segment
             End If
             Dim e = UnitEnd(u, i)
