@@ -305,6 +305,10 @@ Public Class Engine
                 End If
                 Send(Sql(t))
             Case Else
+                If (t(0).K = "Q"c OrElse (t(0).K = "W"c AndAlso Not t(0).Is("with", "merge", "replace", "call", "do", "lock", "unlock", "start"))) AndAlso
+                    (t.Count = 1 OrElse t(1).Is(".") OrElse "SNV".Contains(t(1).K)) Then
+                    t.Insert(0, New Tok("W"c, "EXEC")) : ExecStmt(t) : Return   ' a procedure name alone runs it
+                End If
                 Send(Sql(t))
         End Select
     End Sub
@@ -354,7 +358,11 @@ Public Class Engine
             Next
             parts.Add(cur)
             Dim db = If(parts.Count >= 3, parts(0), DbName), tb = parts(parts.Count - 1)
-            Exec("CREATE VIEW `" & nm & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+            Try
+                Exec("CREATE VIEW `" & nm & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+            Catch ex As MySqlException When ex.Number = 1146
+                ' like SQL Server, a synonym may name a table that does not exist yet
+            End Try
             Exec("REPLACE INTO master.standin_modules VALUES (@__p0, @__p1, 'SN', @__p2, NULL)", DbName, nm, "[" & db & "].[dbo].[" & tb & "]")
         Else
             Send(Sql(t))
@@ -466,6 +474,7 @@ Public Class Engine
             Return
         End If
         Dim nm = name.Replace("[", "").Replace("]", "").Split("."c).Last()
+        If nm.Equals("sp_reset_connection", StringComparison.OrdinalIgnoreCase) Then Return
         If nm.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
             For x = 2 To pars.Count - 1
                 If pars(x).Key IsNot Nothing Then Vars.Remove(pars(x).Key) : SetVar(pars(x).Key, pars(x).Value)

@@ -66,7 +66,7 @@ End Module
 Public Class Session
     Private ReadOnly _c As TcpClient
     Private W As TdsWriter, R As TdsReader, Eng As Engine
-    Private _tranId As Long = 0
+    Private _tranId As Long = 0, _loginDb As String
 
     Sub New(c As TcpClient)
         _c = c
@@ -79,6 +79,9 @@ Public Class Session
             Dim p As Byte() = Nothing
             Do
                 Dim t = R.ReadMessage(p)
+                If R.Reset AndAlso Eng IsNot Nothing AndAlso Not Eng.DbName.Equals(_loginDb, StringComparison.OrdinalIgnoreCase) Then
+                    Eng.Conn.ChangeDatabase(_loginDb) : Eng.DbName = _loginDb   ' a pooled connection comes back to its own database
+                End If
                 Select Case t
                     Case -1 : Exit Do
                     Case &H12 : PreLogin()
@@ -117,7 +120,7 @@ Public Class Session
         Dim db = If(dbLen = 0, "master", Encoding.Unicode.GetString(p, dbOff, dbLen * 2))
         Eng = New Engine(W)
         Try
-            Eng.Conn = Connect(db) : Eng.DbName = db
+            Eng.Conn = Connect(db) : Eng.DbName = db : _loginDb = db
         Catch ex As Exception
             W.Error(4060, "Cannot open database """ & db & """ requested by the login. The login failed.", 11)
             W.Done(&HFD, 2, 0, 0) : W.Flush()

@@ -512,7 +512,12 @@ Public Module Rw
             If fromI > 0 Then
                 Dim target = Render(Sub_(t, 1, setI - 1)), fromPart = Sub_(t, fromI + 1, whereI - 1)
                 Dim fromTxt = Render(fromPart)
-                Dim mentions = fromPart.Any(Function(x) (x.K = "W"c OrElse x.K = "Q"c) AndAlso x.T.Equals(target.Trim("`"c), StringComparison.OrdinalIgnoreCase))
+                Dim mentions = False, fd = 0
+                For Each x In fromPart
+                    If x.Is("(") Then fd += 1
+                    If x.Is(")") Then fd -= 1
+                    If fd = 0 AndAlso (x.K = "W"c OrElse x.K = "Q"c) AndAlso x.T.Equals(target.Trim("`"c), StringComparison.OrdinalIgnoreCase) Then mentions = True
+                Next
                 Dim sets = SplitTop(t, setI + 1, fromI - 1)
                 Dim setTxt = String.Join(", ", sets.Select(Function(s) If(s.Count > 1 AndAlso s(1).Is("="), target & "." & Render(s), Render(s))))
                 Return Lex("UPDATE " & If(mentions, fromTxt, target & ", " & fromTxt) & " SET " & setTxt & " " & Render(Sub_(t, whereI, t.Count - 1)))

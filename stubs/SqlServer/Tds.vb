@@ -92,12 +92,14 @@ Public Class TdsReader
         Return b
     End Function
     ''' <summary>Returns the message type and its payload, or -1 at the end of the stream.</summary>
+    Public Reset As Boolean
     Function ReadMessage(ByRef payload As Byte()) As Integer
         Dim ms As New MemoryStream, type = -1
+        Reset = False
         Do
             Dim h = ReadFull(8)
             If h Is Nothing Then Return -1
-            type = h(0)
+            type = h(0) : If (h(1) And &H18) <> 0 Then Reset = True
             Dim len = (CInt(h(2)) << 8) Or h(3)
             Dim body = ReadFull(len - 8)
             If body Is Nothing Then Return -1
