@@ -290,6 +290,7 @@ Public Class Engine
                 DbName = db
             Case "begin", "commit", "rollback"
                 Exec(If(f = "begin", "START TRANSACTION", f.ToUpperInvariant()))
+            Case "insert" : Send(Sql(IdentityColumns(t)))
             Case "create" : Create(t)
             Case "alter"
                 If t(1).Is("database") Then Return
@@ -312,6 +313,22 @@ Public Class Engine
                 Send(Sql(t))
         End Select
     End Sub
+
+    ''' <summary>INSERT [INTO] t VALUES/SELECT without a column list leaves out the IDENTITY column, as in SQL Server.</summary>
+    Private Function IdentityColumns(t As List(Of Tok)) As List(Of Tok)
+        Dim i = If(t.Count > 1 AndAlso t(1).Is("into"), 2, 1), e = i
+        While e + 2 < t.Count AndAlso t(e + 1).Is(".") : e += 2 : End While
+        If e + 1 < t.Count AndAlso t(e + 1).Is(".") Then e += 1
+        If e + 1 >= t.Count OrElse Not t(e + 1).Is("values", "select", "exec", "execute") Then Return t
+        Dim parts = Sub_(t, i, e).Where(Function(x) Not x.Is(".")).Select(Function(x) x.T).ToList()
+        Dim db = If(parts.Count > 1 AndAlso e - i >= 3, parts(0), DbName), tb = parts.Last()
+        Dim cols = Rows("SELECT COLUMN_NAME, EXTRA FROM information_schema.COLUMNS WHERE TABLE_SCHEMA='" & db.Replace("'", "''") & "' AND TABLE_NAME='" & tb.Replace("'", "''") & "' ORDER BY ORDINAL_POSITION")
+        If Not cols.Any(Function(c) CStr(c(1)).Contains("auto_increment")) Then Return t
+        Dim r = Sub_(t, 0, e)
+        r.AddRange(Lex("(" & String.Join(", ", cols.Where(Function(c) Not CStr(c(1)).Contains("auto_increment")).Select(Function(c) "`" & CStr(c(0)) & "`")) & ")"))
+        r.AddRange(Sub_(t, e + 1, t.Count - 1))
+        Return r
+    End Function
 
     Private Function Exec2(s As String, ParamArray vals As Object()) As Integer
         Using cmd = Cmd_(s, vals)

@@ -617,7 +617,8 @@ Public Module Rw
                 If body(0).Is("constraint", "primary", "unique", "foreign", "check") Then Return Lex(head & " ADD " & Render(body))
                 If body(0).Is("column") Then body.RemoveAt(0)
                 Dim extra = ""
-                Return Lex(head & " ADD (" & Columns(body, extra) & ")")
+                Dim cols = Columns(body, extra)
+                Return Lex(head & " ADD (" & cols & ")" & extra.Replace(", KEY", ", ADD KEY"))
             ElseIf act.Is("alter") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("column") Then
                 Dim body = Clean(Sub_(t, i + 2, t.Count - 1)), extra = ""
                 Return Lex(head & " MODIFY COLUMN " & Columns(body, extra))
