@@ -27,7 +27,7 @@ Public Module Catalogs
 
     Function Columns(db As String, sys As Boolean) As String
         Return "(SELECT c.TABLE_SCHEMA AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, c.TABLE_NAME, c.COLUMN_NAME, (c.ORDINAL_POSITION + 0) AS ORDINAL_POSITION, c.COLUMN_DEFAULT, c.IS_NULLABLE, " &
-            SqlType() & " AS DATA_TYPE, CASE WHEN c.DATA_TYPE IN ('text','mediumtext','longtext','blob','mediumblob','longblob') THEN -1 ELSE c.CHARACTER_MAXIMUM_LENGTH + 0 END AS CHARACTER_MAXIMUM_LENGTH, " &
+            SqlType() & " AS DATA_TYPE, CASE WHEN c.DATA_TYPE IN ('text','mediumtext','longtext','blob','mediumblob','longblob') THEN -1 ELSE CAST(c.CHARACTER_MAXIMUM_LENGTH AS SIGNED) END AS CHARACTER_MAXIMUM_LENGTH, " &
             "c.CHARACTER_OCTET_LENGTH, c.NUMERIC_PRECISION, c.NUMERIC_SCALE, c.DATETIME_PRECISION, c.CHARACTER_SET_NAME, c.COLLATION_NAME, " &
             "c.COLUMN_NAME AS name " & If(sys, ", " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS object_id, " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS id, c.ORDINAL_POSITION AS column_id, c.ORDINAL_POSITION AS colid, " &
             "COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS max_length, COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS length, c.NUMERIC_PRECISION AS `precision`, c.NUMERIC_SCALE AS scale, " &

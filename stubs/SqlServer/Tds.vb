@@ -259,7 +259,7 @@ Public Module Results
                 ty(i) = &H26 : ln(i) = 2 : w.U8(&H26) : w.U8(2)
             ElseIf t Is GetType(Int32) OrElse t Is GetType(UInt16) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)
-            ElseIf (t Is GetType(Int64) OrElse t Is GetType(UInt64)) AndAlso String.IsNullOrEmpty(c.BaseTableName) Then
+            ElseIf (t Is GetType(Int64) OrElse t Is GetType(UInt64)) AndAlso (String.IsNullOrEmpty(c.BaseTableName) OrElse c.ColumnSize.GetValueOrDefault() >= 21) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)   ' COUNT(*) and other computed integers are int
             ElseIf t Is GetType(Int64) OrElse t Is GetType(UInt32) OrElse t Is GetType(UInt64) Then
                 ty(i) = &H26 : ln(i) = 8 : w.U8(&H26) : w.U8(8)
