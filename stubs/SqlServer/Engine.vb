@@ -30,7 +30,7 @@ Public Class Engine
     Public DoneToken As Integer = &HFD
     Public LastCount As Long, NoCount As Boolean
     Private ReadOnly W As TdsWriter
-    Private Vars As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+    Public Vars As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)   ' declared T-SQL types, per batch
     Private ReadOnly Cursors As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase)
 
     Sub New(w As TdsWriter)

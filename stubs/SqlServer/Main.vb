@@ -140,7 +140,7 @@ Public Class Session
         Dim rd As New PayloadReader(p, 0)
         rd.SkipAllHeaders()
         Dim sql = Encoding.Unicode.GetString(p, rd.Pos, p.Length - rd.Pos)
-        Eng.DoneToken = &HFD
+        Eng.DoneToken = &HFD : Eng.Vars.Clear()
         Try
             Eng.RunBatch(sql)
         Catch ex As Exception
@@ -153,7 +153,7 @@ Public Class Session
     Private Sub Rpc(p As Byte())
         Dim rd As New PayloadReader(p, 0)
         rd.SkipAllHeaders()
-        Eng.DoneToken = &HFF
+        Eng.DoneToken = &HFF : Eng.Vars.Clear()
         Do While Not rd.AtEnd
             Dim n = rd.U16(), name As String
             If n = &HFFFF Then
