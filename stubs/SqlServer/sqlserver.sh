@@ -7,13 +7,7 @@ SOCK=$DATA/mysqld.sock
 BIN=$D/bin/Release/net10.0/SqlServerStandIn.dll
 export STANDIN_SOCKET=$SOCK STANDIN_DATA=$DATA
 up() { (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; }
-build() {
-  if [ ! -f "$BIN" ] || [ -n "$(find "$D" -maxdepth 1 \( -name '*.vb' -o -name '*.vbproj' \) -newer "$BIN")" ]; then
-    dotnet build -c Release "$D/SqlServerStandIn.vbproj" >"$DATA/build.log" 2>&1 || { cat "$DATA/build.log"; exit 1; }
-  fi
-}
-case "$1" in
-start)
+dbup() {
   mkdir -p "$DATA"
   if [ ! -d "$DATA/db/mysql" ]; then
     mariadb-install-db --user=root --datadir="$DATA/db" --auth-root-authentication-method=normal >"$DATA/install.log" 2>&1 || { cat "$DATA/install.log"; exit 1; }
@@ -25,6 +19,15 @@ start)
       --log-bin-trust-function-creators=1 >/dev/null 2>&1 &
     for i in $(seq 60); do mariadb-admin --socket="$SOCK" -uroot ping >/dev/null 2>&1 && break; sleep 0.5; done
   fi
+}
+build() {
+  if [ ! -f "$BIN" ] || [ -n "$(find "$D" -maxdepth 1 \( -name '*.vb' -o -name '*.vbproj' \) -newer "$BIN")" ]; then
+    dotnet build -c Release "$D/SqlServerStandIn.vbproj" >"$DATA/build.log" 2>&1 || { cat "$DATA/build.log"; exit 1; }
+  fi
+}
+case "$1" in
+start)
+  dbup
   build
   if ! up; then
     nohup dotnet "$BIN" >"$DATA/standin.log" 2>&1 &
@@ -36,6 +39,7 @@ stop)
   [ -f "$DATA/standin.pid" ] && kill "$(cat "$DATA/standin.pid")" 2>/dev/null; rm -f "$DATA/standin.pid"
   mariadb-admin --socket="$SOCK" -uroot shutdown 2>/dev/null; true ;;
 load)
+  dbup
   build
   dotnet "$BIN" --load "$2" "${3:-master}" ;;
 *) echo "usage: $0 start|stop|load FILE.sql [DATABASE]"; exit 2 ;;
