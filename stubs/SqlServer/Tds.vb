@@ -247,6 +247,12 @@ Public Module Results
         Dim schema = rd.GetColumnSchema()
         Dim n = rd.FieldCount
         Dim ty(n - 1) As Integer, ln(n - 1) As Integer, pr(n - 1) As Integer, sc(n - 1) As Integer
+        Dim data As New List(Of Object())
+        While rd.Read()
+            Dim r(n - 1) As Object
+            For i = 0 To n - 1 : r(i) = If(rd.IsDBNull(i), Nothing, rd.GetValue(i)) : Next
+            data.Add(r)
+        End While
         w.U8(&H81) : w.U16(n)
         For i = 0 To n - 1
             Dim c = schema(i), t = rd.GetFieldType(i), dn = If(c.DataTypeName, "").ToUpperInvariant()
@@ -259,7 +265,8 @@ Public Module Results
                 ty(i) = &H26 : ln(i) = 2 : w.U8(&H26) : w.U8(2)
             ElseIf t Is GetType(Int32) OrElse t Is GetType(UInt16) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)
-            ElseIf (t Is GetType(Int64) OrElse t Is GetType(UInt64)) AndAlso (String.IsNullOrEmpty(c.BaseTableName) OrElse c.ColumnSize.GetValueOrDefault() >= 21) Then
+            ElseIf (t Is GetType(Int64) OrElse t Is GetType(UInt64)) AndAlso (String.IsNullOrEmpty(c.BaseTableName) OrElse c.ColumnSize.GetValueOrDefault() >= 21) AndAlso
+                    data.All(Function(r) r(i) Is Nothing OrElse (Convert.ToDecimal(r(i)) <= Integer.MaxValue AndAlso Convert.ToDecimal(r(i)) >= Integer.MinValue)) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)   ' COUNT(*) and other computed integers are int
             ElseIf t Is GetType(Int64) OrElse t Is GetType(UInt32) OrElse t Is GetType(UInt64) Then
                 ty(i) = &H26 : ln(i) = 8 : w.U8(&H26) : w.U8(8)
@@ -286,12 +293,10 @@ Public Module Results
             End If
             w.BVarChar(c.ColumnName)
         Next
-        Dim rows = 0L
-        While rd.Read()
-            rows += 1
+        For Each r In data
             w.U8(&HD1)
             For i = 0 To n - 1
-                Dim v = If(rd.IsDBNull(i), Nothing, rd.GetValue(i))
+                Dim v = r(i)
                 Select Case ty(i)
                     Case &H68 : If v Is Nothing Then w.U8(0) Else w.U8(1) : w.U8(If(Convert.ToInt64(v) <> 0, 1, 0))
                     Case &H26
@@ -300,7 +305,6 @@ Public Module Results
                         Else
                             w.U8(ln(i))
                             Dim l = Convert.ToInt64(v)
-                            If ln(i) = 4 Then l = Math.Max(Math.Min(l, Integer.MaxValue), Integer.MinValue)
                             If ln(i) = 1 Then w.U8(CInt(l)) Else If ln(i) = 2 Then w.U16(CInt(l)) Else If ln(i) = 4 Then w.U32(l) Else w.U64(l)
                         End If
                     Case &H6A
@@ -338,7 +342,7 @@ Public Module Results
                 End Select
             Next
             If w.B.Length > 65536 Then w.FlushPart()
-        End While
-        Return rows
+        Next
+        Return data.Count
     End Function
 End Module
