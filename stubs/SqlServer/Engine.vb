@@ -111,8 +111,7 @@ Public Class Engine
                         (k.Is("delete", "update") AndAlso p.Is("on")) OrElse
                         (k.Is("exec", "execute") AndAlso f = "insert") OrElse
                         (k.Is("drop", "alter") AndAlso f = "alter" AndAlso Not p.Is(";")) OrElse
-                        (k.Is("if") AndAlso p.Is("table", "view", "procedure", "proc", "function", "database", "index", "synonym", "column", "constraint", "trigger")) OrElse
-                        (k.Is("end") AndAlso f = "" AndAlso False)
+                        (k.Is("if") AndAlso p.Is("table", "view", "procedure", "proc", "function", "database", "index", "synonym", "column", "constraint", "trigger"))
                     If Not goOn Then Exit While
                 End If
             End If
@@ -159,7 +158,17 @@ Public Class Engine
     End Sub
 
     Function Sql(t As List(Of Tok)) As String
-        Return Render(Rewrite(t, Me), True)
+        ' date variables are kept as strings by MariaDB: read them back as dates
+        Dim u As New List(Of Tok)
+        For Each k In t
+            Dim ty As String() = Nothing
+            If k.K = "V"c AndAlso Vars.TryGetValue(k.T, ty) AndAlso ty(0).ToLowerInvariant().Contains("date") Then
+                u.AddRange(Lex("CAST(" & k.T & " AS " & MapType(ty(0), ty(1), True) & ")"))
+            Else
+                u.Add(k)
+            End If
+        Next
+        Return Render(Rewrite(u, Me), True)
     End Function
 
     Private Function Cond(t As List(Of Tok)) As Boolean
@@ -206,6 +215,7 @@ Public Class Engine
     End Function
 
     Private Sub SetVar(var As String, value As Object)
+        If TypeOf value Is DateTime AndAlso Not Vars.ContainsKey(var) Then Vars(var) = {"datetime", Nothing}
         If TypeOf value Is DateTime Then
             Exec("SET " & var & " = " & CastFor(var, "CAST(@__p0 AS DATETIME(3))"), value)
         Else

@@ -20,7 +20,7 @@ Module Program
         Dim c As New MySqlConnection("Server=" & Sock & ";Protocol=Unix;User ID=root;AllowUserVariables=True;" &
             "ConvertZeroDateTime=True;AllowLoadLocalInfile=False;Pooling=False;DefaultCommandTimeout=0;Database=" & db)
         c.Open()
-        Using cmd As New MySqlCommand("SET sql_mode='MSSQL', NAMES utf8mb4 COLLATE utf8mb4_general_ci, collation_connection=utf8mb4_general_ci, @__fetch_status=-1", c)
+        Using cmd As New MySqlCommand("SET sql_mode='MSSQL', NAMES utf8mb4 COLLATE utf8mb4_general_ci, collation_connection=utf8mb4_general_ci, @__fetch_status=-1; SET SESSION TRANSACTION ISOLATION LEVEL READ COMMITTED", c)
             cmd.ExecuteNonQuery()
         End Using
         Return c
