@@ -211,7 +211,7 @@ Public Class Engine
         If Not Vars.TryGetValue(var, ty) Then Return expr
         If ty(0).Equals("bit", StringComparison.OrdinalIgnoreCase) Then Return "((" & expr & ") <> 0)"
         Dim mt = MapType(ty(0), ty(1), True)
-        Return If(mt Is Nothing, expr, "CAST(" & expr & " AS " & mt & ")")
+        Return If(mt Is Nothing, expr, CastTo(expr, mt))
     End Function
 
     Private Sub SetVar(var As String, value As Object)

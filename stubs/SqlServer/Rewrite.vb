@@ -333,7 +333,8 @@ Public Module Rw
     End Function
 
     ''' <summary>CAST, reading d.m.y strings as SQL Server does with a Slovenian login.</summary>
-    Private Function CastTo(x As String, mt As String) As String
+    Function CastTo(x As String, mt As String) As String
+        If mt = "SIGNED" OrElse mt = "UNSIGNED" Then Return "CAST(TRUNCATE(" & x & ", 0) AS " & mt & ")"   ' SQL Server truncates
         If Not mt.StartsWith("DATE") OrElse x.TrimStart().StartsWith("`") OrElse Regex.IsMatch(x.Trim(), "^[\w.`@]+$") Then Return "CAST(" & x & " AS " & mt & ")"
         Return "CAST(IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{2,4}', STR_TO_DATE(" & x & ", IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{4}', '%d.%m.%Y', '%d.%m.%y')), " & x & ") AS " & mt & ")"
     End Function
