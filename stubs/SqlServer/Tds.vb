@@ -243,6 +243,10 @@ End Class
 ''' <summary>A MariaDB result set as COLMETADATA and ROW tokens with SQL Server's types.</summary>
 Public Module Results
     ' per column: TDS type, max length (-1 = PLP), precision, scale
+    Private Function FitsInt(data As List(Of Object()), i As Integer) As Boolean
+        Return data.All(Function(r) r(i) Is Nothing OrElse (Convert.ToDecimal(r(i)) <= Integer.MaxValue AndAlso Convert.ToDecimal(r(i)) >= Integer.MinValue))
+    End Function
+
     Function Write(w As TdsWriter, rd As MySqlConnector.MySqlDataReader) As Long
         Dim schema = rd.GetColumnSchema()
         Dim n = rd.FieldCount
@@ -266,7 +270,7 @@ Public Module Results
             ElseIf t Is GetType(Int32) OrElse t Is GetType(UInt16) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)
             ElseIf (t Is GetType(Int64) OrElse t Is GetType(UInt64)) AndAlso (String.IsNullOrEmpty(c.BaseTableName) OrElse c.ColumnSize.GetValueOrDefault() >= 21) AndAlso
-                    data.All(Function(r) r(i) Is Nothing OrElse (Convert.ToDecimal(r(i)) <= Integer.MaxValue AndAlso Convert.ToDecimal(r(i)) >= Integer.MinValue)) Then
+                    FitsInt(data, i) Then
                 ty(i) = &H26 : ln(i) = 4 : w.U8(&H26) : w.U8(4)   ' COUNT(*) and other computed integers are int
             ElseIf t Is GetType(Int64) OrElse t Is GetType(UInt32) OrElse t Is GetType(UInt64) Then
                 ty(i) = &H26 : ln(i) = 8 : w.U8(&H26) : w.U8(8)
