@@ -16,7 +16,7 @@ Public Module Catalogs
             "SELECT t.TABLE_NAME AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
             "CASE WHEN t.TABLE_TYPE='VIEW' THEN IF(s.name IS NULL,'V','SN') ELSE 'U' END AS type, t.CREATE_TIME AS create_date " &
             "FROM information_schema.TABLES t LEFT JOIN master.standin_modules s ON s.db=t.TABLE_SCHEMA AND s.name=t.TABLE_NAME AND s.kind='SN' WHERE t.TABLE_SCHEMA=" & Q(db) &
-            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND m.kind<>'SN') x)"
+            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND (m.kind<>'SN' OR NOT EXISTS (SELECT 1 FROM information_schema.TABLES v WHERE v.TABLE_SCHEMA=m.db AND v.TABLE_NAME=m.name))) x)"
     End Function
 
     Private Function SqlType() As String

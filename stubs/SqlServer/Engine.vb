@@ -305,6 +305,7 @@ Public Class Engine
             Case "alter"
                 If t(1).Is("database") Then Return
                 Send(Sql(t))
+                If t(1).Is("table") Then RefreshSynonyms(t)
             Case "drop"
                 If t(1).Is("proc", "procedure", "function", "synonym") Then
                     Dim nm = DottedLast(t, 2)
@@ -339,6 +340,16 @@ Public Class Engine
         r.AddRange(Sub_(t, e + 1, t.Count - 1))
         Return r
     End Function
+
+    ''' <summary>Synonyms are views: after CREATE/ALTER TABLE t they are made again over t's columns.</summary>
+    Private Sub RefreshSynonyms(t As List(Of Tok))
+        Dim p = Sub_(t, 2, t.Count - 1).TakeWhile(Function(x) x.Is(".") OrElse x.K = "W"c OrElse x.K = "Q"c).Where(Function(x) Not x.Is(".")).Take(3).ToList()
+        If p.Count = 0 Then Return
+        Dim db = If(p.Count >= 3, p(0).T, DbName), tb = p(p.Count - 1).T
+        For Each sn In Rows("SELECT db, name FROM master.standin_modules WHERE kind='SN' AND params='" & ("[" & db & "].[dbo].[" & tb & "]").Replace("'", "''") & "'")
+            Exec("CREATE OR REPLACE VIEW `" & CStr(sn(0)) & "`.`" & CStr(sn(1)) & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+        Next
+    End Sub
 
     Private Function Exec2(s As String, ParamArray vals As Object()) As Integer
         Using cmd = Cmd_(s, vals)
@@ -393,6 +404,7 @@ Public Class Engine
             Exec("REPLACE INTO master.standin_modules VALUES (@__p0, @__p1, 'SN', @__p2, NULL)", DbName, nm, "[" & db & "].[dbo].[" & tb & "]")
         Else
             Send(Sql(t))
+            If t(1).Is("table") Then RefreshSynonyms(t)
         End If
     End Sub
 
