@@ -13,7 +13,7 @@ Public Module Catalogs
         Return "(SELECT x.name, x.object_id, x.object_id AS id, x.type, x.type AS xtype, 1 AS schema_id, 0 AS parent_object_id, 0 AS parent_obj, 1 AS uid, " &
             "CASE x.type WHEN 'U' THEN 'USER_TABLE' WHEN 'V' THEN 'VIEW' WHEN 'SN' THEN 'SYNONYM' WHEN 'P' THEN 'SQL_STORED_PROCEDURE' ELSE 'SQL_SCALAR_FUNCTION' END AS type_desc, " &
             "x.create_date, x.create_date AS modify_date, x.create_date AS crdate FROM (" &
-            "SELECT t.TABLE_NAME AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
+            "SELECT COALESCE(s.name, t.TABLE_NAME) AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
             "CASE WHEN t.TABLE_TYPE='VIEW' THEN IF(s.name IS NULL,'V','SN') ELSE 'U' END AS type, t.CREATE_TIME AS create_date " &
             "FROM information_schema.TABLES t LEFT JOIN master.standin_modules s ON s.db=t.TABLE_SCHEMA AND s.name=t.TABLE_NAME AND s.kind='SN' WHERE t.TABLE_SCHEMA=" & Q(db) &
             " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND (m.kind<>'SN' OR NOT EXISTS (SELECT 1 FROM information_schema.TABLES v WHERE v.TABLE_SCHEMA=m.db AND v.TABLE_NAME=m.name))) x)"
