@@ -16,7 +16,8 @@ Public Module Catalogs
             "SELECT COALESCE(s.name, t.TABLE_NAME) AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
             "CASE WHEN t.TABLE_TYPE='VIEW' THEN IF(s.name IS NULL,'V','SN') ELSE 'U' END AS type, t.CREATE_TIME AS create_date " &
             "FROM information_schema.TABLES t LEFT JOIN master.standin_modules s ON s.db=t.TABLE_SCHEMA AND s.name=t.TABLE_NAME AND s.kind='SN' WHERE t.TABLE_SCHEMA=" & Q(db) &
-            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND (m.kind<>'SN' OR NOT EXISTS (SELECT 1 FROM information_schema.TABLES v WHERE v.TABLE_SCHEMA=m.db AND v.TABLE_NAME=m.name))) x)"
+            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND (m.kind<>'SN' OR NOT EXISTS (SELECT 1 FROM information_schema.TABLES v WHERE v.TABLE_SCHEMA=m.db AND v.TABLE_NAME=m.name))" &
+            " UNION ALL SELECT f.CONSTRAINT_NAME, " & Oid("f.CONSTRAINT_SCHEMA", "f.CONSTRAINT_NAME") & ", 'F', NULL FROM information_schema.REFERENTIAL_CONSTRAINTS f WHERE f.CONSTRAINT_SCHEMA=" & Q(db) & ") x)"
     End Function
 
     Private Function SqlType() As String
@@ -46,6 +47,9 @@ Public Module Catalogs
             Case "sys.tables" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='U')"
             Case "sys.views" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='V')"
             Case "sys.procedures" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='P')"
+            Case "sys.foreign_keys"
+                Return "(SELECT f.CONSTRAINT_NAME AS name, " & Oid("f.CONSTRAINT_SCHEMA", "f.CONSTRAINT_NAME") & " AS object_id, " & Oid("f.CONSTRAINT_SCHEMA", "f.TABLE_NAME") & " AS parent_object_id, " &
+                    Oid("f.CONSTRAINT_SCHEMA", "f.REFERENCED_TABLE_NAME") & " AS referenced_object_id, 'F' AS type FROM information_schema.REFERENTIAL_CONSTRAINTS f WHERE f.CONSTRAINT_SCHEMA=" & Q(db) & ")"
             Case "sys.synonyms"
                 Return "(SELECT m.name, m.params AS base_object_name, " & Oid("m.db", "m.name") & " AS object_id, 'SN' AS type FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND m.kind='SN')"
             Case "syscolumns", "sys.columns" : Return Columns(db, True)

@@ -522,6 +522,7 @@ Public Class Engine
             Return
         End If
         Dim m = Rows("SELECT kind, params, body FROM master.standin_modules WHERE db='" & If(db, DbName).Replace("'", "''") & "' AND name='" & nm.Replace("'", "''") & "'")
+        If m.Count = 0 AndAlso (nm.StartsWith("sp_", StringComparison.OrdinalIgnoreCase) OrElse nm.StartsWith("xp_", StringComparison.OrdinalIgnoreCase)) Then Return   ' other system procedures: nothing to do here
         If m.Count = 0 OrElse CStr(m(0)(0)) <> "P" Then Throw New TsqlError(2812, "Could not find stored procedure '" & nm & "'.")
         Dim saved = New Dictionary(Of String, String())(Vars, StringComparer.OrdinalIgnoreCase)
         Dim savedNc = NoCount

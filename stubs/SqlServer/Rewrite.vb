@@ -584,6 +584,7 @@ Public Module Rw
             If t(i).Is("collate") AndAlso i + 1 < t.Count Then i += 2 : Continue While
             If t(i).Is("with") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then i = CloseOf(t, i + 1) + 1 : Continue While
             If t(i).Is("textimage_on") AndAlso i + 1 < t.Count Then i += 2 : Continue While
+            If t(i).Is("include") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then i = CloseOf(t, i + 1) + 1 : Continue While
             If t(i).Is("on") AndAlso i + 1 < t.Count AndAlso (t(i + 1).T.Equals("primary", StringComparison.OrdinalIgnoreCase) AndAlso (t(i + 1).K = "Q"c OrElse i + 2 >= t.Count OrElse Not t(i + 2).Is("key"))) Then i += 2 : Continue While
             If t(i).Is("not") AndAlso i + 2 < t.Count AndAlso t(i + 1).Is("for") AndAlso t(i + 2).Is("replication") Then i += 3 : Continue While
             r.Add(t(i)) : i += 1
@@ -606,6 +607,8 @@ Public Module Rw
             While i < t.Count AndAlso t(i).Is(".") : i += 2 : End While
             If i >= t.Count Then Return t
             Dim head = Render(Sub_(t, 0, i - 1))
+            If t(i).Is("with") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("check", "nocheck") Then i += 2
+            If t(i).Is("check", "nocheck") Then Return Lex("SELECT 0 FROM DUAL WHERE 1=0")   ' CHECK CONSTRAINT x: constraints are always checked
             Dim act = t(i)
             If act.Is("add") Then
                 Dim body = Clean(Sub_(t, i + 1, t.Count - 1))
