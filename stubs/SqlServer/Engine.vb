@@ -160,8 +160,11 @@ Public Class Engine
     Function Sql(t As List(Of Tok)) As String
         ' date variables are kept as strings by MariaDB: read them back as dates
         Dim u As New List(Of Tok)
-        For Each k In t
-            Dim ty As String() = Nothing
+        For x = 0 To t.Count - 1
+            Dim k = t(x), ty As String() = Nothing
+            If k.K = "V"c AndAlso x > 0 AndAlso (t(x - 1).Is("top") OrElse (x > 1 AndAlso t(x - 1).Is("(") AndAlso t(x - 2).Is("top"))) Then
+                u.Add(New Tok("N"c, CStr(Scalar("SELECT CAST(" & k.T & " AS SIGNED)")), k.Sp)) : Continue For   ' LIMIT takes no variable
+            End If
             If k.K = "V"c AndAlso Vars.TryGetValue(k.T, ty) AndAlso ty(0).ToLowerInvariant().Contains("date") Then
                 u.AddRange(Lex("CAST(" & k.T & " AS " & MapType(ty(0), ty(1), True) & ")"))
             Else
