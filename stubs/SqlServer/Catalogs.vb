@@ -13,10 +13,11 @@ Public Module Catalogs
         Return "(SELECT x.name, x.object_id, x.object_id AS id, x.type, x.type AS xtype, 1 AS schema_id, 0 AS parent_object_id, 0 AS parent_obj, 1 AS uid, " &
             "CASE x.type WHEN 'U' THEN 'USER_TABLE' WHEN 'V' THEN 'VIEW' WHEN 'SN' THEN 'SYNONYM' WHEN 'P' THEN 'SQL_STORED_PROCEDURE' ELSE 'SQL_SCALAR_FUNCTION' END AS type_desc, " &
             "x.create_date, x.create_date AS modify_date, x.create_date AS crdate FROM (" &
-            "SELECT t.TABLE_NAME AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
+            "SELECT COALESCE(s.name, t.TABLE_NAME) AS name, " & Oid("t.TABLE_SCHEMA", "t.TABLE_NAME") & " AS object_id, " &
             "CASE WHEN t.TABLE_TYPE='VIEW' THEN IF(s.name IS NULL,'V','SN') ELSE 'U' END AS type, t.CREATE_TIME AS create_date " &
             "FROM information_schema.TABLES t LEFT JOIN master.standin_modules s ON s.db=t.TABLE_SCHEMA AND s.name=t.TABLE_NAME AND s.kind='SN' WHERE t.TABLE_SCHEMA=" & Q(db) &
-            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND m.kind<>'SN') x)"
+            " UNION ALL SELECT m.name, " & Oid("m.db", "m.name") & ", m.kind, NULL FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND (m.kind<>'SN' OR NOT EXISTS (SELECT 1 FROM information_schema.TABLES v WHERE v.TABLE_SCHEMA=m.db AND v.TABLE_NAME=m.name))" &
+            " UNION ALL SELECT f.CONSTRAINT_NAME, " & Oid("f.CONSTRAINT_SCHEMA", "f.CONSTRAINT_NAME") & ", 'F', NULL FROM information_schema.REFERENTIAL_CONSTRAINTS f WHERE f.CONSTRAINT_SCHEMA=" & Q(db) & ") x)"
     End Function
 
     Private Function SqlType() As String
@@ -26,8 +27,8 @@ Public Module Catalogs
     End Function
 
     Function Columns(db As String, sys As Boolean) As String
-        Return "(SELECT c.TABLE_SCHEMA AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, c.TABLE_NAME, c.COLUMN_NAME, c.ORDINAL_POSITION, c.COLUMN_DEFAULT, c.IS_NULLABLE, " &
-            SqlType() & " AS DATA_TYPE, CASE WHEN c.DATA_TYPE IN ('text','mediumtext','longtext','blob','mediumblob','longblob') THEN -1 ELSE c.CHARACTER_MAXIMUM_LENGTH END AS CHARACTER_MAXIMUM_LENGTH, " &
+        Return "(SELECT c.TABLE_SCHEMA AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, c.TABLE_NAME, c.COLUMN_NAME, (c.ORDINAL_POSITION + 0) AS ORDINAL_POSITION, c.COLUMN_DEFAULT, c.IS_NULLABLE, " &
+            SqlType() & " AS DATA_TYPE, CASE WHEN c.DATA_TYPE IN ('text','mediumtext','longtext','blob','mediumblob','longblob') THEN -1 ELSE CAST(c.CHARACTER_MAXIMUM_LENGTH AS SIGNED) END AS CHARACTER_MAXIMUM_LENGTH, " &
             "c.CHARACTER_OCTET_LENGTH, c.NUMERIC_PRECISION, c.NUMERIC_SCALE, c.DATETIME_PRECISION, c.CHARACTER_SET_NAME, c.COLLATION_NAME, " &
             "c.COLUMN_NAME AS name " & If(sys, ", " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS object_id, " & Oid("c.TABLE_SCHEMA", "c.TABLE_NAME") & " AS id, c.ORDINAL_POSITION AS column_id, c.ORDINAL_POSITION AS colid, " &
             "COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS max_length, COALESCE(c.CHARACTER_MAXIMUM_LENGTH, c.NUMERIC_PRECISION) AS length, c.NUMERIC_PRECISION AS `precision`, c.NUMERIC_SCALE AS scale, " &
@@ -46,6 +47,9 @@ Public Module Catalogs
             Case "sys.tables" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='U')"
             Case "sys.views" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='V')"
             Case "sys.procedures" : Return "(SELECT * FROM " & Objects(db) & " o WHERE o.type='P')"
+            Case "sys.foreign_keys"
+                Return "(SELECT f.CONSTRAINT_NAME AS name, " & Oid("f.CONSTRAINT_SCHEMA", "f.CONSTRAINT_NAME") & " AS object_id, " & Oid("f.CONSTRAINT_SCHEMA", "f.TABLE_NAME") & " AS parent_object_id, " &
+                    Oid("f.CONSTRAINT_SCHEMA", "f.REFERENCED_TABLE_NAME") & " AS referenced_object_id, 'F' AS type FROM information_schema.REFERENTIAL_CONSTRAINTS f WHERE f.CONSTRAINT_SCHEMA=" & Q(db) & ")"
             Case "sys.synonyms"
                 Return "(SELECT m.name, m.params AS base_object_name, " & Oid("m.db", "m.name") & " AS object_id, 'SN' AS type FROM master.standin_modules m WHERE m.db=" & Q(db) & " AND m.kind='SN')"
             Case "syscolumns", "sys.columns" : Return Columns(db, True)

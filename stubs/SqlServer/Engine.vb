@@ -30,7 +30,7 @@ Public Class Engine
     Public DoneToken As Integer = &HFD
     Public LastCount As Long, NoCount As Boolean
     Private ReadOnly W As TdsWriter
-    Private Vars As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+    Public Vars As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)   ' declared T-SQL types, per batch
     Private ReadOnly Cursors As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase)
 
     Sub New(w As TdsWriter)
@@ -111,8 +111,7 @@ Public Class Engine
                         (k.Is("delete", "update") AndAlso p.Is("on")) OrElse
                         (k.Is("exec", "execute") AndAlso f = "insert") OrElse
                         (k.Is("drop", "alter") AndAlso f = "alter" AndAlso Not p.Is(";")) OrElse
-                        (k.Is("if") AndAlso p.Is("table", "view", "procedure", "proc", "function", "database", "index", "synonym", "column", "constraint", "trigger")) OrElse
-                        (k.Is("end") AndAlso f = "" AndAlso False)
+                        (k.Is("if") AndAlso p.Is("table", "view", "procedure", "proc", "function", "database", "index", "synonym", "column", "constraint", "trigger"))
                     If Not goOn Then Exit While
                 End If
             End If
@@ -159,7 +158,20 @@ Public Class Engine
     End Sub
 
     Function Sql(t As List(Of Tok)) As String
-        Return Render(Rewrite(t, Me), True)
+        ' date variables are kept as strings by MariaDB: read them back as dates
+        Dim u As New List(Of Tok)
+        For x = 0 To t.Count - 1
+            Dim k = t(x), ty As String() = Nothing
+            If k.K = "V"c AndAlso x > 0 AndAlso (t(x - 1).Is("top") OrElse (x > 1 AndAlso t(x - 1).Is("(") AndAlso t(x - 2).Is("top"))) Then
+                u.Add(New Tok("N"c, CStr(Scalar("SELECT CAST(" & k.T & " AS SIGNED)")), k.Sp)) : Continue For   ' LIMIT takes no variable
+            End If
+            If k.K = "V"c AndAlso Vars.TryGetValue(k.T, ty) AndAlso ty(0).ToLowerInvariant().Contains("date") Then
+                u.AddRange(Lex("CAST(" & k.T & " AS " & MapType(ty(0), ty(1), True) & ")"))
+            Else
+                u.Add(k)
+            End If
+        Next
+        Return Render(Rewrite(u, Me), True)
     End Function
 
     Private Function Cond(t As List(Of Tok)) As Boolean
@@ -202,10 +214,11 @@ Public Class Engine
         If Not Vars.TryGetValue(var, ty) Then Return expr
         If ty(0).Equals("bit", StringComparison.OrdinalIgnoreCase) Then Return "((" & expr & ") <> 0)"
         Dim mt = MapType(ty(0), ty(1), True)
-        Return If(mt Is Nothing, expr, "CAST(" & expr & " AS " & mt & ")")
+        Return If(mt Is Nothing, expr, CastTo(expr, mt))
     End Function
 
     Private Sub SetVar(var As String, value As Object)
+        If TypeOf value Is DateTime AndAlso Not Vars.ContainsKey(var) Then Vars(var) = {"datetime", Nothing}
         If TypeOf value Is DateTime Then
             Exec("SET " & var & " = " & CastFor(var, "CAST(@__p0 AS DATETIME(3))"), value)
         Else
@@ -290,10 +303,12 @@ Public Class Engine
                 DbName = db
             Case "begin", "commit", "rollback"
                 Exec(If(f = "begin", "START TRANSACTION", f.ToUpperInvariant()))
+            Case "insert" : Send(Sql(IdentityColumns(t)))
             Case "create" : Create(t)
             Case "alter"
                 If t(1).Is("database") Then Return
                 Send(Sql(t))
+                If t(1).Is("table") Then RefreshSynonyms(t)
             Case "drop"
                 If t(1).Is("proc", "procedure", "function", "synonym") Then
                     Dim nm = DottedLast(t, 2)
@@ -305,8 +320,38 @@ Public Class Engine
                 End If
                 Send(Sql(t))
             Case Else
+                If (t(0).K = "Q"c OrElse (t(0).K = "W"c AndAlso Not t(0).Is("with", "merge", "replace", "call", "do", "lock", "unlock", "start"))) AndAlso
+                    (t.Count = 1 OrElse t(1).Is(".") OrElse "SNV".Contains(t(1).K)) Then
+                    t.Insert(0, New Tok("W"c, "EXEC")) : ExecStmt(t) : Return   ' a procedure name alone runs it
+                End If
                 Send(Sql(t))
         End Select
+    End Sub
+
+    ''' <summary>INSERT [INTO] t VALUES/SELECT without a column list leaves out the IDENTITY column, as in SQL Server.</summary>
+    Private Function IdentityColumns(t As List(Of Tok)) As List(Of Tok)
+        Dim i = If(t.Count > 1 AndAlso t(1).Is("into"), 2, 1), e = i
+        While e + 2 < t.Count AndAlso t(e + 1).Is(".") : e += 2 : End While
+        If e + 1 < t.Count AndAlso t(e + 1).Is(".") Then e += 1
+        If e + 1 >= t.Count OrElse Not t(e + 1).Is("values", "select", "exec", "execute") Then Return t
+        Dim parts = Sub_(t, i, e).Where(Function(x) Not x.Is(".")).Select(Function(x) x.T).ToList()
+        Dim db = If(parts.Count > 1 AndAlso e - i >= 3, parts(0), DbName), tb = parts.Last()
+        Dim cols = Rows("SELECT COLUMN_NAME, EXTRA FROM information_schema.COLUMNS WHERE TABLE_SCHEMA='" & db.Replace("'", "''") & "' AND TABLE_NAME='" & tb.Replace("'", "''") & "' ORDER BY ORDINAL_POSITION")
+        If Not cols.Any(Function(c) CStr(c(1)).Contains("auto_increment")) Then Return t
+        Dim r = Sub_(t, 0, e)
+        r.AddRange(Lex("(" & String.Join(", ", cols.Where(Function(c) Not CStr(c(1)).Contains("auto_increment")).Select(Function(c) "`" & CStr(c(0)) & "`")) & ")"))
+        r.AddRange(Sub_(t, e + 1, t.Count - 1))
+        Return r
+    End Function
+
+    ''' <summary>Synonyms are views: after CREATE/ALTER TABLE t they are made again over t's columns.</summary>
+    Private Sub RefreshSynonyms(t As List(Of Tok))
+        Dim p = Sub_(t, 2, t.Count - 1).TakeWhile(Function(x) x.Is(".") OrElse x.K = "W"c OrElse x.K = "Q"c).Where(Function(x) Not x.Is(".")).Take(3).ToList()
+        If p.Count = 0 Then Return
+        Dim db = If(p.Count >= 3, p(0).T, DbName), tb = p(p.Count - 1).T
+        For Each sn In Rows("SELECT db, name FROM master.standin_modules WHERE kind='SN' AND params='" & ("[" & db & "].[dbo].[" & tb & "]").Replace("'", "''") & "'")
+            Exec("CREATE OR REPLACE VIEW `" & CStr(sn(0)) & "`.`" & CStr(sn(1)) & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+        Next
     End Sub
 
     Private Function Exec2(s As String, ParamArray vals As Object()) As Integer
@@ -354,10 +399,15 @@ Public Class Engine
             Next
             parts.Add(cur)
             Dim db = If(parts.Count >= 3, parts(0), DbName), tb = parts(parts.Count - 1)
-            Exec("CREATE VIEW `" & nm & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+            Try
+                Exec("CREATE VIEW `" & nm & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
+            Catch ex As MySqlException When ex.Number = 1146
+                ' like SQL Server, a synonym may name a table that does not exist yet
+            End Try
             Exec("REPLACE INTO master.standin_modules VALUES (@__p0, @__p1, 'SN', @__p2, NULL)", DbName, nm, "[" & db & "].[dbo].[" & tb & "]")
         Else
             Send(Sql(t))
+            If t(1).Is("table") Then RefreshSynonyms(t)
         End If
     End Sub
 
@@ -466,6 +516,7 @@ Public Class Engine
             Return
         End If
         Dim nm = name.Replace("[", "").Replace("]", "").Split("."c).Last()
+        If nm.Equals("sp_reset_connection", StringComparison.OrdinalIgnoreCase) Then Return
         If nm.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
             For x = 2 To pars.Count - 1
                 If pars(x).Key IsNot Nothing Then Vars.Remove(pars(x).Key) : SetVar(pars(x).Key, pars(x).Value)
@@ -474,6 +525,7 @@ Public Class Engine
             Return
         End If
         Dim m = Rows("SELECT kind, params, body FROM master.standin_modules WHERE db='" & If(db, DbName).Replace("'", "''") & "' AND name='" & nm.Replace("'", "''") & "'")
+        If m.Count = 0 AndAlso (nm.StartsWith("sp_", StringComparison.OrdinalIgnoreCase) OrElse nm.StartsWith("xp_", StringComparison.OrdinalIgnoreCase)) Then Return   ' other system procedures: nothing to do here
         If m.Count = 0 OrElse CStr(m(0)(0)) <> "P" Then Throw New TsqlError(2812, "Could not find stored procedure '" & nm & "'.")
         Dim saved = New Dictionary(Of String, String())(Vars, StringComparer.OrdinalIgnoreCase)
         Dim savedNc = NoCount

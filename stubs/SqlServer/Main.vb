@@ -20,7 +20,7 @@ Module Program
         Dim c As New MySqlConnection("Server=" & Sock & ";Protocol=Unix;User ID=root;AllowUserVariables=True;" &
             "ConvertZeroDateTime=True;AllowLoadLocalInfile=False;Pooling=False;DefaultCommandTimeout=0;Database=" & db)
         c.Open()
-        Using cmd As New MySqlCommand("SET sql_mode='MSSQL', NAMES utf8mb4 COLLATE utf8mb4_general_ci, collation_connection=utf8mb4_general_ci, @__fetch_status=-1", c)
+        Using cmd As New MySqlCommand("SET sql_mode='MSSQL', NAMES utf8mb4 COLLATE utf8mb4_general_ci, collation_connection=utf8mb4_general_ci, @__fetch_status=-1; SET SESSION TRANSACTION ISOLATION LEVEL READ COMMITTED", c)
             cmd.ExecuteNonQuery()
         End Using
         Return c
@@ -66,7 +66,7 @@ End Module
 Public Class Session
     Private ReadOnly _c As TcpClient
     Private W As TdsWriter, R As TdsReader, Eng As Engine
-    Private _tranId As Long = 0
+    Private _tranId As Long = 0, _loginDb As String
 
     Sub New(c As TcpClient)
         _c = c
@@ -79,6 +79,9 @@ Public Class Session
             Dim p As Byte() = Nothing
             Do
                 Dim t = R.ReadMessage(p)
+                If R.Reset AndAlso Eng IsNot Nothing AndAlso Not Eng.DbName.Equals(_loginDb, StringComparison.OrdinalIgnoreCase) Then
+                    Eng.Conn.ChangeDatabase(_loginDb) : Eng.DbName = _loginDb   ' a pooled connection comes back to its own database
+                End If
                 Select Case t
                     Case -1 : Exit Do
                     Case &H12 : PreLogin()
@@ -117,7 +120,7 @@ Public Class Session
         Dim db = If(dbLen = 0, "master", Encoding.Unicode.GetString(p, dbOff, dbLen * 2))
         Eng = New Engine(W)
         Try
-            Eng.Conn = Connect(db) : Eng.DbName = db
+            Eng.Conn = Connect(db) : Eng.DbName = db : _loginDb = db
         Catch ex As Exception
             W.Error(4060, "Cannot open database """ & db & """ requested by the login. The login failed.", 11)
             W.Done(&HFD, 2, 0, 0) : W.Flush()
@@ -137,7 +140,7 @@ Public Class Session
         Dim rd As New PayloadReader(p, 0)
         rd.SkipAllHeaders()
         Dim sql = Encoding.Unicode.GetString(p, rd.Pos, p.Length - rd.Pos)
-        Eng.DoneToken = &HFD
+        Eng.DoneToken = &HFD : Eng.Vars.Clear()
         Try
             Eng.RunBatch(sql)
         Catch ex As Exception
@@ -150,7 +153,7 @@ Public Class Session
     Private Sub Rpc(p As Byte())
         Dim rd As New PayloadReader(p, 0)
         rd.SkipAllHeaders()
-        Eng.DoneToken = &HFF
+        Eng.DoneToken = &HFF : Eng.Vars.Clear()
         Do While Not rd.AtEnd
             Dim n = rd.U16(), name As String
             If n = &HFFFF Then

@@ -333,8 +333,9 @@ Public Module Rw
     End Function
 
     ''' <summary>CAST, reading d.m.y strings as SQL Server does with a Slovenian login.</summary>
-    Private Function CastTo(x As String, mt As String) As String
-        If Not mt.StartsWith("DATE") OrElse x.TrimStart().StartsWith("`") OrElse Regex.IsMatch(x.Trim(), "^[\w.`]+$") Then Return "CAST(" & x & " AS " & mt & ")"
+    Function CastTo(x As String, mt As String) As String
+        If mt = "SIGNED" OrElse mt = "UNSIGNED" Then Return "CAST(TRUNCATE(" & x & ", 0) AS " & mt & ")"   ' SQL Server truncates
+        If Not mt.StartsWith("DATE") OrElse x.TrimStart().StartsWith("`") OrElse Regex.IsMatch(x.Trim(), "^[\w.`@]+$") Then Return "CAST(" & x & " AS " & mt & ")"
         Return "CAST(IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{2,4}', STR_TO_DATE(" & x & ", IF(CAST(" & x & " AS CHAR) REGEXP '^[0-9]{1,2}[.][0-9]{1,2}[.][0-9]{4}', '%d.%m.%Y', '%d.%m.%y')), " & x & ") AS " & mt & ")"
     End Function
 
@@ -359,6 +360,7 @@ Public Module Rw
 
     Private Function Kind(term As List(Of Tok)) As Char ' S string, N number, ? unknown
         If term.Count = 0 Then Return "?"c
+        If term.Count = 2 AndAlso term(0).Is("-", "+") AndAlso term(1).K = "N"c Then Return "N"c
         If term.Count = 1 Then Return If(term(0).K = "S"c, "S"c, If(term(0).K = "N"c, "N"c, "?"c))
         If term(0).Is("(") AndAlso CloseOf(term, 0) = term.Count - 1 Then Return Kind(Sub_(term, 1, term.Count - 2))
         If term.Any(Function(x) x.Is("*", "/", "%")) Then Return "N"c
@@ -438,7 +440,7 @@ Public Module Rw
             If k.Is("+", "-") AndAlso cur.Count > 0 Then
                 seg.Add(cur) : ops.Add(k.T) : cur = New List(Of Tok) : i += 1 : Continue While
             End If
-            If cur.Count > 0 AndAlso Not cur(cur.Count - 1).Is("*", "/", "%", "||", "&", "|", "^", "~") AndAlso Not k.Is("*", "/", "%", "||", "&", "|", "^") Then
+            If cur.Count > 0 AndAlso Not cur(cur.Count - 1).Is("*", "/", "%", "||", "&", "|", "^", "~", "+", "-") AndAlso Not k.Is("*", "/", "%", "||", "&", "|", "^") Then
                 flush() ' two operands in a row (an alias): a new segment
             End If
             Dim e = UnitEnd(u, i)
@@ -511,7 +513,12 @@ Public Module Rw
             If fromI > 0 Then
                 Dim target = Render(Sub_(t, 1, setI - 1)), fromPart = Sub_(t, fromI + 1, whereI - 1)
                 Dim fromTxt = Render(fromPart)
-                Dim mentions = fromPart.Any(Function(x) (x.K = "W"c OrElse x.K = "Q"c) AndAlso x.T.Equals(target.Trim("`"c), StringComparison.OrdinalIgnoreCase))
+                Dim mentions = False, fd = 0
+                For Each x In fromPart
+                    If x.Is("(") Then fd += 1
+                    If x.Is(")") Then fd -= 1
+                    If fd = 0 AndAlso (x.K = "W"c OrElse x.K = "Q"c) AndAlso x.T.Equals(target.Trim("`"c), StringComparison.OrdinalIgnoreCase) Then mentions = True
+                Next
                 Dim sets = SplitTop(t, setI + 1, fromI - 1)
                 Dim setTxt = String.Join(", ", sets.Select(Function(s) If(s.Count > 1 AndAlso s(1).Is("="), target & "." & Render(s), Render(s))))
                 Return Lex("UPDATE " & If(mentions, fromTxt, target & ", " & fromTxt) & " SET " & setTxt & " " & Render(Sub_(t, whereI, t.Count - 1)))
@@ -577,6 +584,7 @@ Public Module Rw
             If t(i).Is("collate") AndAlso i + 1 < t.Count Then i += 2 : Continue While
             If t(i).Is("with") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then i = CloseOf(t, i + 1) + 1 : Continue While
             If t(i).Is("textimage_on") AndAlso i + 1 < t.Count Then i += 2 : Continue While
+            If t(i).Is("include") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then i = CloseOf(t, i + 1) + 1 : Continue While
             If t(i).Is("on") AndAlso i + 1 < t.Count AndAlso (t(i + 1).T.Equals("primary", StringComparison.OrdinalIgnoreCase) AndAlso (t(i + 1).K = "Q"c OrElse i + 2 >= t.Count OrElse Not t(i + 2).Is("key"))) Then i += 2 : Continue While
             If t(i).Is("not") AndAlso i + 2 < t.Count AndAlso t(i + 1).Is("for") AndAlso t(i + 2).Is("replication") Then i += 3 : Continue While
             r.Add(t(i)) : i += 1
@@ -599,6 +607,8 @@ Public Module Rw
             While i < t.Count AndAlso t(i).Is(".") : i += 2 : End While
             If i >= t.Count Then Return t
             Dim head = Render(Sub_(t, 0, i - 1))
+            If t(i).Is("with") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("check", "nocheck") Then i += 2
+            If t(i).Is("check", "nocheck") Then Return Lex("SELECT 0 FROM DUAL WHERE 1=0")   ' CHECK CONSTRAINT x: constraints are always checked
             Dim act = t(i)
             If act.Is("add") Then
                 Dim body = Clean(Sub_(t, i + 1, t.Count - 1))
@@ -611,7 +621,8 @@ Public Module Rw
                 If body(0).Is("constraint", "primary", "unique", "foreign", "check") Then Return Lex(head & " ADD " & Render(body))
                 If body(0).Is("column") Then body.RemoveAt(0)
                 Dim extra = ""
-                Return Lex(head & " ADD (" & Columns(body, extra) & ")")
+                Dim cols = Columns(body, extra)
+                Return Lex(head & " ADD (" & cols & ")" & extra.Replace(", KEY", ", ADD KEY"))
             ElseIf act.Is("alter") AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("column") Then
                 Dim body = Clean(Sub_(t, i + 2, t.Count - 1)), extra = ""
                 Return Lex(head & " MODIFY COLUMN " & Columns(body, extra))
