@@ -45,7 +45,7 @@ Partial Module Knjigovodstvo
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & _
                     " SELECT CAST('V' As varchar(1)) As Kaj, CAST('PR' As varchar(2)) As Tip, Info, Opis, Sklic, Knjizeno, Dur As Izstavljeno, CONVERT(datetime, '01.' + RIGHT('0'+LTRIM(STR(DavcnoObdOB)),2) + '.' + RIGHT(LTRIM(STR(DavcnoLetoOB)),2)) As Dur, Valuta, NULL As Placilo, " & _
                     "Konto, Stranka, Analitika, Racun, CAST(0 as float) As ZDDV, CAST(0 as float) As Oprosti, CAST(0 as float) As Izvoz, CAST(0 as float) As PraveOp, Deviza, CAST(0 as float) As DZnesek, TujN As ZavN, TujV As ZavV, CAST(0 as float) As KonN, CAST(0 as float) As KonV, CAST(0 as float) As OsnZN, " & _
-                    "CAST(0 as float) As OsnZV, CAST(0 as float) As OsnKN, CAST(0 as float) As OsnKV, Prenos, Opombe, Virman, Zveza, Sklic1, Namen, Vrednost, Uporabnik, Projekt, InfoP, DavcnoObdP, TRR, CAST(0 as float) As OproscenEU, Leto, KontoProtiVknj,0 as ZnesekSamoGK, '' as KontoSamoGK, DavcnoObdOB AS DavcnoObd, DavcnoLetoOB as DavcnoLeto FROM Vhod OB " & _sQ2 & _sPogojDavcnaObd & " AND (Kaj='V' OR Kaj='A') AND Info='P'"
+                    "CAST(0 as float) As OsnZV, CAST(0 as float) As OsnKN, CAST(0 as float) As OsnKV, CAST(0 as float) As Odbitek, Prenos, Opombe, Virman, Zveza, Sklic1, Namen, Vrednost, Uporabnik, Projekt, InfoP, DavcnoObdP, TRR, CAST(0 as float) As OproscenEU, Leto, KontoProtiVknj,0 as ZnesekSamoGK, '' as KontoSamoGK, DavcnoObdOB AS DavcnoObd, DavcnoLetoOB as DavcnoLeto FROM Vhod OB " & _sQ2 & _sPogojDavcnaObd & " AND (Kaj='V' OR Kaj='A') AND Info='P'"
                         
                     D._ExecuteStoredProcedure()
                 End Using
@@ -56,7 +56,7 @@ Partial Module Knjigovodstvo
                     D._sSQL = "INSERT INTO OBRDDVTXT" & _gsUporabnik & _
                     " SELECT CAST('E' As varchar(1)) As Kaj, CAST('PR' As varchar(2)) As Tip, Info, Opis, Sklic, Knjizeno, Dur As Izstavljeno, CONVERT(datetime, '01.' + RIGHT('0'+LTRIM(STR(DavcnoObdOB)),2) + '.' + RIGHT(LTRIM(STR(DavcnoLetoOB)),2)) As Dur, Valuta, NULL As Placilo, " & _
                     "Konto, Stranka, Analitika, Racun, CAST(0 as float) As ZDDV, CAST(0 as float) As Oprosti, CAST(0 as float) As Izvoz, CAST(0 as float) As PraveOp, Deviza, CAST(0 as float) As DZnesek, EUN As ZavN, EUV As ZavV, CAST(0 as float) As KonN, CAST(0 as float) As KonV, CAST(0 as float) As OsnZN, " & _
-                    "CAST(0 as float) As OsnZV, CAST(0 as float) As OsnKN, CAST(0 as float) As OsnKV, Prenos, Opombe, Virman, Zveza, Sklic1, Namen, Vrednost, Uporabnik, Projekt, InfoP, DavcnoObdP, TRR, CAST(0 as float) As OproscenEU, Leto, KontoProtiVknj,0 as ZnesekSamoGK, '' as KontoSamoGK, DavcnoObdOB AS DavcnoObd, DavcnoLetoOB as DavcnoLeto FROM Vhod OB " & _sQ2 & _sPogojDavcnaObd & " AND Kaj='E' AND ZDDV<>0"
+                    "CAST(0 as float) As OsnZV, CAST(0 as float) As OsnKN, CAST(0 as float) As OsnKV, CAST(0 as float) As Odbitek, Prenos, Opombe, Virman, Zveza, Sklic1, Namen, Vrednost, Uporabnik, Projekt, InfoP, DavcnoObdP, TRR, CAST(0 as float) As OproscenEU, Leto, KontoProtiVknj,0 as ZnesekSamoGK, '' as KontoSamoGK, DavcnoObdOB AS DavcnoObd, DavcnoLetoOB as DavcnoLeto FROM Vhod OB " & _sQ2 & _sPogojDavcnaObd & " AND Kaj='E' AND ZDDV<>0"
                     D._ExecuteStoredProcedure()
                 End Using
 
