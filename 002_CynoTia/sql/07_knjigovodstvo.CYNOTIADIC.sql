@@ -495,3 +495,25 @@ IF NOT EXISTS (SELECT * FROM KOMPENZACIJE WHERE TIP = 'F3_Button')
 INSERT INTO KOMPENZACIJE (TIP, ZAPST, OPIS) VALUES
     ('F3_Button', 1, 'Konec')
 GO
+-- The chart of the working year as a code list: the F3 picker of the account fields (their sifrant KONTO<<_gsLetoGK>>).
+IF OBJECT_ID('KONTO26') IS NULL
+CREATE TABLE KONTO26 (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
+    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
+    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
+    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
+    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
+    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
+    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+GO
+IF NOT EXISTS (SELECT * FROM KONTO26 WHERE TIP = 'F3_Forma')
+INSERT INTO KONTO26 (TIP, ZAPST, OPIS, WIDTH, HEIGHT, C_SELECT, SIFRANT) VALUES
+    ('F3_Forma', 1, 'Kontni plan', 640, 420, 'SELECT * FROM KONTO26 ORDER BY Konto', 'KONTO26')
+GO
+IF NOT EXISTS (SELECT * FROM KONTO26 WHERE TIP = 'F3_Stolpec')
+INSERT INTO KONTO26 (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT) VALUES
+    ('F3_Stolpec', 1, 'Konto', 'Konto', 70, 0, NULL),
+    ('F3_Stolpec', 2, 'Naziv', 'Naziv', 260, 0, NULL),
+    ('F3_Stolpec', 3, 'Tip', 'Tip', 40, 0, NULL),
+    ('F3_Stolpec', 4, 'Nacin', 'Način', 80, 0, NULL),
+    ('F3_Stolpec', 5, 'Prenos', 'Prenos', 50, 0, NULL)
+GO
