@@ -10,7 +10,8 @@ Public Module Dialogi
                                             If aGumb.Length > 0 AndAlso aGumb(0).Visible Then
                                                 nNaslednji += 1
                                                 If nNaslednji = _aGumbi.Length Then objUra.Stop()
-                                                CType(aGumb(0), Button).PerformClick()
+                                                Dim objGumb As Button = aGumb(0)
+                                                frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
                                                 Exit Sub
                                             End If
                                         End If

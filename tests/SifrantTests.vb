@@ -26,11 +26,11 @@ Public Class SifrantTests
         End Using
 
         _PritisniVDialogu("_GumbPrekini")
-        mDic._Sifget("BLAGO", "SIFRABLAGA", New Form, "TESTBRIS", False, False, "", False, False, True)
+        mDic._Sifget("BLAGO", "SIFRABLAGA", New HiDataGridView With {.Name = "_objDataGridView"}, "TESTBRIS", False, False, "", False, False, True)
         Assert.Equal(1, _Stevilo("TESTBRIS"))
 
         _PritisniVDialogu("_GumbBrisi", "_YesButton", "_GumbPrekini")
-        mDic._Sifget("BLAGO", "SIFRABLAGA", New Form, "TESTBRIS", False, False, "", False, False, True)
+        mDic._Sifget("BLAGO", "SIFRABLAGA", New HiDataGridView With {.Name = "_objDataGridView"}, "TESTBRIS", False, False, "", False, False, True)
         Assert.Equal(0, _Stevilo("TESTBRIS"))
     End Sub
 End Class

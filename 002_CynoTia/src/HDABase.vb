@@ -345,6 +345,8 @@ Public Class HDABase
     ''' call.
     ''' </summary>
     Public Sub _InitializeCommand()
+        ' <<_gsLetoGK>> in the SQL stands for the working year's last two digits (KONTO<<_gsLetoGK>>).
+        _sSQL = Replace(_sSQL, "<<_gsLetoGK>>", Microsoft.VisualBasic.Right(AppVars._gsLetoGK, 2))
         If _cobjComm Is Nothing Then
             Do
                 Try
