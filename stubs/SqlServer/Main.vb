@@ -36,9 +36,10 @@ Module Program
             Console.WriteLine(New Engine(Nothing).Sql(Rw.Lex(args(1)))) : Return 0
         End If
         If args.Length >= 2 AndAlso args(0) = "--load" Then Return Load(args(1), If(args.Length > 2, args(2), "master"))
-        Dim l As New TcpListener(IPAddress.Loopback, 1433)
+        Dim nPort As Integer = CInt(If(Environment.GetEnvironmentVariable("STANDIN_PORT"), "1433"))
+        Dim l As New TcpListener(IPAddress.Loopback, nPort)
         l.Start()
-        Console.WriteLine("SQL Server stand-in listening on 127.0.0.1:1433")
+        Console.WriteLine("SQL Server stand-in listening on 127.0.0.1:" & nPort)
         Do
             Dim client = l.AcceptTcpClient()
             Dim t As New Thread(Sub() Call New Session(client).Run())

@@ -1,12 +1,13 @@
 #!/bin/bash
 # Starts/stops the SQL Server stand-in (TDS server on 127.0.0.1:1433) and the MariaDB behind it.
 # Usage: sqlserver.sh start | stop | load FILE.sql [DATABASE]
+# CYNOTIA_MARIADB (data folder) and STANDIN_PORT (default 1433) let a second instance run beside the first.
 D="$(cd "$(dirname "$0")" && pwd)"
 DATA=${CYNOTIA_MARIADB:-/tmp/cynotia-mariadb}
 SOCK=$DATA/mysqld.sock
 BIN=$D/bin/Release/net10.0/SqlServerStandIn.dll
 export STANDIN_SOCKET=$SOCK STANDIN_DATA=$DATA
-up() { (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; }
+up() { (exec 3<>/dev/tcp/127.0.0.1/${STANDIN_PORT:-1433}) 2>/dev/null; }
 dbup() {
   mkdir -p "$DATA"
   if [ ! -d "$DATA/db/mysql" ]; then
