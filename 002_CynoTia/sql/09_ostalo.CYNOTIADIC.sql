@@ -154,3 +154,10 @@ INSERT INTO PLACE (TIP, ZAPST, OPIS) VALUES
     ('P_Button', 2, 'Pregled'),
     ('P_Button', 3, 'Zapri')
 GO
+-- MENU rows of jobs 31 and 30: the customs rates beside the daily ones, and the file stored on the server.
+IF NOT EXISTS (SELECT * FROM MENU WHERE IME = 'CS_TECAJCARINSKI')
+INSERT INTO MENU VALUES ('CS_TECAJCARINSKI', 'Carinski tečaji', 'SIFRANTI', 5, '', 1, 0, 1, 0, 0)
+GO
+IF NOT EXISTS (SELECT * FROM MENU WHERE IME = 'SHRANIDATOTEKO')
+INSERT INTO MENU VALUES ('SHRANIDATOTEKO', 'Shrani datoteko na server', 'OSTALO', 5, '', 1, 0, 1, 0, 0)
+GO

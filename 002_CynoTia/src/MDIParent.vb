@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' The main window. Its menu comes from the MENU table (mDic._NaloziMeni); a menu item's Tag is
 ''' its MENU.IME, and _IzvediMeni starts the job that name stands for.
 ''' </summary>
@@ -58,11 +58,13 @@ Public Class MDIParent
             Case "PRODAJAGRAFI" : Grafi._ProdajaGrafi("P_PRODAJEGRAF")
             Case "ZALOGAGRAFI" : Grafi._ZalogaGrafi("ZALOGAGRAF")
             Case "NABAVAGRAFI" : Grafi._NabavaGrafi("P_PREJEMMOPT")
+            Case "TECAJ", "CS_TECAJCARINSKI" : mDic._Tecaj(_sIme.ToUpper, New KeyEventArgs(Keys.F3))
             Case "TECAJIINTERNET" : mDic._TecajiINTERNET()
             Case "POMOC" : mDic._Pomoc("TDE", Me.Name, "")
             Case "NADGRADI" : Nadgradi._Nadgradi()
             Case "FIFO" : Ostalo._TDEFifo()
             Case "PLACE" : Ostalo.od_KlicFormePlaceSplosna("PLACE")
+            Case "SHRANIDATOTEKO" : ExportFileSQL_KNJ._ShraniDatotekoNaServer("", "")
             Case Else
                 If _sIme.ToUpper.StartsWith("P_") Then
                     PreglediProcedure._pregled(_sIme)

@@ -1,4 +1,4 @@
-''' <summary>
+﻿''' <summary>
 ''' A grid over _objTmpDT (bound through _objBindingSource) with the buttons of its dictionary in
 ''' the lower panel. Enter or a double click picks the current row: Tag "Izberi" and the form
 ''' closes; on the print settings (I_SIFRANT) it opens the row for editing instead. F4 edits the
@@ -9,6 +9,13 @@ Public Class SplosnaGrid
     Public _objTmpDT As DataTable
     Public _sLastSql As String = ""
     Public _sVsebinaVrniF4 As String = ""
+
+    Public Sub New()
+        InitializeComponent()
+        ' Under Mono a grid bound before its handle exists is bound again when the form is shown,
+        ' and the column settings from the dictionary are lost; with its handle made here it keeps them.
+        _objDataGridView.Handle.ToString()
+    End Sub
 
     Private Sub _objDataGridView_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles _objDataGridView.CellDoubleClick
         If e.RowIndex >= 0 Then _Izberi()

@@ -1,8 +1,9 @@
-' Runs T-SQL batches, procedures and RPC calls on MariaDB: splits statements, interprets the
+﻿' Runs T-SQL batches, procedures and RPC calls on MariaDB: splits statements, interprets the
 ' control flow (IF, WHILE, BEGIN/END, DECLARE, SET, cursors, EXEC, RETURN) with T-SQL local
 ' variables kept as MariaDB user variables, and sends the results back as TDS tokens.
 ' Scalar functions become MariaDB stored functions so that queries can call them.
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports MySqlConnector
 
 Public Class Node
@@ -303,7 +304,7 @@ Public Class Engine
                 DbName = db
             Case "begin", "commit", "rollback"
                 Exec(If(f = "begin", "START TRANSACTION", f.ToUpperInvariant()))
-            Case "insert" : Send(Sql(IdentityColumns(t)))
+            Case "insert" : Send(Sql(IdentityColumns(DmyDates(t))))
             Case "create" : Create(t)
             Case "alter"
                 If t(1).Is("database") Then Return
@@ -342,6 +343,29 @@ Public Class Engine
         r.AddRange(Lex("(" & String.Join(", ", cols.Where(Function(c) Not CStr(c(1)).Contains("auto_increment")).Select(Function(c) "`" & CStr(c(0)) & "`")) & ")"))
         r.AddRange(Sub_(t, e + 1, t.Count - 1))
         Return r
+    End Function
+
+    ''' <summary>INSERT ... VALUES reads a d.m.y string going into a date column as SQL Server does with a Slovenian login.</summary>
+    Private Function DmyDates(t As List(Of Tok)) As List(Of Tok)
+        Const Dmy = "^(\d{1,2})\.(\d{1,2})\.(\d{4})(\s.*)?$"
+        Dim i = If(t.Count > 1 AndAlso t(1).Is("into"), 2, 1), e = i
+        While e + 2 < t.Count AndAlso t(e + 1).Is(".") : e += 2 : End While
+        Dim v = t.FindIndex(Function(x) x.Is("values"))
+        If v < 0 OrElse Not t.Any(Function(x) x.K = "S"c AndAlso Regex.IsMatch(x.T, Dmy)) Then Return t
+        Dim parts = Sub_(t, i, e).Where(Function(x) Not x.Is(".")).Select(Function(x) x.T).ToList()
+        Dim types = Rows("SELECT COLUMN_NAME, DATA_TYPE FROM information_schema.COLUMNS WHERE TABLE_SCHEMA='" & If(parts.Count > 1, parts(0), DbName).Replace("'", "''") &
+            "' AND TABLE_NAME='" & parts.Last().Replace("'", "''") & "' AND EXTRA NOT LIKE '%auto_increment%' ORDER BY ORDINAL_POSITION").ToDictionary(Function(c) CStr(c(0)), Function(c) CStr(c(1)), StringComparer.OrdinalIgnoreCase)
+        Dim names = If(t(e + 1).Is("("), SplitTop(t, e + 2, CloseOf(t, e + 1) - 1).Select(Function(x) x(0).T).ToList(), types.Keys.ToList())
+        Dim p = v + 1
+        While p < t.Count AndAlso t(p).Is("(")
+            Dim c = CloseOf(t, p), vals = SplitTop(t, p + 1, c - 1)
+            For k = 0 To Math.Min(vals.Count, names.Count) - 1
+                Dim m = Regex.Match(If(vals(k).Count = 1 AndAlso vals(k)(0).K = "S"c, vals(k)(0).T, ""), Dmy)
+                If m.Success AndAlso types.ContainsKey(names(k)) AndAlso types(names(k)).StartsWith("date") Then vals(k)(0).T = m.Groups(3).Value & "-" & m.Groups(2).Value & "-" & m.Groups(1).Value & m.Groups(4).Value
+            Next
+            p = c + 1 : If p < t.Count AndAlso t(p).Is(",") Then p += 1
+        End While
+        Return t
     End Function
 
     ''' <summary>Synonyms are views: after CREATE/ALTER TABLE t they are made again over t's columns.</summary>
