@@ -1,4 +1,4 @@
-Partial Public Class SifrantF4
+﻿Partial Public Class SifrantF4
     Inherits System.Windows.Forms.Form
 
     ' Set by mDic._Sifget/_SifgetNovo before _Azuriraj: the key column, its value ("" for a new
@@ -239,16 +239,10 @@ Partial Public Class SifrantF4
                         End If
                     End Using
                 Case 2
-                    ' The stored bytes go to a temporary file that the shell opens; a link-only
-                    ' row (no bytes) opens its path.
+                    ' A file still at its stored path opens there; otherwise its stored bytes are
+                    ' written to a temporary file that the shell opens.
                     If sDatoteka = "" Then Exit Sub
-                    Dim sPot As String = IO.Path.Combine(IO.Path.GetTempPath, sDatoteka)
-                    Using h As New HDABase("P", 120)
-                        _SqlKljuc(h, "SELECT [BINARY], [PATH] FROM DATOTEKE_BINARY WHERE " & _DatotekeKljuc() & "=@k AND [FILE]=@f", sKljuc, sDatoteka)
-                        If Not h._objDataReader.Read Then Exit Sub
-                        If IsDBNull(h._objDataReader(0)) Then sPot = h._objDataReader(1).ToString Else IO.File.WriteAllBytes(sPot, h._objDataReader(0))
-                    End Using
-                    Process.Start(sPot)
+                    ExportFileSQL_KNJ._PreberiFileIzSQLServer(IO.Path.Combine(IO.Path.GetTempPath, sDatoteka), _objDatotekeDGV.CurrentRow.Cells("PATH").Value.ToString, True, sDatoteka)
                 Case 3
                     If sDatoteka = "" Then Exit Sub
                     If mDic._MojMsg(Prevodi._Prevedi("Ali res brišem datoteko ") & sDatoteka & "?", "Brisanje", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "") = DialogResult.Yes Then
