@@ -1,4 +1,4 @@
-' T-SQL to MariaDB rewriting on tokens: names, functions, string concatenation with +, TOP,
+﻿' T-SQL to MariaDB rewriting on tokens: names, functions, string concatenation with +, TOP,
 ' SELECT INTO, UPDATE ... FROM, DELETE without FROM, and SQL Server's DDL types and options.
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -189,6 +189,8 @@ Public Module Rw
         Dim r As New List(Of Tok), i = 0
         While i < t.Count
             Dim k = t(i)
+            ' BINARY is a type in T-SQL but an operator in MariaDB: where a name stands, it is a column
+            If k.Is("binary") AndAlso i > 0 AndAlso t(i - 1).Is("select", ",", "distinct", "where", "and", "or", "by") AndAlso Not (i + 1 < t.Count AndAlso t(i + 1).Is("(")) Then k = New Tok("Q"c, k.T, k.Sp)
             If k.K = "V"c AndAlso k.T.StartsWith("@@") Then
                 Dim v = k.T.Substring(2).ToLowerInvariant()
                 Dim rep = If(v = "fetch_status", "@__fetch_status", If(v = "rowcount", eng.LastCount.ToString(), If(v = "identity", "LAST_INSERT_ID()",

@@ -1,0 +1,265 @@
+Imports CynoTia
+Imports System.IO
+
+''' <summary>
+''' Files kept in the database, exchange rates, help, upgrade, zip, FIFO, payroll form, translation
+''' and a partner's open items (jobs 30-37).
+''' </summary>
+<Collection("Baza")>
+Public Class OstaloTests
+
+    ''' <summary>The dictionary dialogs name every button "Button": this presses them by caption, in
+    ''' order, after typing _sVrednost into field _sPolje of the first dialog.</summary>
+    Private Sub _PritisniNapise(ByVal _sPolje As String, ByVal _sVrednost As String, ByVal ParamArray _aNapisi() As String)
+        Dim n As Integer = 0
+        Dim objUra As New Timer With {.Interval = 300}
+        AddHandler objUra.Tick, Sub()
+                                    For Each frm As Form In Application.OpenForms
+                                        If Not frm.Modal Then Continue For
+                                        Dim objGumb As Button = frm.Controls.Find("Button", True).OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso Replace(b.Text, "&", "") = _aNapisi(n))
+                                        If objGumb Is Nothing Then Continue For
+                                        If n = 0 AndAlso _sPolje <> "" Then mDic._VAR(_sPolje, frm, _sVrednost)
+                                        n += 1
+                                        If n = _aNapisi.Length Then objUra.Stop()
+                                        frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
+                                        Exit Sub
+                                    Next
+                                End Sub
+        objUra.Start()
+    End Sub
+
+    ''' <summary>Runs _objDelo on the next modal form of type T, then closes it.</summary>
+    Private Sub _VModalnem(Of T As Form)(ByVal _objDelo As Action(Of T))
+        Dim objUra As New Timer With {.Interval = 300}
+        AddHandler objUra.Tick, Sub()
+                                    For Each frm As Form In Application.OpenForms
+                                        If frm.Modal AndAlso TypeOf frm Is T Then
+                                            objUra.Stop()
+                                            Try
+                                                _objDelo(CType(frm, T))
+                                            Finally
+                                                frm.Close()
+                                            End Try
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        objUra.Start()
+    End Sub
+
+    ''' <summary>The text of every rich-text box on _objKontrola.</summary>
+    Private Function _Besedila(ByVal _objKontrola As Control) As String
+        Return If(TypeOf _objKontrola Is RichTextBox, _objKontrola.Text, "") & String.Concat(_objKontrola.Controls.Cast(Of Control).Select(AddressOf _Besedila))
+    End Function
+
+    Private Function _Vrednost(ByVal _sSQL As String, ByVal ParamArray _aVrednosti() As Object) As Object
+        Using h As New HDABase("P", 120)
+            h._sSQL = _sSQL
+            h._OpenConnection()
+            h._InitializeCommand()
+            For i As Integer = 0 To _aVrednosti.Length - 1
+                h._AddParameter("@p" & i, "NVARCHAR", -1, _aVrednosti(i))
+            Next
+            Return h._cobjComm.ExecuteScalar
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Datoteka_ShranjenaVBazoSeZapiseNazajEnakaPoBajtih()
+        Baza._Zacni()
+        Dim sMapa As String = Path.Combine(Path.GetTempPath, "v16datoteke")
+        Directory.CreateDirectory(sMapa)
+        Dim sDatoteka As String = Path.Combine(sMapa, "racun.bin")
+        Dim aBajti() As Byte = Enumerable.Range(0, 600).Select(Function(i) CByte((i * 7) Mod 256)).ToArray
+        File.WriteAllBytes(sDatoteka, aBajti)
+        Try
+            _PritisniNapise("PATH", sDatoteka, "Naprej", "Prekini")
+            AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
+            Assert.Equal(600, CInt(_Vrednost("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+
+            ' The original is gone: the stored bytes are written back out.
+            File.Delete(sDatoteka)
+            Dim sNazaj As String = Path.Combine(sMapa, "nazaj.bin")
+            Assert.Equal(sNazaj, ExportFileSQL_KNJ._PreberiFileIzSQLServer(sNazaj, sDatoteka, False))
+            Assert.Equal(aBajti, File.ReadAllBytes(sNazaj))
+        Finally
+            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            Directory.Delete(sMapa, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Datoteka_SamoPovezavaHraniPotBrezVsebine()
+        Baza._Zacni()
+        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "v16povezava.txt")
+        File.WriteAllText(sDatoteka, "samo povezava")
+        Try
+            ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka, "", "", "", "", "", True)
+            Assert.IsType(Of DBNull)(_Vrednost("SELECT [BINARY] FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka))
+            ' A file still at its path is opened there, not read from the database.
+            Assert.Equal(sDatoteka, ExportFileSQL_KNJ._PreberiFileIzSQLServer(Path.Combine(Path.GetTempPath, "v16ni.txt"), sDatoteka, False))
+        Finally
+            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            File.Delete(sDatoteka)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Tecaji_SeznamZDvemaValutamaDaVrsticiTecaj()
+        Baza._Zacni()
+        Dim sDatum As String = Format(Now.Date, "yyyyMMdd")
+        Dim sSeznam As String = Path.Combine(Path.GetTempPath, "v16tecajnica.xml")
+        File.WriteAllText(sSeznam, "<DtecBS xmlns=""http://www.bsi.si""><tecajnica datum=""" & Format(Now.Date, "yyyy-MM-dd") & """>" &
+            "<tecaj oznaka=""USD"" sifra=""840"">1.0512</tecaj><tecaj oznaka=""CHF"" sifra=""756"">0,9378</tecaj>" &
+            "<tecaj oznaka=""JPY"" sifra=""392"">161.42</tecaj></tecajnica></DtecBS>")
+        Dim sNaslov As String = CynoTia.My.MySettings.Default.TecajnicaURL
+        CynoTia.My.MySettings.Default.TecajnicaURL = New Uri(sSeznam).AbsoluteUri
+        Try
+            AppVars._MDIParent._IzvediMeni("TECAJIINTERNET")
+            ' Run twice: a rate is replaced, not added again; JPY is not in VALUTA.
+            AppVars._MDIParent._IzvediMeni("TECAJIINTERNET")
+            Assert.Equal(2, CInt(_Vrednost("SELECT COUNT(*) FROM TECAJ WHERE DATUM=@p0", sDatum)))
+            Assert.Equal(1.0512D, CDec(_Vrednost("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='USD' AND DATUM=@p0", sDatum)))
+            Assert.Equal(0.9378D, CDec(_Vrednost("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='CHF' AND DATUM=@p0", sDatum)))
+        Finally
+            CynoTia.My.MySettings.Default.TecajnicaURL = sNaslov
+            _Vrednost("DELETE FROM TECAJ WHERE DATUM=@p0", sDatum)
+            File.Delete(sSeznam)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Tecaj_SeznamIzMenijaInNovTecajSF4()
+        Baza._Zacni()
+        Dim sGlave As String = ""
+        Dim nVrstic As Integer = -1
+        _VModalnem(Of SplosnaGrid)(Sub(frm)
+                                       sGlave = String.Join(",", frm._objDataGridView.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
+                                       ' F4 on the grid, as the user presses it: a new rate on a new date, saved.
+                                       _PritisniNapise("DATUM", "02.01.2020", "Shrani")
+                                       frm.GetType.GetMethod("_objDataGridView_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {frm._objDataGridView, New KeyEventArgs(Keys.F4)})
+                                       nVrstic = frm._objTmpDT.Select("DATUM='2020-01-02'").Length
+                                   End Sub)
+        Try
+            AppVars._MDIParent._IzvediMeni("TECAJ")
+            Assert.Equal("Datum,Valuta,Enota,Srednji tečaj,Ključ", sGlave)
+            Assert.Equal(1, nVrstic)
+            Assert.Equal(1, CInt(_Vrednost("SELECT COUNT(*) FROM TECAJ WHERE DATUM='20200102'")))
+        Finally
+            _Vrednost("DELETE FROM TECAJ WHERE DATUM='20200102'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Pomoc_PrikazeBesediloPomociGlavnegaOkna()
+        Baza._Zacni()
+        Dim sBesedilo As String = ""
+        _VModalnem(Of SplosnaRTF)(Sub(frm) sBesedilo = _Besedila(frm))
+        AppVars._MDIParent._IzvediMeni("POMOC")
+        Assert.Contains("Ukaze izberete v meniju glavnega okna", sBesedilo)
+    End Sub
+
+    <Fact>
+    Public Sub Nadgradnja_SeUstaviPriPreverjanjuLicenceInNeSpremeniNicesar()
+        Baza._Zacni()
+        Dim bOkno As Boolean = False
+        Dim objUra As New Timer With {.Interval = 200}
+        AddHandler objUra.Tick, Sub()
+                                    For Each frm As Form In Application.OpenForms
+                                        If frm.Modal Then bOkno = True : frm.Close()
+                                    Next
+                                End Sub
+        objUra.Start()
+        AppVars._MDIParent._IzvediMeni("NADGRADI")
+        Application.DoEvents()
+        objUra.Stop()
+        Assert.False(bOkno)
+        Assert.Equal(CDate("2026-01-01"), CDate(_Vrednost("SELECT ZAD_NADGRADNJA FROM PROGINF")))
+        Assert.Equal(0, CInt(_Vrednost("SELECT COUNT(*) FROM NADGRADI WHERE DATUM_CEKIRANJA IS NOT NULL OR ZACETEK_NALAGANJA IS NOT NULL OR SPOROCILO_LOG IS NOT NULL")))
+        ' The licence code decodes to nothing: its last three characters are no user code.
+        Assert.Equal("", New Encription()._Decrypt(CStr(_Vrednost("SELECT SIFRA FROM PROGINF"))))
+    End Sub
+
+    <Fact>
+    Public Sub Zip_ArhivSeRazpakiraVEnakeBajte()
+        Dim sMapa As String = Path.Combine(Path.GetTempPath, "v16zip")
+        If Directory.Exists(sMapa) Then Directory.Delete(sMapa, True)
+        Directory.CreateDirectory(Path.Combine(sMapa, "nazaj"))
+        Dim aPrva() As Byte = Enumerable.Range(0, 5000).Select(Function(i) CByte((i * 31) Mod 256)).ToArray
+        Dim aDruga() As Byte = Text.Encoding.UTF8.GetBytes("Račun št. 1" & vbCrLf)
+        File.WriteAllBytes(Path.Combine(sMapa, "prva.bin"), aPrva)
+        File.WriteAllBytes(Path.Combine(sMapa, "druga.txt"), aDruga)
+        Try
+            ' Paths as the program builds them, with a backslash before the file name.
+            Dim sArhiv As String = sMapa & "\arhiv.zip"
+            Assert.True(ZipIxdero.Compress({sMapa & "\prva.bin", sMapa & "\druga.txt"}, sArhiv))
+            ZipIxdero.Uncompress(sArhiv, Path.Combine(sMapa, "nazaj") & "/")
+            Assert.Equal(aPrva, File.ReadAllBytes(Path.Combine(sMapa, "nazaj", "prva.bin")))
+            Assert.Equal(aDruga, File.ReadAllBytes(Path.Combine(sMapa, "nazaj", "druga.txt")))
+        Finally
+            Directory.Delete(sMapa, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Fifo_IzdajaPoPrvihPrejemih()
+        Baza._Zacni()
+        _Vrednost("UPDATE SKUPAJ SET FIFOCENA=0 WHERE SKLAD1='  3'")
+        AppVars._MDIParent._IzvediMeni("FIFO")
+        ' 10 at 5.00 and 10 at 5.50 received, 15 issued: (10*5.00 + 5*5.50)/15.
+        Assert.Equal(5.1667D, CDec(_Vrednost("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026N00000002'")))
+        Assert.Equal(5.5D, CDec(_Vrednost("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026D00000004'")))
+    End Sub
+
+    <Fact>
+    Public Sub Place_ObrazecIzSlovarjaZGumbi()
+        Baza._Zacni()
+        Dim sNaslov As String = "", sUre As String = "", sGumbi As String = ""
+        _VModalnem(Of OSSplosna)(Sub(frm)
+                                     sNaslov = frm.Text
+                                     sUre = mDic._VAR("URE", frm)
+                                     sGumbi = String.Join(",", frm.Controls.Find("Button", True).Select(Function(b) b.Text))
+                                 End Sub)
+        AppVars._MDIParent._IzvediMeni("PLACE")
+        Assert.Equal("Obračun plač", sNaslov)
+        Assert.Equal("168", sUre)
+        Assert.Equal("Izracun_place,Pregled,Zapri", sGumbi)
+    End Sub
+
+    <Fact>
+    Public Sub Prevod_IzSlovarjaInNeznanaBesedaSeVpise()
+        Baza._Zacni()
+        Dim sTip As String = AppVars._gsTipPrevoda
+        Try
+            AppVars._gsTipPrevoda = "EN"
+            Assert.Equal("Exchange rates", Prevodi._Prevedi("Tečajna lista"))
+            Assert.Equal("Exchange rates", Prevodi._Prevedi("&Tečajna lista"))
+            Assert.Equal("Tecaj v16", Prevodi._Prevedi("Tecaj v16"))
+            Assert.Equal("", _Vrednost("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Tecaj v16' AND TIP='EN'"))
+            Assert.Equal("Tečajna lista", Prevodi._Prevedi_VSlo("Exchange rates"))
+            AppVars._gsTipPrevoda = ""
+            Assert.Equal("Tečajna lista", Prevodi._Prevedi("Tečajna lista"))
+        Finally
+            AppVars._gsTipPrevoda = sTip
+            _Vrednost("DELETE FROM SLOVAR WHERE SLOBESEDA='Tecaj v16'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Saldakonti_OdprtePostavkeKupcaIzKnj()
+        Baza._Zacni()
+        Dim aVrstice As New List(Of String)
+        Dim objBeri As Action(Of SplosnaGrid) = Sub(frm)
+                                                     For Each r As DataRow In frm._objTmpDT.Rows
+                                                         aVrstice.Add(String.Join("|", r.ItemArray.Where(Function(o) TypeOf o Is String).Concat({CDec(r("Saldo")).ToString(Globalization.CultureInfo.InvariantCulture)})))
+                                                     Next
+                                                 End Sub
+        _VModalnem(objBeri)
+        Ostalo._Pregled_Saldakontov("K", "       1", True)
+        Assert.Equal({"12-000|26-0001|-0.25", "12-000|26-0003|0.37"}, aVrstice.ToArray)
+        aVrstice.Clear()
+        _VModalnem(objBeri)
+        Ostalo._Pregled_Saldakontov("D", "       2")
+        Assert.Equal({"22-000|-121.80"}, aVrstice.ToArray)
+    End Sub
+End Class
