@@ -64,11 +64,13 @@ Module AppVars
     ''' does the work; the cache is loaded on first use.
     ''' </summary>
     Public Function _VARGLOB(ByVal _sIme As String, ByVal sTipSpr As String, _
-                    Optional ByVal vVrednost As String = Nothing, Optional ByVal _default As Boolean = False) As String
+                    Optional ByVal vVrednost As String = Nothing, Optional ByVal _default As Boolean = False) As Object
         If _gobjGlobnNastDT Is Nothing Then
             _gobjGlobnNastDT = New DataTable
             mDic._MyFillDataTable(_gobjGlobnNastDT, "P", "select * from globnast ", 120)
         End If
+        ' An "L" setting is a Boolean, as its callers use it in Not/Or/If.
+        If sTipSpr = "L" Then Return CBool(Knjigovodstvo._VARGLOB_VRSTA(_sIme, sTipSpr, vVrednost, _default))
         Return Knjigovodstvo._VARGLOB_VRSTA(_sIme, sTipSpr, vVrednost, _default)
     End Function
 

@@ -140,7 +140,7 @@ Partial Module Exporti_KNJ
                     End If
 
                     .Draft = False
-                    If Not _VARGLOB("OFFICE2007", "L", Nothing, False) And Not _VARUserNast("OFFICE2007", "L") Then
+                    If Not _VARGLOB("OFFICE2007", "L", Nothing, False) And Not CBool(_VARUserNast("OFFICE2007", "L")) Then
                         .PaperSize = Microsoft.Office.Interop.Excel.XlPaperSize.xlPaperA4
                     End If
 

@@ -46,6 +46,8 @@ Public Class HiBrowsePreview
     End Sub
 
     Private Sub _objStran_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles _objStran.Paint
+        ' The whole page is drawn: libgdiplus misplaces a partial clip once the page unit changes.
+        e.Graphics.ResetClip()
         e.Graphics.PageUnit = GraphicsUnit.Millimeter
         e.Graphics.PageScale = _nPovecava
         HiBrowsePrint._NarisiStran(e.Graphics, _objMojDT, _nStran)
