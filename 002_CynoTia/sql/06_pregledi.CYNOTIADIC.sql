@@ -249,3 +249,36 @@ INSERT INTO GRUPEB (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT) VALUES
     ('F3_Stolpec', 1, 'SIFRA', 'Šifra', 80, 0),
     ('F3_Stolpec', 2, 'NAZIV', 'Naziv', 250, 0)
 GO
+-- P_KNJGRAF: the bookkeeping chart (Grafi._GrafiKnj, menu GRAFIKNJ): debit and credit of the
+-- journal (KNJ) by period for the accounts and year typed in; no check box, the PG row reads KNJ.
+IF OBJECT_ID('P_KNJGRAF') IS NULL
+CREATE TABLE P_KNJGRAF (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(254),
+    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
+    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
+    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
+    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
+    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
+    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+GO
+IF NOT EXISTS (SELECT * FROM P_KNJGRAF WHERE TIP = 'P_Forma')
+INSERT INTO P_KNJGRAF (TIP, ZAPST, OPIS, WIDTH, HEIGHT) VALUES
+    ('P_Forma', 1, 'Promet kontov po obdobjih', 560, 260)
+GO
+IF NOT EXISTS (SELECT * FROM P_KNJGRAF WHERE TIP = 'P_HiText')
+INSERT INTO P_KNJGRAF (TIP, ZAPST, DATAFIELD, OPIS, ALIGNMENT, [LEFT], [TOP], SIRINAOPISA, MAXDOLZINA, SIRINAOPISAPOLJA, NUMBERFORMAT, DEFAULTVREDNOST, SIFRANT, VRNIPOLJE, VRNIOPIS) VALUES
+    ('P_HiText', 1, 'k.Konto LIKE ''<<vrednost>>%''', 'Konto se začne z:', 0, 10, 1, 130, 8, NULL, NULL, NULL, NULL, NULL, NULL),
+    ('P_HiText', 2, 'k.Leto=<<vrednost>>', 'Leto:', 0, 10, 2, 130, 4, NULL, NULL, '<<LETOGK>>', NULL, NULL, NULL)
+GO
+IF NOT EXISTS (SELECT * FROM P_KNJGRAF WHERE TIP = 'P_Button')
+INSERT INTO P_KNJGRAF (TIP, ZAPST, OPIS) VALUES
+    ('P_Button', 1, 'Naprej'),
+    ('P_Button', 2, 'Prekini')
+GO
+IF NOT EXISTS (SELECT * FROM P_KNJGRAF WHERE TIP = 'PG')
+INSERT INTO P_KNJGRAF (TIP, ZAPST, OPIS, C_SELECT) VALUES
+    ('PG', 1, 'Promet kontov po obdobjih',
+     'SELECT k.Obdobje AS OBDOBJE, SUM(k.Breme) AS BREME, SUM(k.Dobro) AS DOBRO FROM KNJ k WHERE 1=1 <<pogoj>> GROUP BY k.Obdobje ORDER BY k.Obdobje')
+GO
+IF NOT EXISTS (SELECT * FROM MENU WHERE IME = 'GRAFIKNJ')
+INSERT INTO MENU VALUES ('GRAFIKNJ', 'Graf knjigovodstva', 'PREGLEDI', 6, '', 1, 0, 1, 0, 0)
+GO

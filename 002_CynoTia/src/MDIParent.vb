@@ -58,6 +58,7 @@ Public Class MDIParent
             Case "PRODAJAGRAFI" : Grafi._ProdajaGrafi("P_PRODAJEGRAF")
             Case "ZALOGAGRAFI" : Grafi._ZalogaGrafi("ZALOGAGRAF")
             Case "NABAVAGRAFI" : Grafi._NabavaGrafi("P_PREJEMMOPT")
+            Case "GRAFIKNJ" : Grafi._GrafiKnj("P_KNJGRAF")
             Case "TECAJIINTERNET" : mDic._TecajiINTERNET()
             Case "POMOC" : mDic._Pomoc("TDE", Me.Name, "")
             Case "NADGRADI" : Nadgradi._Nadgradi()
