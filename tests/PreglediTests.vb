@@ -1,0 +1,266 @@
+Imports CynoTia
+Imports System.IO
+Imports System.Text.RegularExpressions
+
+''' <summary>Dictionary reports, their exports, the charts and mailing a report as PDF (jobs 8-11).</summary>
+<Collection("Baza")>
+Public Class PreglediTests
+    Private Shared Sub _Izvedi(ByVal sSQL As String)
+        Using h As New HDABase("P", 120)
+            h._sSQL = sSQL
+            h._ExecuteStoredProcedure()
+        End Using
+    End Sub
+
+    ''' <summary>The text of each laid-out line of one kind, its cells joined by "|".</summary>
+    Private Shared Function _Vrstice(ByVal dt As DataTable, ByVal sStatus As String, Optional ByVal nStran As Integer = 0) As List(Of String)
+        Dim a As New List(Of String)
+        For Each dr As DataRow In dt.Select("Status='" & sStatus & "'" & If(nStran > 0, " and Page=" & nStran, ""))
+            Dim s As String = ""
+            For k As Integer = 1 To JeNul(dr("MaxCol"), 0)
+                s &= dr("Col" & k).ToString & "|"
+            Next
+            a.Add(s)
+        Next
+        Return a
+    End Function
+
+    ''' <summary>The conditions form of a report as the menu would show it, with typed values.</summary>
+    Private Shared Function _Pogoji(ByVal sDic As String, ByVal ParamArray aVrednosti() As String) As PreglediPogoji
+        Dim pg As New PreglediPogoji
+        pg._sTabelaDic = sDic
+        pg._Azuriraj()
+        For i As Integer = 0 To aVrednosti.Length - 1 Step 2
+            mDic._VAR(aVrednosti(i), pg, aVrednosti(i + 1))
+        Next
+        Return pg
+    End Function
+
+    ''' <summary>The text a PDFsharp file shows: its glyphs read back through the fonts' ToUnicode maps.</summary>
+    Private Shared Function _BesediloPdf(ByVal sDat As String) As String
+        Dim doc As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(sDat, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+        Dim aZnaki As New Dictionary(Of String, String), sVse As New Text.StringBuilder
+        For Each o As PdfSharp.Pdf.PdfObject In doc.Internals.GetAllObjects()
+            Dim d As PdfSharp.Pdf.PdfDictionary = TryCast(o, PdfSharp.Pdf.PdfDictionary)
+            If d Is Nothing OrElse d.Stream Is Nothing Then Continue For
+            Dim s As String = Text.Encoding.GetEncoding(28591).GetString(d.Stream.UnfilteredValue)
+            For Each m As Match In Regex.Matches(s, "<(\w{4})><\1><(\w{4})>")
+                aZnaki(m.Groups(1).Value) = ChrW(Convert.ToInt32(m.Groups(2).Value, 16))
+            Next
+            sVse.Append(s)
+        Next
+        Dim sb As New Text.StringBuilder
+        For Each m As Match In Regex.Matches(sVse.ToString, "<(\w+)> Tj")
+            For i As Integer = 0 To m.Groups(1).Value.Length - 4 Step 4
+                sb.Append(aZnaki(m.Groups(1).Value.Substring(i, 4)))
+            Next
+            sb.AppendLine()
+        Next
+        Return sb.ToString
+    End Function
+
+    ''' <summary>Starts as the program does, with its main window shown for the MDI children.</summary>
+    Private Shared Sub _Zacni()
+        Baza._Zacni()
+        AppVars._MDIParent.Show()
+    End Sub
+
+    Private Shared Function _ZadnjiPregled() As HiBrowsePreview
+        Return AppVars._MDIParent.MdiChildren.OfType(Of HiBrowsePreview).Last
+    End Function
+
+    Private Shared Function _TiskalniskiPosli() As Integer
+        Dim p As New Process With {.StartInfo = New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
+        p.Start()
+        Dim s As String = p.StandardOutput.ReadToEnd
+        p.WaitForExit()
+        Return s.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+    End Function
+
+    <Fact>
+    Public Sub Pregled_FromTheMenuShowsTheLaidOutRowsAndPrintsThem()
+        _Zacni()
+        _PritisniVDialogu("Button")
+        AppVars._MDIParent._IzvediMeni("P_SIFRBLAG")
+        Dim frm As HiBrowsePreview = _ZadnjiPregled()
+        Try
+            Dim dt As DataTable = frm._objMojDT
+            Assert.Equal("Pregled blaga", frm.Text)
+            Assert.Equal({"1|Vijak M8x40 pocinkan|KOS|PIS|0,50|90,00|45,00|", "2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|", "3|Servis orodja|URA|STO|35,00|0,00|0,00|"},
+                         _Vrstice(dt, "VRSTICA").ToArray)
+            Assert.Contains("Število artiklov:|3|||Skupaj:|140,00|690,00|", _Vrstice(dt, "KONEC"))
+            Assert.Contains("Pregled blaga|Stran:|1|", _Vrstice(dt, "FOOTER"))
+
+            Dim nPrej As Integer = _TiskalniskiPosli()
+            Dim p As New HiBrowsePrint With {._objMojDT = dt, ._sOrientation = frm._sOrientation, ._sTabelaDic = frm._sTabelaDic}
+            p._objBindingSource1.DataSource = dt
+            p.Tiskaj("PDF")
+            Assert.Equal(nPrej + 1, _TiskalniskiPosli())
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Pregled_ConditionsMakeTheWhereAndTheOrderOfTheRows()
+        Baza._Zacni()
+        Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG", "b.GRUPA='<<vrednost>>'", "ORO"))
+        Assert.Equal({"2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").ToArray)
+        Assert.Contains("Grupa:|ORO|Naziv vsebuje:||", _Vrstice(iz._objHiBrowseDT, "HEADER1"))
+
+        Dim pg As PreglediPogoji = _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "o")
+        For Each c As CheckBox In _Vsi(pg).OfType(Of CheckBox)
+            c.Checked = (c.Text = "Samo artikli z zalogo")
+        Next
+        _Vsi(pg).OfType(Of RadioButton).Single(Function(r) r.Text = "Nazivu").Checked = True
+        iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
+        Assert.Equal({"Kladivo 500 g", "Vijak M8x40 pocinkan"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
+        Assert.Contains("Število artiklov:|2|||Skupaj:|140,00|690,00|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
+    End Sub
+
+    Private Shared Function _Vsi(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(_Vsi(x)))
+    End Function
+
+    <Fact>
+    Public Sub Pregled_LongReportBreaksPagesUnderTheFooterAndRepeatsTheHeader()
+        Baza._Zacni()
+        _Izvedi("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
+        For i As Integer = 1 To 90
+            _Izvedi("INSERT INTO BLAGO (SIFRABLAGA, NAZIV, ME, GRUPA, CENIK1, AKTIVNA) VALUES ('TPRELOM" & i.ToString("000") & "', 'Prelomni artikel " & i & "', 'KOS', 'PIS', 1, 1)")
+        Next
+        Try
+            Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "Prelomni"))
+            Dim dt As DataTable = iz._objHiBrowseDT
+            Dim nStrani As Integer = dt.Compute("max(Page)", "")
+            Assert.True(nStrani >= 2)
+            Assert.Equal(90, dt.Select("Status='VRSTICA'").Length)
+            For nStran As Integer = 1 To nStrani
+                Dim nNoga As Single = dt.Compute("min(CurrentY)", "Status='FOOTER' and Page=" & nStran)
+                Assert.True(dt.Select("Status='VRSTICA' and Page=" & nStran).Length > 0)
+                Assert.All(dt.Select("Status IN ('VRSTICA','KONEC') and Page=" & nStran), Sub(dr) Assert.True(dr("CurrentY") + dr("MaxHeight") <= nNoga))
+                Assert.Contains("Pregled blaga|Stran:|" & nStran & "|", _Vrstice(dt, "FOOTER", nStran))
+                If nStran > 1 Then Assert.Contains("Šifra|Naziv|EM|Grupa|Cena|Zaloga|Vrednost|", _Vrstice(dt, "HEADERN", nStran))
+            Next
+        Finally
+            _Izvedi("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Izvoz_EveryFormatHoldsTheReportsCells()
+        Baza._Zacni()
+        Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG"))
+        Dim dt As DataTable = iz._objHiBrowseDT
+        Dim sDat As String = Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG")
+        Dim sRtfTabela As String = Path.Combine(CurDir, "T_HRTF" & AppVars._gsUporabnik & ".rtf")
+        Try
+            Exporti_KNJ._CreateExcelFile(sDat, dt)
+            Assert.Contains("=""Vijak M8x40 pocinkan""", File.ReadAllText(sDat & ".xls"))
+            _PritisniVDialogu("_YesButton")
+            Exporti_KNJ._IzvozExcel(sDat, dt, "", 0.76, "P_SIFRBLAG", Nothing, False)
+            Assert.Contains("<td>Kladivo 500 g</td><td>KOS</td><td>ORO</td><td>12.90</td><td>50.00</td><td>645.00</td>", File.ReadAllText(sDat & ".xls"))
+            Exporti_KNJ._WordRTF_Table(sDat & ".rtf", dt)
+            Assert.Contains("Servis orodja", File.ReadAllText(sRtfTabela, Text.Encoding.Default))
+            Exporti_KNJ._WordRTF(sDat & ".rtf", dt)
+            Assert.Contains("Servis orodja", File.ReadAllText(Path.Combine(AppVars._gsPotDoIzpisov, "T_HRTF" & AppVars._gsUporabnik & ".rtf"), Text.Encoding.Default))
+            Exporti_KNJ._IzvozWordPredogled(sDat, dt)
+            Assert.Contains("Kladivo 500 g", File.ReadAllText(sDat & ".doc"))
+            Exporti_KNJ._IzvozHTML(sDat, dt)
+            Assert.Contains("645,00", File.ReadAllText(sDat & ".HTML"))
+            Exporti_KNJ._izvozPDF(sDat & ".pdf", dt, False)
+            Dim sPdf As String = _BesediloPdf(sDat & ".pdf")
+            For Each s As String In {"PREGLED BLAGA", "Vijak M8x40 pocinkan", "645,00", "690,00"}
+                Assert.Contains(s, sPdf)
+            Next
+            Exporti_KNJ._izvozPDF_ANSI(sDat & "_ANSI.pdf", dt, False)
+            Assert.Contains("(Vijak M8x40 pocinkan) Tj", File.ReadAllText(sDat & "_ANSI.pdf"))
+        Finally
+            File.Delete(sRtfTabela)
+        End Try
+    End Sub
+
+    Private Shared Function _Graf() As GrafiForma
+        Return AppVars._MDIParent.MdiChildren.OfType(Of GrafiForma).Last
+    End Function
+
+    <Fact>
+    Public Sub Graf_FromTheMenuChartsTheSalesByMonth()
+        _Zacni()
+        _PritisniVDialogu("Button")
+        AppVars._MDIParent._IzvediMeni("PRODAJAGRAFI")
+        Dim frm As GrafiForma = _Graf()
+        Try
+            Dim c As ZedGraph.CurveItem = frm.ZedGraphControl1.GraphPane.CurveList.Single
+            Assert.Equal("PRODAJA", c.Label.Text)
+            Assert.Equal({"2", "3", "4", "5"}, frm.ZedGraphControl1.GraphPane.XAxis.Scale.TextLabels)
+            Assert.Equal({164.5, 116.1, 50, 25.8}, Enumerable.Range(0, c.Points.Count).Select(Function(i) Math.Round(c.Points(i).Y, 2)).ToArray)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Graf_ASecondTextColumnNamesTheSeries()
+        _Zacni()
+        Dim frm As New GrafiForma With {._sTabelaDic = "P_PRODAJEGRAF", ._bPoPosolovalncah = True, ._sWhere = " and s.DATUM>='20260401'"}
+        frm.Show()
+        Try
+            Dim p As ZedGraph.GraphPane = frm.ZedGraphControl1.GraphPane
+            Assert.Equal({"4", "5"}, p.XAxis.Scale.TextLabels)
+            Dim aVrste As Dictionary(Of String, Double()) = p.CurveList.ToDictionary(Function(c) c.Label.Text, Function(c) {c.Points(0).Y, Math.Round(c.Points(1).Y, 2)})
+            Assert.Equal(2, aVrste.Count)
+            Assert.Equal({0.0, 25.8}, aVrste("Glavno skladišče"))
+            Assert.Equal({50.0, 0.0}, aVrste("Skladišče Maribor"))
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Graf_BookkeepingChartFromTheMenuTakesTheWorkingYear()
+        _Zacni()
+        _PritisniVDialogu("Button")
+        AppVars._MDIParent._IzvediMeni("GRAFIKNJ")
+        Dim frm As GrafiForma = _Graf()
+        Try
+            Dim p As ZedGraph.GraphPane = frm.ZedGraphControl1.GraphPane
+            Assert.Equal({"BREME", "DOBRO"}, p.CurveList.Select(Function(c) c.Label.Text).ToArray)
+            Assert.Matches("^ and +k\.Leto=" & AppVars._gsLetoGK & " *$", frm._sWhere)
+            Dim nBreme As Double
+            Using h As New HDABase("P", 120)
+                h._sSQL = "SELECT SUM(Breme) FROM KNJ WHERE Leto=" & AppVars._gsLetoGK
+                h._OpenConnection()
+                h._InitializeCommand()
+                nBreme = h._cobjComm.ExecuteScalar
+            End Using
+            Assert.Equal(nBreme, Enumerable.Range(0, p.CurveList(0).Points.Count).Sum(Function(i) p.CurveList(0).Points(i).Y), 2)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Posta_MailsTheReportAsPdfThroughOutlookAndThroughMapi()
+        _Zacni()
+        _PritisniVDialogu("Button")
+        AppVars._MDIParent._IzvediMeni("P_SIFRBLAG")
+        Dim frm As HiBrowsePreview = _ZadnjiPregled()
+        Dim sMapa As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "outbox")
+        Directory.CreateDirectory(sMapa)
+        Try
+            For Each sOutlook As String In {"1", "0"}
+                _Izvedi("UPDATE NASTAVITVE SET VREDNOST='" & sOutlook & "' WHERE UPORABNIK='" & AppVars._gsUporabnik & "' AND SPREMENLJIVKA='OFFICEOUTLOOK'")
+                Dim aPrej As String() = Directory.GetFiles(sMapa, "*.eml")
+                frm.ToolStripButton2.PerformClick()
+                Dim sPosta As String = File.ReadAllText(Directory.GetFiles(sMapa, "*.eml").Except(aPrej).Single)
+                Assert.Contains("Subject: P_SIFRBLAG" & AppVars._gsUporabnik, sPosta)
+                Assert.Contains("filename=P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf", sPosta)
+            Next
+            Assert.Contains("Vijak M8x40 pocinkan", _BesediloPdf(Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf")))
+        Finally
+            _Izvedi("UPDATE NASTAVITVE SET VREDNOST='1' WHERE UPORABNIK='" & AppVars._gsUporabnik & "' AND SPREMENLJIVKA='OFFICEOUTLOOK'")
+            frm.Close()
+        End Try
+    End Sub
+End Class
