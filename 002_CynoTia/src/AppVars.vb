@@ -69,9 +69,10 @@ Module AppVars
             _gobjGlobnNastDT = New DataTable
             mDic._MyFillDataTable(_gobjGlobnNastDT, "P", "select * from globnast ", 120)
         End If
+        Dim s As String = Knjigovodstvo._VARGLOB_VRSTA(_sIme, sTipSpr, vVrednost, _default)
         ' An "L" setting is a Boolean, as its callers use it in Not/Or/If.
-        If sTipSpr = "L" Then Return CBool(Knjigovodstvo._VARGLOB_VRSTA(_sIme, sTipSpr, vVrednost, _default))
-        Return Knjigovodstvo._VARGLOB_VRSTA(_sIme, sTipSpr, vVrednost, _default)
+        If sTipSpr = "L" AndAlso s <> "" Then Return CBool(s)
+        Return s
     End Function
 
 End Module
