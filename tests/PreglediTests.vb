@@ -69,12 +69,13 @@ Public Class PreglediTests
         Return AppVars._MDIParent.MdiChildren.OfType(Of HiBrowsePreview).Last
     End Function
 
-    Private Shared Function _TiskalniskiPosli() As Integer
+    ''' <summary>The number of the last job the printer "PDF" (cups-pdf) was given.</summary>
+    Private Shared Function _ZadnjiPosel() As Integer
         Dim p As New Process With {.StartInfo = New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
         p.Start()
         Dim s As String = p.StandardOutput.ReadToEnd
         p.WaitForExit()
-        Return s.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+        Return Regex.Matches(s, "^PDF-(\d+)", RegexOptions.Multiline).Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).DefaultIfEmpty(0).Max
     End Function
 
     <Fact>
@@ -91,11 +92,11 @@ Public Class PreglediTests
             Assert.Contains("Število artiklov:|3|||Skupaj:|140,00|690,00|", _Vrstice(dt, "KONEC"))
             Assert.Contains("Pregled blaga|Stran:|1|", _Vrstice(dt, "FOOTER"))
 
-            Dim nPrej As Integer = _TiskalniskiPosli()
+            Dim nPrej As Integer = _ZadnjiPosel()
             Dim p As New HiBrowsePrint With {._objMojDT = dt, ._sOrientation = frm._sOrientation, ._sTabelaDic = frm._sTabelaDic}
             p._objBindingSource1.DataSource = dt
             p.Tiskaj("PDF")
-            Assert.Equal(nPrej + 1, _TiskalniskiPosli())
+            Assert.True(_ZadnjiPosel() > nPrej)
         Finally
             frm.Close()
         End Try
