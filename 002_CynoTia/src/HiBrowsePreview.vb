@@ -50,6 +50,8 @@ Public Class HiBrowsePreview
         e.Graphics.ResetClip()
         e.Graphics.PageUnit = GraphicsUnit.Millimeter
         e.Graphics.PageScale = _nPovecava
+        ' libgdiplus leaves the page scale out of lines and fills: there the zoom goes into the transform.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.ScaleTransform(_nPovecava, _nPovecava)
         HiBrowsePrint._NarisiStran(e.Graphics, _objMojDT, _nStran)
     End Sub
 
