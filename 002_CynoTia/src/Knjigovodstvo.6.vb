@@ -63,8 +63,8 @@ Partial Module Knjigovodstvo
             ' These settings are only moved forward. A value that sorts before Leto_00 is
             ' replaced, for example "2023_12" becomes "2024_00", and a value at or past it is left
             ' alone.
-            If _NastNaziva("BERI", "ZAKLENIDK", "", "") < Leto & "_00" Then _NastNaziva("PISI", "ZAKLENIDK", Leto & "_00", "")
-            If _NastNaziva("BERI", "ZAKLENIGK", "", "") < Leto & "_00" Then _NastNaziva("PISI", "ZAKLENIGK", Leto & "_00", "")
+            If _NastNaziva("BERI", "ZAKLENIDK", "", "") < Leto & "_00" Then _NastNaziva("PISI", "ZAKLENIDK", "", Leto & "_00")
+            If _NastNaziva("BERI", "ZAKLENIGK", "", "") < Leto & "_00" Then _NastNaziva("PISI", "ZAKLENIGK", "", Leto & "_00")
 
             Using cSQL As New HDABase("P", 120)
                 ' NULL Projekt and Deviza become '' across all of knj before the grouping steps.
