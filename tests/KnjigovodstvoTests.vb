@@ -275,6 +275,17 @@ Public Class KnjigovodstvoTests
         Dim frm As Form = Application.OpenForms.OfType(Of Virmani).Single
         Dim objMreza As DataGridView = frm.Controls.Find("_objDataGridView", True)(0)
         Assert.Equal(2, objMreza.RowCount)
+        ' The dictionary's nine columns, not all the table's.
+        Assert.Equal(9, objMreza.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible))
+        ' Popravi edits the current order in the dictionary's editor.
+        Try
+            _Odgovori("VREDNOST|125", "Shrani")
+            _Gumb(frm, "Popravi").PerformClick()
+            Assert.Equal(125D, CDec(_Sql("SELECT Vrednost FROM VIRMANI WHERE ZapSt=1")))
+            Assert.Equal(125D, CDec(CType(objMreza.Rows(0).DataBoundItem, DataRowView)("Vrednost")))
+        Finally
+            _Sql("UPDATE VIRMANI SET Vrednost=@p0 WHERE ZapSt=1", 122)
+        End Try
         frm.Close()
 
         _Meni("KOMPENZACIJE")

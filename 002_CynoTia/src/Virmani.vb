@@ -7,12 +7,14 @@ Public Class Virmani
     Inherits SplosnaGrid
 
     Public Sub _Virmani()
-        If Not Me.Visible Then
-            _sTabelaDic = "VIRMANI"
-            _Prikazi()
-        End If
         Me.Show()
         Me.Activate()
+    End Sub
+
+    ' Built on Load, when the grid can bind, so the dictionary's columns replace the table's.
+    Private Sub Virmani_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        _sTabelaDic = "VIRMANI"
+        _Prikazi()
     End Sub
 
     Protected Overrides Sub _Izberi()
