@@ -404,7 +404,7 @@ INSERT INTO NAZIVI (TIP, ZAPST, DATAFIELD, OPIS, ALIGNMENT, [LEFT], [TOP], SIRIN
     ('P_HiText', 8, 'TEL', 'Telefon:', 0, 10, 8, 160, 16, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL),
     ('P_HiText', 9, 'EMAIL', 'E-pošta:', 0, 10, 9, 160, 40, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL),
     ('P_HiText', 10, 'RACUN', 'Transakcijski račun:', 0, 10, 10, 160, 20, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL),
-    ('P_HiText', 11, 'MES_ZAVEZANEC', 'Mesecev v davčnem obdobju:', 0, 10, 11, 160, 1, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL),
+    ('P_HiText', 11, 'MES_ZAVEZANEC', 'Mesecev obdobja DDV:', 0, 10, 11, 160, 1, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL),
     ('P_HiText', 12, 'ELEKT_PR', 'E-pošta za e-račune:', 0, 10, 12, 160, 50, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, NULL)
 GO
 IF NOT EXISTS (SELECT * FROM NAZIVI WHERE TIP = 'P_Button')
