@@ -4,43 +4,55 @@ Imports CynoTia
 ''' puts back what it changed in the shared database.</summary>
 <Collection("Baza")>
 Public Class KnjigovodstvoTests
+    Private _objUra As Timer
+    Private _aKoraki() As String
+    Private _nKorak As Integer
+
     ''' <summary>Answers the next modal dialogs in order: "field|value" types into a field of the
     ''' dialog, "=text" answers an InputBox (its OK is the AcceptButton), "<zapri>" closes a dialog
     ''' without buttons, anything else presses the button of that name or caption.</summary>
     Private Sub _Odgovori(ByVal ParamArray aKoraki() As String)
+        _aKoraki = aKoraki
+        _nKorak = 0
         If aKoraki.Length = 0 Then Exit Sub
-        Dim n As Integer = 0
-        Dim objUra As New Timer With {.Interval = 300}
-        AddHandler objUra.Tick,
-            Sub()
-                Dim frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
-                If frm Is Nothing Then Exit Sub
-                Do While n < aKoraki.Length AndAlso aKoraki(n).Contains("|")
-                    Dim a() As String = aKoraki(n).Split("|"c)
-                    mDic._VAR(a(0), frm, a(1))
-                    n += 1
-                Loop
-                Dim s As String = aKoraki(n)
-                Dim objGumb As IButtonControl = Nothing
-                If s = "<zapri>" Then
-                    n += 1
-                    If n = aKoraki.Length Then objUra.Stop()
-                    frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
-                    Exit Sub
-                ElseIf s.StartsWith("=") Then
-                    Dim aBesedilo() As TextBox = frm.Controls.OfType(Of TextBox).ToArray
-                    If frm.AcceptButton Is Nothing OrElse aBesedilo.Length <> 1 Then Exit Sub
-                    aBesedilo(0).Text = s.Substring(1)
-                    objGumb = frm.AcceptButton
-                Else
-                    objGumb = _Gumb(frm, s)
-                    If objGumb Is Nothing Then Exit Sub
-                End If
-                n += 1
-                If n = aKoraki.Length Then objUra.Stop()
-                frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
-            End Sub
-        objUra.Start()
+        _objUra = New Timer With {.Interval = 300}
+        AddHandler _objUra.Tick, AddressOf _Korak
+        _objUra.Start()
+    End Sub
+
+    Private Sub _Korak(ByVal sender As Object, ByVal e As EventArgs)
+        Dim frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+        If frm Is Nothing Then Exit Sub
+        Do While _nKorak < _aKoraki.Length AndAlso _aKoraki(_nKorak).Contains("|")
+            Dim a() As String = _aKoraki(_nKorak).Split("|"c)
+            mDic._VAR(a(0), frm, a(1))
+            _nKorak += 1
+        Loop
+        Dim s As String = _aKoraki(_nKorak)
+        Dim objGumb As IButtonControl = Nothing
+        If s = "<zapri>" Then
+            _nKorak += 1
+            If _nKorak = _aKoraki.Length Then _objUra.Stop()
+            frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
+            Exit Sub
+        ElseIf s.StartsWith("=") Then
+            Dim aBesedilo() As TextBox = frm.Controls.OfType(Of TextBox).ToArray
+            If frm.AcceptButton Is Nothing OrElse aBesedilo.Length <> 1 Then Exit Sub
+            aBesedilo(0).Text = s.Substring(1)
+            objGumb = frm.AcceptButton
+        Else
+            objGumb = _Gumb(frm, s)
+            If objGumb Is Nothing Then Exit Sub
+        End If
+        _nKorak += 1
+        If _nKorak = _aKoraki.Length Then _objUra.Stop()
+        frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
+    End Sub
+
+    ''' <summary>Every answer was given: each dialog the test expected did come up.</summary>
+    Private Sub _Odgovorjeno()
+        If _objUra IsNot Nothing Then _objUra.Stop()
+        Assert.Equal(_aKoraki.Length, _nKorak)
     End Sub
 
     Private Function _Gumb(ByVal objStars As Control, ByVal s As String) As Button
@@ -70,6 +82,7 @@ Public Class KnjigovodstvoTests
         AppVars._MDIParent.Show()
         _Odgovori(aKoraki)
         AppVars._MDIParent._IzvediMeni(sIme)
+        _Odgovorjeno()
     End Sub
 
     Private Function _Predogled() As HiBrowsePreview
@@ -126,15 +139,18 @@ Public Class KnjigovodstvoTests
         Assert.Equal(513D, CDec(_Sql("SELECT Vrednost FROM IzpBilance001 WHERE AOP=50")))
         Assert.Equal(2187D, CDec(_Sql("SELECT Vrednost FROM IzpBilance001 WHERE AOP=60")))
 
-        ' A formula naming a line that is not there stops with a message.
+        ' A formula naming a line that is not there stops with a message ("AOP 99 manjka."), before
+        ' the closing "končano" one.
         _Sql("INSERT INTO KREIRAJBIL (Sifra, Skupina, Besedilo, OdKonto, DoKonto, AOP, Formula, Sistem) VALUES (@p0, '', 'Napaka', '-', '-', 70, 'A099*2', '')", 1)
         Try
-            _Meni("P_IZPBILANCE", "Naprej", "_OKButton", "_OKButton")
+            _Meni("P_IZPBILANCE", "Naprej", "_OKButton")
             _Predogled()
         Finally
             _Sql("DELETE FROM KREIRAJBIL WHERE Sifra=@p0 AND AOP=70", 1)
         End Try
-        Assert.Equal(0D, CDec(_Sql("SELECT Vrednost FROM IzpBilance001 WHERE AOP=70")))
+        ' The formula lines after it (by AOP, from the top) were left at 0.
+        Assert.Equal(0D, CDec(_Sql("SELECT Vrednost FROM IzpBilance001 WHERE AOP=60")))
+        Assert.Equal(5000D, CDec(_Sql("SELECT Vrednost FROM IzpBilance001 WHERE AOP=10")))
     End Sub
 
     <Fact>
@@ -170,6 +186,7 @@ Public Class KnjigovodstvoTests
             Assert.Equal("2026_00", Knjigovodstvo._NastNaziva("BERI", "ZAKLENIGK", "", ""))
             _Odgovori("_OKButton")
             Assert.False(Knjigovodstvo._KontrolaLetaGlavna(2025, 12))
+            _Odgovorjeno()
             Assert.True(Knjigovodstvo._KontrolaLetaGlavna(2026, 1))
 
             ' A second run finds the opening and stops.
@@ -281,6 +298,7 @@ Public Class KnjigovodstvoTests
         Try
             _Odgovori("VREDNOST|125", "Shrani")
             _Gumb(frm, "Popravi").PerformClick()
+            _Odgovorjeno()
             Assert.Equal(125D, CDec(_Sql("SELECT Vrednost FROM VIRMANI WHERE ZapSt=1")))
             Assert.Equal(125D, CDec(CType(objMreza.Rows(0).DataBoundItem, DataRowView)("Vrednost")))
         Finally
