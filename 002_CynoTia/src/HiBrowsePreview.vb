@@ -46,8 +46,12 @@ Public Class HiBrowsePreview
     End Sub
 
     Private Sub _objStran_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles _objStran.Paint
+        ' The whole page is drawn: libgdiplus misplaces a partial clip once the page unit changes.
+        e.Graphics.ResetClip()
         e.Graphics.PageUnit = GraphicsUnit.Millimeter
         e.Graphics.PageScale = _nPovecava
+        ' libgdiplus leaves the page scale out of lines and fills: there the zoom goes into the transform.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.ScaleTransform(_nPovecava, _nPovecava)
         HiBrowsePrint._NarisiStran(e.Graphics, _objMojDT, _nStran)
     End Sub
 

@@ -58,6 +58,7 @@ Public Class MDIParent
             Case "PRODAJAGRAFI" : Grafi._ProdajaGrafi("P_PRODAJEGRAF")
             Case "ZALOGAGRAFI" : Grafi._ZalogaGrafi("ZALOGAGRAF")
             Case "NABAVAGRAFI" : Grafi._NabavaGrafi("P_PREJEMMOPT")
+            Case "GRAFIKNJ" : Grafi._GrafiKnj("P_KNJGRAF")
             Case "TECAJ", "CS_TECAJCARINSKI" : mDic._Tecaj(_sIme.ToUpper, New KeyEventArgs(Keys.F3))
             Case "TECAJIINTERNET" : mDic._TecajiINTERNET()
             Case "POMOC" : mDic._Pomoc("TDE", Me.Name, "")
