@@ -98,3 +98,7 @@ GO
 IF NOT EXISTS (SELECT * FROM APLIKACIJE)
 INSERT INTO APLIKACIJE (IMEDATOTEKE, TIPBAZE, DATUM_NALAGANJA, BINARNO) VALUES ('CynoTia.exe', 'TDE', '20261201', NULL)
 GO
+-- The menu items added in 09_ostalo.CYNOTIADIC.sql, in English too.
+IF NOT EXISTS (SELECT * FROM SLOVAR WHERE TIP = 'EN' AND SLOBESEDA = 'Carinski tečaji' AND PREBESEDA <> '')
+INSERT INTO SLOVAR (SLOBESEDA, TIP, PREBESEDA) VALUES ('Carinski tečaji', 'EN', 'Customs rates'), ('Shrani datoteko na server', 'EN', 'Store a file on the server')
+GO
