@@ -107,9 +107,11 @@ Public Class OstaloTests
     <Fact>
     Public Sub Tecaji_SeznamZDvemaValutamaDaVrsticiTecaj()
         Baza._Zacni()
-        Dim sDatum As String = Format(Now.Date, "yyyyMMdd")
+        ' A day of this year that the seed has no rates for (the import takes this year and the last).
+        Dim dDan As New Date(Now.Year, 1, 2)
+        Dim sDatum As String = Format(dDan, "yyyyMMdd")
         Dim sSeznam As String = Path.Combine(Path.GetTempPath, "v16tecajnica.xml")
-        File.WriteAllText(sSeznam, "<DtecBS xmlns=""http://www.bsi.si""><tecajnica datum=""" & Format(Now.Date, "yyyy-MM-dd") & """>" &
+        File.WriteAllText(sSeznam, "<DtecBS xmlns=""http://www.bsi.si""><tecajnica datum=""" & Format(dDan, "yyyy-MM-dd") & """>" &
             "<tecaj oznaka=""USD"" sifra=""840"">1.0512</tecaj><tecaj oznaka=""CHF"" sifra=""756"">0,9378</tecaj>" &
             "<tecaj oznaka=""JPY"" sifra=""392"">161.42</tecaj></tecajnica></DtecBS>")
         Dim sNaslov As String = CynoTia.My.MySettings.Default.TecajnicaURL
@@ -162,6 +164,7 @@ Public Class OstaloTests
     <Fact>
     Public Sub Nadgradnja_SeUstaviPriPreverjanjuLicenceInNeSpremeniNicesar()
         Baza._Zacni()
+        Dim sProginf As String = CStr(_Vrednost("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF"))
         Dim bOkno As Boolean = False
         Dim objUra As New Timer With {.Interval = 200}
         AddHandler objUra.Tick, Sub()
@@ -174,7 +177,7 @@ Public Class OstaloTests
         Application.DoEvents()
         objUra.Stop()
         Assert.False(bOkno)
-        Assert.Equal(CDate("2026-01-01"), CDate(_Vrednost("SELECT ZAD_NADGRADNJA FROM PROGINF")))
+        Assert.Equal(sProginf, CStr(_Vrednost("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF")))
         Assert.Equal(0, CInt(_Vrednost("SELECT COUNT(*) FROM NADGRADI WHERE DATUM_CEKIRANJA IS NOT NULL OR ZACETEK_NALAGANJA IS NOT NULL OR SPOROCILO_LOG IS NOT NULL")))
         ' The licence code decodes to nothing: its last three characters are no user code.
         Assert.Equal("", New Encription()._Decrypt(CStr(_Vrednost("SELECT SIFRA FROM PROGINF"))))
