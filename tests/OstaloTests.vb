@@ -105,6 +105,30 @@ Public Class OstaloTests
     End Sub
 
     <Fact>
+    Public Sub Datoteka_ZeShranjenaOstaneBrezPotrditveInBrisiJoOdstrani()
+        Baza._Zacni()
+        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "v16brisi.txt")
+        File.WriteAllText(sDatoteka, "prva")
+        Try
+            ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka)
+            File.WriteAllText(sDatoteka, "druga različica")
+            ' Stored again: No keeps the stored file.
+            _PritisniNapise("PATH", sDatoteka, "Naprej", "Prekini")
+            _PritisniVDialogu("_NoButton", "_OKButton")
+            AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
+            Assert.Equal(4, CInt(_Vrednost("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+            ' Briši, confirmed, removes it.
+            _PritisniNapise("PATH", sDatoteka, "Briši")
+            _PritisniVDialogu("_YesButton")
+            AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
+            Assert.Equal(0, CInt(_Vrednost("SELECT COUNT(*) FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+        Finally
+            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            File.Delete(sDatoteka)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Tecaji_SeznamZDvemaValutamaDaVrsticiTecaj()
         Baza._Zacni()
         ' A day of this year that the seed has no rates for (the import takes this year and the last).
@@ -144,7 +168,7 @@ Public Class OstaloTests
                                    End Sub)
         Try
             AppVars._MDIParent._IzvediMeni("TECAJ")
-            Assert.Equal("Datum,Valuta,Enota,Srednji tečaj,Ključ", sGlave)
+            Assert.Equal("Datum,Valuta,Enota,Srednji tečaj", sGlave)
             Assert.Equal(1, nVrstic)
             Assert.Equal(1, CInt(_Vrednost("SELECT COUNT(*) FROM TECAJ WHERE DATUM='20200102'")))
         Finally

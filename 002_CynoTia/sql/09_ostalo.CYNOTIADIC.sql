@@ -1,8 +1,7 @@
 -- Dictionary database ("D"): the dictionary tables of jobs 30-36 (columns and row types as in 05).
 -- The rate dialog of mDic._Tecaj has no buttons of its own: its F4_Button rows give them (Shrani saves).
--- TECAJ: the rate list (mDic._Tecaj F3: F3_Forma size and title, F3_Stolpec columns; the menu opens
--- it in SifrantF3Parcialno, whose key column is SIFRABLAGA, so that column is the rate's own key,
--- date and currency) and the rate dialog (F4_Forma, F4_Polje, F4_Button).
+-- TECAJ: the rate list (mDic._Tecaj F3: F3_Forma size and title, F3_Stolpec columns) and the rate
+-- dialog (F4_Forma, F4_Polje, F4_Button).
 IF OBJECT_ID('TECAJ') IS NULL
 CREATE TABLE TECAJ (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
     ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
@@ -22,8 +21,7 @@ INSERT INTO TECAJ (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT, 
     ('F3_Stolpec', 1, 'DATUM', 'Datum', 90, 0, 'dd.MM.yyyy', NULL),
     ('F3_Stolpec', 2, 'DEVIZA', 'Valuta', 60, 0, NULL, NULL),
     ('F3_Stolpec', 3, 'ENOTA', 'Enota', 60, 1, '###0', NULL),
-    ('F3_Stolpec', 4, 'SREDNJI', 'Srednji tečaj', 110, 1, '###,##0.0000', NULL),
-    ('F3_Stolpec', 5, 'SIFRABLAGA', 'Ključ', 110, 0, NULL, 'CONVERT(varchar(8), DATUM, 112) + DEVIZA')
+    ('F3_Stolpec', 4, 'SREDNJI', 'Srednji tečaj', 110, 1, '###,##0.0000', NULL)
 GO
 IF NOT EXISTS (SELECT * FROM TECAJ WHERE TIP = 'F4_Polje')
 INSERT INTO TECAJ (TIP, ZAPST, DATAFIELD, OPIS, ALIGNMENT, [LEFT], [TOP], SIRINAOPISA, MAXDOLZINA, NUMBERFORMAT, STEVDEC, DEFAULTVREDNOST, OBVEZNO) VALUES
