@@ -1,4 +1,4 @@
-﻿''' <summary>
+''' <summary>
 ''' The main window. Its menu comes from the MENU table (mDic._NaloziMeni); a menu item's Tag is
 ''' its MENU.IME, and _IzvediMeni starts the job that name stands for.
 ''' </summary>

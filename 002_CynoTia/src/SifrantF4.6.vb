@@ -1,4 +1,4 @@
-﻿Partial Public Class SifrantF4
+Partial Public Class SifrantF4
     Inherits System.Windows.Forms.Form
 
     ' Set by mDic._Sifget/_SifgetNovo before _Azuriraj: the key column, its value ("" for a new

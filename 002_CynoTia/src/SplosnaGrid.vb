@@ -1,4 +1,4 @@
-﻿''' <summary>
+''' <summary>
 ''' A grid over _objTmpDT (bound through _objBindingSource) with the buttons of its dictionary in
 ''' the lower panel. Enter or a double click picks the current row: Tag "Izberi" and the form
 ''' closes; on the print settings (I_SIFRANT) it opens the row for editing instead. F4 edits the

@@ -1,4 +1,4 @@
-﻿' Runs T-SQL batches, procedures and RPC calls on MariaDB: splits statements, interprets the
+' Runs T-SQL batches, procedures and RPC calls on MariaDB: splits statements, interprets the
 ' control flow (IF, WHILE, BEGIN/END, DECLARE, SET, cursors, EXEC, RETURN) with T-SQL local
 ' variables kept as MariaDB user variables, and sends the results back as TDS tokens.
 ' Scalar functions become MariaDB stored functions so that queries can call them.

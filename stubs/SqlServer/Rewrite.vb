@@ -1,4 +1,4 @@
-﻿' T-SQL to MariaDB rewriting on tokens: names, functions, string concatenation with +, TOP,
+' T-SQL to MariaDB rewriting on tokens: names, functions, string concatenation with +, TOP,
 ' SELECT INTO, UPDATE ... FROM, DELETE without FROM, and SQL Server's DDL types and options.
 Imports System.Text
 Imports System.Text.RegularExpressions
