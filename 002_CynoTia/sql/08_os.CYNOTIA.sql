@@ -19,6 +19,17 @@ GO
 IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'PROGINF' AND COLUMN_NAME = 'NAZIV2')
 ALTER TABLE PROGINF ADD NAZIV2 nvarchar(55) NULL
 GO
+-- VALUTA lives in the shared database KNJSKUPNA, and a company database reaches it through a
+-- synonym of that name: _KreirajBazoOS (jobs 21 and 24) makes the synonym and stops at a real
+-- table called VALUTA, and uvozOSfrm makes the same synonym for a new company. Made here before
+-- 09_ostalo.CYNOTIA.sql, which fills VALUTA through the synonym.
+IF NOT EXISTS (SELECT * FROM sys.databases WHERE name = 'KNJSKUPNA') CREATE DATABASE KNJSKUPNA
+GO
+IF OBJECT_ID('KNJSKUPNA.dbo.VALUTA') IS NULL
+CREATE TABLE KNJSKUPNA.dbo.VALUTA (IMEVAL nvarchar(3) NULL, OPIS nvarchar(50) NULL, ENOTA decimal(18,9) NULL)
+GO
+IF OBJECT_ID('VALUTA') IS NULL CREATE SYNONYM dbo.VALUTA FOR KNJSKUPNA.dbo.VALUTA
+GO
 -- Depreciation groups: 20 % a year.
 IF OBJECT_ID('AMSKUPINE') IS NULL
 CREATE TABLE AMSKUPINE (SIFRAAM nvarchar(8) NULL, OPISAM nvarchar(40) NULL, STOPNJA decimal(18,9) NULL, KONTOB nvarchar(8) NULL,

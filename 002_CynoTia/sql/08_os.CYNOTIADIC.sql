@@ -75,12 +75,12 @@ INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS, C_SELECT) VALUES
     ('F3_Forma', 1, 'Osnovna sredstva', 'SELECT * FROM REGISTEROS')
 GO
 IF NOT EXISTS (SELECT * FROM IZPISNALEPK WHERE TIP = 'F3_Stolpec')
-INSERT INTO IZPISNALEPK (TIP, ZAPST, DATAFIELD, OPIS, WIDTH) VALUES
-    ('F3_Stolpec', 1, 'SIFRAOS', 'Šifra', 90),
-    ('F3_Stolpec', 2, 'NAZIVOS1', 'Naziv', 250),
-    ('F3_Stolpec', 3, 'NAZIVOS2', 'Naziv 2', 160),
-    ('F3_Stolpec', 4, 'DATAKTIV', 'Aktivirano', 90),
-    ('F3_Stolpec', 5, 'NABVREDNOST', 'Nabavna vrednost', 110)
+INSERT INTO IZPISNALEPK (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT) VALUES
+    ('F3_Stolpec', 1, 'SIFRAOS', 'Šifra', 90, 0, NULL),
+    ('F3_Stolpec', 2, 'NAZIVOS1', 'Naziv', 250, 0, NULL),
+    ('F3_Stolpec', 3, 'NAZIVOS2', 'Naziv 2', 160, 0, NULL),
+    ('F3_Stolpec', 4, 'DATAKTIV', 'Aktivirano', 90, 0, 'dd.MM.yyyy'),
+    ('F3_Stolpec', 5, 'NABVREDNOST', 'Nabavna vrednost', 110, 1, '###,##0.00')
 GO
 IF NOT EXISTS (SELECT * FROM IZPISNALEPK WHERE TIP = 'P_Button')
 INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS) VALUES ('P_Button', 1, 'Tiskaj označene'), ('P_Button', 2, 'Tiskaj vse'), ('P_Button', 3, 'Prekini')
@@ -106,4 +106,8 @@ INSERT INTO BLAGNAZ (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT) VALUES
     ('F3_Stolpec', 3, 'MERSKAENOT', 'EM', 50, 0),
     ('F3_Stolpec', 4, 'NASLOVNAZ', 'Naslov', 150, 0),
     ('F3_Stolpec', 5, 'VARIANTAS', 'Varianta', 100, 0)
+GO
+-- The item form's extra-description type (BLAGO F4_Polje Y_TIP) picks with F3 or its button
+-- through MFunkcijeOS._VrniDodatenOpisBlago: HiText calls it for this code list.
+UPDATE BLAGO SET SIFRANT = '_VrniDodatenOpisBlago' WHERE TIP = 'F4_Polje' AND DATAFIELD = 'Y_TIP' AND SIFRANT IS NULL
 GO

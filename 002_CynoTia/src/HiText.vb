@@ -268,11 +268,17 @@ Public Class HiText
         End If
     End Sub
 
-    ''' <summary>The button and F3: the calendar of a date field, otherwise the code-list picker.</summary>
+    ''' <summary>
+    ''' The button and F3: the calendar of a date field, the item's extra descriptions for the code
+    ''' list "_VrniDodatenOpisBlago" (a leading "_" names a function, not a table), otherwise the
+    ''' code-list picker.
+    ''' </summary>
     Private Sub _Izberi()
         If Not _Enabled Then Exit Sub
         If _JeDatum Then
             _Koledar()
+        ElseIf _Sifrant.ToUpper = "_VRNIDODATENOPISBLAGO" Then
+            MFunkcijeOS._VrniDodatenOpisBlago(Me, FindForm())
         ElseIf _Tabela() <> "" Then
             Dim f3 As New SifrantF3All
             Try
