@@ -318,6 +318,8 @@ Public Class Engine
                     If cnt = 0 AndAlso Not t(2).Is("if") Then Throw New TsqlError(3701, "Cannot drop the object '" & nm & "', because it does not exist or you do not have permission.")
                     Return
                 End If
+                ' A dropped database takes its procedures, functions and synonyms along.
+                If t(1).Is("database") Then Exec2("DELETE FROM master.standin_modules WHERE db=@__p0", DottedLast(t, 2))
                 Send(Sql(t))
             Case Else
                 If (t(0).K = "Q"c OrElse (t(0).K = "W"c AndAlso Not t(0).Is("with", "merge", "replace", "call", "do", "lock", "unlock", "start"))) AndAlso
