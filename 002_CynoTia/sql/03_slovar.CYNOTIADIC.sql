@@ -46,5 +46,7 @@ INSERT INTO MENU VALUES
     ('PLACE', 'Plače', 'OSTALO', 2, '', 1, 0, 1, 0, 0),
     ('NADGRADI', 'Nadgradnja programa', 'OSTALO', 3, '', 1, 0, 1, 0, 0),
     ('POMOC', 'Pomoč', 'OSTALO', 4, '', 1, 0, 1, 0, 0),
+    ('ZIP', 'Arhiviranje datotek (zip)', 'OSTALO', 6, '', 1, 0, 1, 0, 0),
+    ('UNZIP', 'Razpakiranje arhiva (zip)', 'OSTALO', 7, '', 1, 0, 1, 0, 0),
     ('ORODJA', 'Orodna vrstica', 'ToolStrip', 1, '', 1, 0, 1, 0, 0)
 GO

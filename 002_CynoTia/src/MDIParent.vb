@@ -66,6 +66,14 @@ Public Class MDIParent
             Case "FIFO" : Ostalo._TDEFifo()
             Case "PLACE" : Ostalo.od_KlicFormePlaceSplosna("PLACE")
             Case "SHRANIDATOTEKO" : ExportFileSQL_KNJ._ShraniDatotekoNaServer("", "")
+            Case "ZIP"
+                Dim dlgDatoteke As New OpenFileDialog With {.Multiselect = True, .Title = "Datoteke za arhiv"}
+                Dim dlgArhiv As New SaveFileDialog With {.Filter = "Zip|*.zip", .Title = "Arhiv"}
+                If dlgDatoteke.ShowDialog = DialogResult.OK AndAlso dlgArhiv.ShowDialog = DialogResult.OK Then ZipIxdero.Compress(dlgDatoteke.FileNames.Select(Function(f) f.Replace("/", "\")).ToArray, dlgArhiv.FileName)
+            Case "UNZIP"
+                Dim dlgArhiv As New OpenFileDialog With {.Filter = "Zip|*.zip", .Title = "Arhiv"}
+                Dim dlgMapa As New FolderBrowserDialog
+                If dlgArhiv.ShowDialog = DialogResult.OK AndAlso dlgMapa.ShowDialog = DialogResult.OK Then ZipIxdero.Uncompress(dlgArhiv.FileName, dlgMapa.SelectedPath & "\")
             Case Else
                 If _sIme.ToUpper.StartsWith("P_") Then
                     PreglediProcedure._pregled(_sIme)
