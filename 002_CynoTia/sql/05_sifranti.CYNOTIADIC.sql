@@ -97,15 +97,16 @@ INSERT INTO BLAGO (TIP, ZAPST, DATAFIELD, OPIS, ALIGNMENT, [LEFT], [TOP], TAB, S
     ('F4_Polje', 27, 'Y_VARIANTAS', 'Varianta:', 0, 10, 4, 2, 140, 20, NULL, NULL, 0, NULL, NULL, NULL, 0, 1, NULL, NULL, NULL, 0),
     ('F4_Polje', 28, 'Y_NAZIV', 'Dodatni opis:', 0, 10, 6, 2, 0, NULL, 840, NULL, 300, NULL, NULL, NULL, 0, 1, NULL, NULL, NULL, 0)
 GO
--- F6_SpecSklad: the stock-per-warehouse grid (Ostalo._SpecifikacijaBlagaSklad).
+-- F6_SpecSklad: the stock-per-warehouse grid (Ostalo._SpecifikacijaBlagaSklad); data fields spelled as its query
+-- writes them (Mono finds a grid column by its name with case).
 IF NOT EXISTS (SELECT * FROM BLAGO WHERE TIP = 'F6_SpecSklad')
 INSERT INTO BLAGO (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT) VALUES
-    ('F6_SpecSklad', 1, 'SKLADISCE', 'Skladišče', 70, 0, NULL),
-    ('F6_SpecSklad', 2, 'NAZIV', 'Naziv skladišča', 200, 0, NULL),
-    ('F6_SpecSklad', 3, 'SALDOBLAGA', 'Zaloga', 90, 1, '###,##0.00'),
-    ('F6_SpecSklad', 4, 'DOBSALDO', 'Dobavljeno', 90, 1, '###,##0.00'),
-    ('F6_SpecSklad', 5, 'ODPBLGSALDO', 'Odprto', 90, 1, '###,##0.00'),
-    ('F6_SpecSklad', 6, 'REZZALOGA', 'Rezervirano', 90, 1, '###,##0.00')
+    ('F6_SpecSklad', 1, 'skladisce', 'Skladišče', 70, 0, NULL),
+    ('F6_SpecSklad', 2, 'naziv', 'Naziv skladišča', 200, 0, NULL),
+    ('F6_SpecSklad', 3, 'saldoblaga', 'Zaloga', 90, 1, '###,##0.00'),
+    ('F6_SpecSklad', 4, 'dobsaldo', 'Dobavljeno', 90, 1, '###,##0.00'),
+    ('F6_SpecSklad', 5, 'odpblgsaldo', 'Odprto', 90, 1, '###,##0.00'),
+    ('F6_SpecSklad', 6, 'ReZZaloga', 'Rezervirano', 90, 1, '###,##0.00')
 GO
 -- STRANKE: the customer list and customer form (no tab rows: the fields sit on the form's panel).
 IF OBJECT_ID('STRANKE') IS NULL

@@ -146,6 +146,7 @@ Partial Class SifrantF3Parcialno
         '
         Me.ToolStripTextBox1.Name = "ToolStripTextBox1"
         Me.ToolStripTextBox1.Size = New System.Drawing.Size(200, 25)
+        Me.ToolStripTextBox1.TextBox.MinimumSize = New System.Drawing.Size(200, 0) ' Mono sizes a tool strip text box to its text
         '
         'ToolStripLabel2
         '
@@ -168,6 +169,7 @@ Partial Class SifrantF3Parcialno
         '
         Me.ToolStripTextBox2.Name = "ToolStripTextBox2"
         Me.ToolStripTextBox2.Size = New System.Drawing.Size(150, 25)
+        Me.ToolStripTextBox2.TextBox.MinimumSize = New System.Drawing.Size(150, 0) ' Mono sizes a tool strip text box to its text
         '
         '_objButtonExcel
         '
