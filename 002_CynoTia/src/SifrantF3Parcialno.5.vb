@@ -329,7 +329,7 @@ Partial Public Class SifrantF3Parcialno
                         Call _TiskajSifrant(_sSifrant.ToUpper)
                         ' In BLAGO, printing also closes this form and its parent form, if there
                         ' is one. The STRANKE entry leaves the form open.
-                        If Me.ParentForm IsNot Nothing Then Me.ParentForm.Close()
+                        If Me.ParentForm IsNot Nothing And Not Me.IsMdiChild Then Me.ParentForm.Close()
                         Me.Close()
 
                     Case 24 'Poišči ŠIFRO
