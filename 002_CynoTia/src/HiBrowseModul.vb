@@ -80,11 +80,11 @@ Module HiBrowseModul
         Return _objStrSiz.Height
     End Function
    
-    ' Mono measures text in pixels even when the page unit is millimetres; this turns such a
-    ' size into millimetres, as the layout expects.
+    ' Mono measures text in pixels of 96 to the inch (on a printer too) even when the page unit
+    ' is millimetres; this turns such a size into millimetres, as the layout expects.
     Private Function _VEnotahStrani(ByVal _objFormGraphics As Graphics, ByVal _objStrSiz As SizeF) As SizeF
         If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
-            Return New SizeF(_objStrSiz.Width * 25.4F / _objFormGraphics.DpiX, _objStrSiz.Height * 25.4F / _objFormGraphics.DpiY)
+            Return New SizeF(_objStrSiz.Width * 25.4F / 96, _objStrSiz.Height * 25.4F / 96)
         End If
         Return _objStrSiz
     End Function
@@ -165,6 +165,9 @@ Module HiBrowseModul
             ' The copy of the font keeps only bold and italic and drops underline and strikeout,
             ' so the line drawn above is the only underline.
             _objFormGraphics.DrawString(_sNiz, _objUnderlineFont, _objDrawBrush, x, y, objFormat)
+        ElseIf Type.GetType("Mono.Runtime") IsNot Nothing AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
+            ' Mono's printer surface places text in points, whatever the page unit (the envelopes print here).
+            HiBrowsePrint._Besedilo(_objFormGraphics, {_sNiz}, _objDrawFont, _objColor, x, y, 0, "L", 72 / 25.4F)
         Else
             _objFormGraphics.DrawString(_sNiz, _objDrawFont, _objDrawBrush, x, y, objFormat)
         End If

@@ -20,6 +20,9 @@ Partial Public Class SifrantF4
         ' Deleting keeps the form open for the next code. The designer's OK would close a modal
         ' form already when the button sets it (under Mono before Click runs), so it is cleared.
         _GumbBrisi.DialogResult = DialogResult.None
+        ' Mono keeps the docked panels of a form that sizes itself at the designer's size, under
+        ' the size the F4_Forma row gives it.
+        AutoSize = False
     End Sub
 
     ''' <summary>
