@@ -58,7 +58,8 @@ IF NOT EXISTS (SELECT * FROM BLAGO WHERE TIP = 'F4_TabControl')
 INSERT INTO BLAGO (TIP, ZAPST, TAB, OPIS) VALUES
     ('F4_TabControl', 1, 0, 'Osnovni podatki'),
     ('F4_TabControl', 2, 1, 'Cene in zaloga'),
-    ('F4_TabControl', 3, 2, 'Dodatni opisi')
+    ('F4_TabControl', 3, 2, 'Dodatni opisi'),
+    ('F4_TabControl', 4, 3, 'Datoteke')
 GO
 IF NOT EXISTS (SELECT * FROM BLAGO WHERE TIP = 'F4_TabControlNast')
 INSERT INTO BLAGO (TIP, ZAPST, ALIGNMENT) VALUES
