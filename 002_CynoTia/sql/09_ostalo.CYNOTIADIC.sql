@@ -159,7 +159,3 @@ GO
 IF NOT EXISTS (SELECT * FROM MENU WHERE IME = 'SHRANIDATOTEKO')
 INSERT INTO MENU VALUES ('SHRANIDATOTEKO', 'Shrani datoteko na server', 'OSTALO', 5, '', 1, 0, 1, 0, 0)
 GO
--- The item form's tab of attached files (job 30): SifrantF4 fills its grid from DATOTEKE_BINARY.
-IF NOT EXISTS (SELECT * FROM BLAGO WHERE TIP = 'F4_TabControl' AND OPIS = 'Datoteke')
-INSERT INTO BLAGO (TIP, ZAPST, TAB, OPIS) VALUES ('F4_TabControl', 4, 3, 'Datoteke')
-GO

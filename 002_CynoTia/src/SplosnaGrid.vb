@@ -36,28 +36,6 @@ Public Class SplosnaGrid
         End If
     End Sub
 
-    ' Mono binds the grid again when the form is shown and makes its columns anew: the headers,
-    ' widths, formats and hidden columns the dictionary gave them are carried over to the new ones.
-    Private _aOdstranjeniStolpci As New Dictionary(Of String, DataGridViewColumn)
-
-    Private Sub _objDataGridView_ColumnRemoved(ByVal sender As Object, ByVal e As DataGridViewColumnEventArgs) Handles _objDataGridView.ColumnRemoved
-        _aOdstranjeniStolpci(e.Column.DataPropertyName) = e.Column
-    End Sub
-
-    Private Sub _objDataGridView_DataBindingComplete(ByVal sender As Object, ByVal e As DataGridViewBindingCompleteEventArgs) Handles _objDataGridView.DataBindingComplete
-        For Each objStolpec As DataGridViewColumn In _objDataGridView.Columns
-            If _aOdstranjeniStolpci.ContainsKey(objStolpec.DataPropertyName) Then
-                With _aOdstranjeniStolpci(objStolpec.DataPropertyName)
-                    objStolpec.HeaderText = .HeaderText
-                    objStolpec.Width = .Width
-                    objStolpec.Visible = .Visible
-                    objStolpec.DefaultCellStyle = .DefaultCellStyle
-                End With
-            End If
-        Next
-        _aOdstranjeniStolpci.Clear()
-    End Sub
-
     Protected Overridable Sub _Izberi()
         If UCase(_sTabelaDic) = "I_SIFRANT" Then
             _Popravi_Nastavitev_SifrantPrintanje(CType(_objDataGridView.CurrentRow.DataBoundItem, DataRowView).Row, _objTmpDT)
