@@ -36,6 +36,15 @@ Public Class SplosnaGrid
         End If
     End Sub
 
+    ' A right click offers the grid's rows for export (Exporti_KNJ).
+    Private Sub _objDataGridView_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles _objDataGridView.MouseDown
+        If e.Button <> MouseButtons.Right Then Exit Sub
+        Dim objMeni As New ContextMenuStrip
+        objMeni.Items.Add(Prevodi._Prevedi("Izvoz v Excel"), Nothing, Sub() Exporti_KNJ._IzvozExcelDGV(AppVars._gsPotDoIzpisov & "\" & _sTabelaDic & AppVars._gsUporabnik & ".xls", _objDataGridView))
+        objMeni.Items.Add(Prevodi._Prevedi("Izvoz v CSV"), Nothing, Sub() Exporti_KNJ._IzvozCSV_DGV(_objDataGridView))
+        objMeni.Show(_objDataGridView, e.Location)
+    End Sub
+
     Protected Overridable Sub _Izberi()
         If UCase(_sTabelaDic) = "I_SIFRANT" Then
             _Popravi_Nastavitev_SifrantPrintanje(CType(_objDataGridView.CurrentRow.DataBoundItem, DataRowView).Row, _objTmpDT)
