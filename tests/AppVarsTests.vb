@@ -3,21 +3,11 @@ Imports CynoTia
 ''' <summary>The shared pieces nearly every job rests on: GLOBNAST settings and HDABase reads.</summary>
 <Collection("Baza")>
 Public Class AppVarsTests
-    Private Sub _Izvedi(ByVal sSql As String, ByVal sIme As String)
-        Using h As New HDABase("P", 120)
-            h._sSQL = sSql
-            h._OpenConnection()
-            h._InitializeCommand()
-            h._AddParameter("@IME", "VARCHAR", -1, sIme)
-            h._cobjComm.ExecuteNonQuery()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub VARGLOB_ReadsCreatesAndWritesAGlobalSetting()
         Baza._Zacni()
         Assert.Equal(22.0, CDbl(AppVars._VARGLOB("DDVV", "N")))
-        _Izvedi("DELETE FROM GLOBNAST WHERE SPREMENLJIVKA=@IME", "TESTNASTAVITEV")
+        _Sql("DELETE FROM GLOBNAST WHERE SPREMENLJIVKA=@p0", "TESTNASTAVITEV")
         Assert.Equal("", AppVars._VARGLOB("TestNastavitev", "S"))
         AppVars._VARGLOB("TestNastavitev", "S", "abc")
         AppVars._VARGLOB("TestNastavitev", "S", "xyz", True)
@@ -25,7 +15,7 @@ Public Class AppVarsTests
         AppVars._gobjGlobnNastDT = New DataTable
         mDic._MyFillDataTable(AppVars._gobjGlobnNastDT, "P", "select * from globnast", 120)
         Assert.Equal("abc", AppVars._VARGLOB("TESTNASTAVITEV", "S"))
-        _Izvedi("DELETE FROM GLOBNAST WHERE SPREMENLJIVKA=@IME", "TESTNASTAVITEV")
+        _Sql("DELETE FROM GLOBNAST WHERE SPREMENLJIVKA=@p0", "TESTNASTAVITEV")
     End Sub
 
     <Fact>

@@ -4,89 +4,15 @@ Imports CynoTia
 ''' puts back what it changed in the shared database.</summary>
 <Collection("Baza")>
 Public Class KnjigovodstvoTests
-    Private _objUra As Timer
-    Private _aKoraki() As String
-    Private _nKorak As Integer
-
-    ''' <summary>Answers the next modal dialogs in order: "field|value" types into a field of the
-    ''' dialog, "=text" answers an InputBox (its OK is the AcceptButton), "<zapri>" closes a dialog
-    ''' without buttons, anything else presses the button of that name or caption.</summary>
-    Private Sub _Odgovori(ByVal ParamArray aKoraki() As String)
-        _aKoraki = aKoraki
-        _nKorak = 0
-        If aKoraki.Length = 0 Then Exit Sub
-        _objUra = New Timer With {.Interval = 300}
-        AddHandler _objUra.Tick, AddressOf _Korak
-        _objUra.Start()
-    End Sub
-
-    Private Sub _Korak(ByVal sender As Object, ByVal e As EventArgs)
-        Dim frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
-        If frm Is Nothing Then Exit Sub
-        Do While _nKorak < _aKoraki.Length AndAlso _aKoraki(_nKorak).Contains("|")
-            Dim a() As String = _aKoraki(_nKorak).Split("|"c)
-            mDic._VAR(a(0), frm, a(1))
-            _nKorak += 1
-        Loop
-        Dim s As String = _aKoraki(_nKorak)
-        Dim objGumb As IButtonControl = Nothing
-        If s = "<zapri>" Then
-            _nKorak += 1
-            If _nKorak = _aKoraki.Length Then _objUra.Stop()
-            frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
-            Exit Sub
-        ElseIf s.StartsWith("=") Then
-            Dim aBesedilo() As TextBox = frm.Controls.OfType(Of TextBox).ToArray
-            If frm.AcceptButton Is Nothing OrElse aBesedilo.Length <> 1 Then Exit Sub
-            aBesedilo(0).Text = s.Substring(1)
-            objGumb = frm.AcceptButton
-        Else
-            objGumb = _Gumb(frm, s)
-            If objGumb Is Nothing Then Exit Sub
-        End If
-        _nKorak += 1
-        If _nKorak = _aKoraki.Length Then _objUra.Stop()
-        frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
-    End Sub
-
-    ''' <summary>Every answer was given: each dialog the test expected did come up.</summary>
-    Private Sub _Odgovorjeno()
-        If _objUra IsNot Nothing Then _objUra.Stop()
-        Assert.Equal(_aKoraki.Length, _nKorak)
-    End Sub
-
-    Private Function _Gumb(ByVal objStars As Control, ByVal s As String) As Button
-        For Each c As Control In objStars.Controls
-            If TypeOf c Is Button AndAlso c.Visible AndAlso (c.Name = s OrElse Replace(c.Text, "&", "") = s) Then Return c
-            Dim objGumb As Button = _Gumb(c, s)
-            If objGumb IsNot Nothing Then Return objGumb
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>Runs SQL on the company database with @p0, @p1, ... and gives the first value.</summary>
-    Private Function _Sql(ByVal sSQL As String, ByVal ParamArray aVrednosti() As Object) As Object
-        Using h As New HDABase("P", 120)
-            h._sSQL = sSQL
-            h._OpenConnection()
-            h._InitializeCommand()
-            For i As Integer = 0 To aVrednosti.Length - 1
-                h._cobjComm.Parameters.AddWithValue("@p" & i, aVrednosti(i))
-            Next
-            Return h._cobjComm.ExecuteScalar
-        End Using
-    End Function
-
-    Private Sub _Meni(ByVal sIme As String, ByVal ParamArray aKoraki() As String)
-        Baza._Zacni()
-        AppVars._MDIParent.Show()
-        _Odgovori(aKoraki)
-        AppVars._MDIParent._IzvediMeni(sIme)
-        _Odgovorjeno()
+    ''' <summary>Runs the menu item, answering its dialogs with aKoraki (see _PritisniVDialogu); each
+    ''' dialog the test expected must come up.</summary>
+    Private Sub _Meni(ByVal sIme As String, ByVal ParamArray aKoraki() As Object)
+        Baza._Meni(sIme, aKoraki)
+        Assert.Equal(aKoraki.Length, _Odgovorjenih())
     End Sub
 
     Private Function _Predogled() As HiBrowsePreview
-        Dim objPredogled As HiBrowsePreview = AppVars._MDIParent.MdiChildren.OfType(Of HiBrowsePreview).Last
+        Dim objPredogled As HiBrowsePreview = _Zadnje(Of HiBrowsePreview)()
         objPredogled.Close()
         Return objPredogled
     End Function
@@ -184,9 +110,9 @@ Public Class KnjigovodstvoTests
             Assert.Equal(500D, CDec(_Sql("SELECT Bdevizno FROM KNJ WHERE Leto=2026 AND Temeljnica='OT_DSAL' AND Sklic=@p0", "25-0103")))
             ' The old year is locked, the new one open.
             Assert.Equal("2026_00", Knjigovodstvo._NastNaziva("BERI", "ZAKLENIGK", "", ""))
-            _Odgovori("_OKButton")
+            _PritisniVDialogu("_OKButton")
             Assert.False(Knjigovodstvo._KontrolaLetaGlavna(2025, 12))
-            _Odgovorjeno()
+            Assert.Equal(1, _Odgovorjenih())
             Assert.True(Knjigovodstvo._KontrolaLetaGlavna(2026, 1))
 
             ' A second run finds the opening and stops.
@@ -296,9 +222,9 @@ Public Class KnjigovodstvoTests
         Assert.Equal(9, objMreza.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible))
         ' Popravi edits the current order in the dictionary's editor.
         Try
-            _Odgovori("VREDNOST|125", "Shrani")
+            _PritisniVDialogu("VREDNOST|125", "Shrani")
             _Gumb(frm, "Popravi").PerformClick()
-            _Odgovorjeno()
+            Assert.Equal(2, _Odgovorjenih())
             Assert.Equal(125D, CDec(_Sql("SELECT Vrednost FROM VIRMANI WHERE ZapSt=1")))
             Assert.Equal(125D, CDec(CType(objMreza.Rows(0).DataBoundItem, DataRowView)("Vrednost")))
         Finally

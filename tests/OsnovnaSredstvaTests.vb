@@ -20,49 +20,13 @@ Public Class OsnovnaSredstvaTests
     End Sub
 
     Private Shared Function _Stevilo(ByVal _sSQL As String) As Decimal
-        Using h As New HDABase("P", 120)
-            h._sSQL = _sSQL
-            Return CDec(JeNul(h._Izvedi_Sql(), 0))
-        End Using
+        Return CDec(JeNul(_Sql(_sSQL), 0))
     End Function
-
-    Private Shared Sub _Izvedi(ByVal _sSQL As String)
-        Using h As New HDABase("P", 120)
-            h._sSQL = _sSQL
-            h._ExecuteStoredProcedure()
-        End Using
-    End Sub
 
     ''' <summary>The year's depreciation of an asset by month, from OBRACUNOS.</summary>
     Private Shared Function _Amortizacija(ByVal _sSifraOS As String, ByVal _nLeto As Integer) As Decimal()
-        Dim dt As New DataTable
-        mDic._MyFillDataTable(dt, "P", "SELECT mesec, sum(amort) AS amort FROM obracunos WHERE sifraos='" & _sSifraOS & "' AND leto=" & _nLeto & " GROUP BY mesec", 120)
-        Dim a(11) As Decimal
-        For Each dr As DataRow In dt.Rows
-            a(CInt(dr("mesec")) - 1) = Math.Round(CDec(dr("amort")), 2)
-        Next
-        Return a
+        Return Enumerable.Range(1, 12).Select(Function(m) Math.Round(CDec(JeNul(_Sql("SELECT sum(amort) FROM obracunos WHERE sifraos=@p0 AND leto=@p1 AND mesec=@p2", _sSifraOS, _nLeto, m), 0)), 2)).ToArray
     End Function
-
-    ''' <summary>Runs _Akcija on the next modal dialog (to fill it and press its button).</summary>
-    Private Shared Sub _VDialogu(ByVal _Akcija As Action(Of Form))
-        Dim objUra As New Timer With {.Interval = 300}
-        AddHandler objUra.Tick, Sub()
-                                    For Each frm As Form In Application.OpenForms
-                                        If frm.Modal AndAlso frm.Visible Then
-                                            objUra.Stop()
-                                            _Akcija(frm)
-                                            Exit Sub
-                                        End If
-                                    Next
-                                End Sub
-        objUra.Start()
-    End Sub
-
-    Private Shared Sub _Pritisni(ByVal frm As Form, ByVal _sNapis As String)
-        Dim objGumb As Button = frm.Controls.Find("Button", True).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = _sNapis)
-        frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
-    End Sub
 
     <Fact>
     Public Sub KreirajInNadgradiBazo_UstvariTabeleFunkcijoInProcedure()
@@ -118,7 +82,7 @@ Public Class OsnovnaSredstvaTests
             Assert.Equal("2027", AppVars._gsLetoGK.ToString)
             Assert.Contains("2027", AppVars._MDIParent.ToolStripLabel1.Text)
         Finally
-            _Izvedi("DELETE FROM zgodovinaos WHERE (tip = 'K' AND datspremembe = '20261231') OR (tip = 'Z' AND datspremembe = '20270101'); " &
+            _Sql("DELETE FROM zgodovinaos WHERE (tip = 'K' AND datspremembe = '20261231') OR (tip = 'Z' AND datspremembe = '20270101'); " &
                     "DELETE FROM obracunos WHERE leto = 2027; DELETE FROM obros WHERE leto = 2027")
             AppVars._gsLetoGK = "2026"
             AppVars._MDIParent.ToolStripLabel1.Text = "Leto za vnos podatkov:2026"
@@ -136,13 +100,13 @@ Public Class OsnovnaSredstvaTests
             Assert.Equal(0D, _Stevilo("SELECT count(*) FROM zgodovinaos WHERE tip = 'K'"))
             ' A 'K' row in the year closes it: no more depreciation for it.
             AppVars._gsLetoGK = "2026"
-            _Izvedi("INSERT INTO zgodovinaos (sifraos, datspremembe, opis, tip, nabavna, popnabavna) VALUES ('1', '20261231', 'Končna vrednost', 'K', 12000, 2400); " &
+            _Sql("INSERT INTO zgodovinaos (sifraos, datspremembe, opis, tip, nabavna, popnabavna) VALUES ('1', '20261231', 'Končna vrednost', 'K', 12000, 2400); " &
                     "DELETE FROM obracunos WHERE leto = 2026")
             _PritisniVDialogu("_OKButton")
             AppVars._MDIParent._IzvediMeni("OS_OBRACUNAM")
             Assert.Equal(0D, _Stevilo("SELECT count(*) FROM obracunos WHERE leto = 2026"))
         Finally
-            _Izvedi("DELETE FROM zgodovinaos WHERE tip = 'K' AND datspremembe = '20261231'")
+            _Sql("DELETE FROM zgodovinaos WHERE tip = 'K' AND datspremembe = '20261231'")
             AppVars._gsLetoGK = "2026"
         End Try
     End Sub
@@ -152,19 +116,15 @@ Public Class OsnovnaSredstvaTests
         _Pripravi()
         AppVars._gsLetoGK = "2030"
         Try
-            _VDialogu(Sub(frm)
-                          Dim objKonto As ComboBox = frm.Controls.Find("Dok_Combo", True).OfType(Of ComboBox).First(Function(c) c.Tag.ToString.ToUpper.Contains("KONTO"))
-                          objKonto.SelectedItem = objKonto.Items.Cast(Of Object).First(Function(o) o.ToString.ToUpper = "CYNOTIADIC")
-                          mDic._VAR("SQLSamoProg", frm, "DA")
-                          _Pritisni(frm, "Shrani")
-                      End Sub)
+            _PritisniVDialogu(Sub(frm As Form)
+                                  Dim objKonto As ComboBox = frm.Controls.Find("Dok_Combo", True).OfType(Of ComboBox).First(Function(c) c.Tag.ToString.ToUpper.Contains("KONTO"))
+                                  objKonto.SelectedItem = objKonto.Items.Cast(Of Object).First(Function(o) o.ToString.ToUpper = "CYNOTIADIC")
+                              End Sub, "SQLSamoProg|DA", "Shrani")
             AppVars._MDIParent._IzvediMeni("NASTAVITVE_PROGRAMA")
-            Dim dt As New DataTable
-            mDic._MyFillDataTable(dt, "P", "SELECT base_object_name FROM sys.synonyms WHERE name = 'KONTO30'", 120)
-            Assert.Contains("CYNOTIADIC", dt.Rows(0)(0).ToString.ToUpper)
+            Assert.Contains("CYNOTIADIC", _Sql("SELECT base_object_name FROM sys.synonyms WHERE name = 'KONTO30'").ToString.ToUpper)
             Assert.Equal("DA", Knjigovodstvo._Izvedi_SQL("SELECT VrednostSpr FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'").ToString)
         Finally
-            _Izvedi("IF EXISTS (SELECT * FROM sys.synonyms WHERE name = N'KONTO30') DROP SYNONYM [dbo].[KONTO30]; DELETE FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'")
+            _Sql("IF EXISTS (SELECT * FROM sys.synonyms WHERE name = N'KONTO30') DROP SYNONYM [dbo].[KONTO30]; DELETE FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'")
             AppVars._gsLetoGK = "2026"
         End Try
     End Sub
@@ -182,7 +142,7 @@ Public Class OsnovnaSredstvaTests
             Assert.Equal(_Stevilo("SELECT count(*) FROM KONTO26"), _Stevilo("SELECT count(*) FROM KONTO30"))
             Assert.Equal("2030", Knjigovodstvo._NastNaziva("BERI", "LetoGlavna", AppVars._gsUporabnik, "").ToString)
         Finally
-            _Izvedi("IF EXISTS (SELECT * FROM sys.tables WHERE name = N'KONTO30') DROP TABLE KONTO30")
+            _Sql("IF EXISTS (SELECT * FROM sys.tables WHERE name = N'KONTO30') DROP TABLE KONTO30")
             Knjigovodstvo._NastNaziva("PISI", "LetoGlavna", AppVars._gsUporabnik, "2026")
             Knjigovodstvo._NastNaziva("PISI", "LetoDavcna", AppVars._gsUporabnik, "2026")
             AppVars._gsLetoGK = "2026"
@@ -192,35 +152,27 @@ Public Class OsnovnaSredstvaTests
     End Sub
 
     Private Shared Function _TiskalniskiPosli() As Integer
-        Dim p As New Process With {.StartInfo = New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
-        p.Start()
-        Dim s As String = p.StandardOutput.ReadToEnd
-        p.WaitForExit()
-        Return s.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+        Return _Lpstat().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
     End Function
 
     <Fact>
     Public Sub Nalepke_OznaceneSredstvaNaTiskalnik()
         _Pripravi()
         Dim nPrej As Integer = _TiskalniskiPosli()
-        _VDialogu(Sub(frm)
-                      Dim dgv As DataGridView = frm.Controls.Find("_objOSDIDGV", True)(0)
-                      ' The grid reads its rows in blocks when it draws them.
-                      dgv.Refresh()
-                      dgv.ClearSelection()
-                      dgv.Rows(0).Selected = True
-                      dgv.Rows(2).Selected = True
-                      _Pritisni(frm, "Tiskaj označene")
-                  End Sub)
+        _PritisniVDialogu(Sub(frm As Form)
+                              Dim dgv As DataGridView = frm.Controls.Find("_objOSDIDGV", True)(0)
+                              ' The grid reads its rows in blocks when it draws them.
+                              dgv.Refresh()
+                              dgv.ClearSelection()
+                              dgv.Rows(0).Selected = True
+                              dgv.Rows(2).Selected = True
+                          End Sub, "Tiskaj označene")
         AppVars._MDIParent._IzvediMeni("IZPISNALEPK")
         Dim sVir As String = Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'").ToString
         Assert.Matches("sifraos in \('(1','3|3','1)'\)", sVir)
         Assert.Equal(nPrej + 1, _TiskalniskiPosli())
         ' No row chosen: nothing to print.
-        _VDialogu(Sub(frm)
-                      CType(frm.Controls.Find("_objOSDIDGV", True)(0), DataGridView).ClearSelection()
-                      _Pritisni(frm, "Tiskaj označene")
-                  End Sub)
+        _PritisniVDialogu(Sub(frm As Form) CType(frm.Controls.Find("_objOSDIDGV", True)(0), DataGridView).ClearSelection(), "Tiskaj označene")
         AppVars._MDIParent._IzvediMeni("IZPISNALEPK")
         Assert.Contains("top(0)", Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'").ToString)
         Assert.Equal(nPrej + 1, _TiskalniskiPosli())
@@ -230,10 +182,7 @@ Public Class OsnovnaSredstvaTests
     Public Sub UvozIzAccessa_PrekiniPustiPodatkeInVzameLetoZadnjegaZacetnegaStanja()
         _Pripravi()
         Dim nSredstev As Decimal = _Stevilo("SELECT count(*) FROM registeros")
-        _VDialogu(Sub(frm)
-                      mDic._VAR("FILEMDB", frm, "/tmp/ni_take.mdb")
-                      _Pritisni(frm, "Prekini")
-                  End Sub)
+        _PritisniVDialogu("FILEMDB|/tmp/ni_take.mdb", "Prekini")
         AppVars._MDIParent._IzvediMeni("UVOZI_IZ_MDB")
         Assert.Equal(nSredstev, _Stevilo("SELECT count(*) FROM registeros"))
         Assert.Equal(0D, _Stevilo("SELECT count(*) FROM NASTNAZIVA WHERE ImeSpr = 'FILEMDB' AND VrednostSpr LIKE '%ni_take%'"))
@@ -261,7 +210,7 @@ Public Class OsnovnaSredstvaTests
             AppVars._gsBaza = sBaza
             AppVars._gsMaster = sMaster
             AppVars._objConnBazaSQL = Nothing
-            _Izvedi("DROP DATABASE OSTESTFIRMA")
+            _Sql("DROP DATABASE OSTESTFIRMA")
         End Try
     End Sub
 
@@ -274,10 +223,10 @@ Public Class OsnovnaSredstvaTests
             frm.Show()
             mDic._VAR("SIFRABLAGA", frm, Space(12) & "1")
             Dim objTip As HiText = mDic._VrniHitext("Y_TIP", frm)
-            _VDialogu(Sub(f3)
-                          f3.Tag = "Enter"
-                          f3.Close()
-                      End Sub)
+            _PritisniVDialogu(Sub(f3 As Form)
+                                  f3.Tag = "Enter"
+                                  f3.Close()
+                              End Sub)
             CType(objTip.Controls.Find("_uGumb", True)(0), Button).PerformClick()
             Assert.Equal("1", mDic._VAR("Y_TIP", frm))
             Assert.Equal("KOS", mDic._VAR("Y_MERSKAENOT", frm))

@@ -8,62 +8,6 @@ Imports System.IO
 <Collection("Baza")>
 Public Class OstaloTests
 
-    ''' <summary>The dictionary dialogs name every button "Button": this presses them by caption, in
-    ''' order, after typing _sVrednost into field _sPolje of the first dialog.</summary>
-    Private Sub _PritisniNapise(ByVal _sPolje As String, ByVal _sVrednost As String, ByVal ParamArray _aNapisi() As String)
-        Dim n As Integer = 0
-        Dim objUra As New Timer With {.Interval = 300}
-        AddHandler objUra.Tick, Sub()
-                                    For Each frm As Form In Application.OpenForms
-                                        If Not frm.Modal Then Continue For
-                                        Dim objGumb As Button = frm.Controls.Find("Button", True).OfType(Of Button).FirstOrDefault(Function(b) b.Visible AndAlso Replace(b.Text, "&", "") = _aNapisi(n))
-                                        If objGumb Is Nothing Then Continue For
-                                        If n = 0 AndAlso _sPolje <> "" Then mDic._VAR(_sPolje, frm, _sVrednost)
-                                        n += 1
-                                        If n = _aNapisi.Length Then objUra.Stop()
-                                        frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
-                                        Exit Sub
-                                    Next
-                                End Sub
-        objUra.Start()
-    End Sub
-
-    ''' <summary>Runs _objDelo on the next modal form of type T, then closes it.</summary>
-    Private Sub _VModalnem(Of T As Form)(ByVal _objDelo As Action(Of T))
-        Dim objUra As New Timer With {.Interval = 300}
-        AddHandler objUra.Tick, Sub()
-                                    For Each frm As Form In Application.OpenForms
-                                        If frm.Modal AndAlso TypeOf frm Is T Then
-                                            objUra.Stop()
-                                            Try
-                                                _objDelo(CType(frm, T))
-                                            Finally
-                                                frm.Close()
-                                            End Try
-                                            Exit Sub
-                                        End If
-                                    Next
-                                End Sub
-        objUra.Start()
-    End Sub
-
-    ''' <summary>The text of every rich-text box on _objKontrola.</summary>
-    Private Function _Besedila(ByVal _objKontrola As Control) As String
-        Return If(TypeOf _objKontrola Is RichTextBox, _objKontrola.Text, "") & String.Concat(_objKontrola.Controls.Cast(Of Control).Select(AddressOf _Besedila))
-    End Function
-
-    Private Function _Vrednost(ByVal _sSQL As String, ByVal ParamArray _aVrednosti() As Object) As Object
-        Using h As New HDABase("P", 120)
-            h._sSQL = _sSQL
-            h._OpenConnection()
-            h._InitializeCommand()
-            For i As Integer = 0 To _aVrednosti.Length - 1
-                h._AddParameter("@p" & i, "NVARCHAR", -1, _aVrednosti(i))
-            Next
-            Return h._cobjComm.ExecuteScalar
-        End Using
-    End Function
-
     <Fact>
     Public Sub Datoteka_ShranjenaVBazoSeZapiseNazajEnakaPoBajtih()
         Baza._Zacni()
@@ -73,9 +17,9 @@ Public Class OstaloTests
         Dim aBajti() As Byte = Enumerable.Range(0, 600).Select(Function(i) CByte((i * 7) Mod 256)).ToArray
         File.WriteAllBytes(sDatoteka, aBajti)
         Try
-            _PritisniNapise("PATH", sDatoteka, "Naprej", "Prekini")
+            _PritisniVDialogu("PATH|" & sDatoteka, "Naprej", "Prekini")
             AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
-            Assert.Equal(600, CInt(_Vrednost("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+            Assert.Equal(600, CInt(_Sql("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
 
             ' The original is gone: the stored bytes are written back out.
             File.Delete(sDatoteka)
@@ -83,7 +27,7 @@ Public Class OstaloTests
             Assert.Equal(sNazaj, ExportFileSQL_KNJ._PreberiFileIzSQLServer(sNazaj, sDatoteka, False))
             Assert.Equal(aBajti, File.ReadAllBytes(sNazaj))
         Finally
-            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            _Sql("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
             Directory.Delete(sMapa, True)
         End Try
     End Sub
@@ -95,11 +39,11 @@ Public Class OstaloTests
         File.WriteAllText(sDatoteka, "samo povezava")
         Try
             ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka, "", "", "", "", "", True)
-            Assert.IsType(Of DBNull)(_Vrednost("SELECT [BINARY] FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka))
+            Assert.IsType(Of DBNull)(_Sql("SELECT [BINARY] FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka))
             ' A file still at its path is opened there, not read from the database.
             Assert.Equal(sDatoteka, ExportFileSQL_KNJ._PreberiFileIzSQLServer(Path.Combine(Path.GetTempPath, "v16ni.txt"), sDatoteka, False))
         Finally
-            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            _Sql("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
             File.Delete(sDatoteka)
         End Try
     End Sub
@@ -113,17 +57,17 @@ Public Class OstaloTests
             ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka)
             File.WriteAllText(sDatoteka, "druga različica")
             ' Stored again: No keeps the stored file.
-            _PritisniNapise("PATH", sDatoteka, "Naprej", "Prekini")
+            _PritisniVDialogu("PATH|" & sDatoteka, "Naprej", "Prekini")
             _PritisniVDialogu("_NoButton", "_OKButton")
             AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
-            Assert.Equal(4, CInt(_Vrednost("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+            Assert.Equal(4, CInt(_Sql("SELECT SIZE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
             ' Briši, confirmed, removes it.
-            _PritisniNapise("PATH", sDatoteka, "Briši")
+            _PritisniVDialogu("PATH|" & sDatoteka, "Briši")
             _PritisniVDialogu("_YesButton")
             AppVars._MDIParent._IzvediMeni("SHRANIDATOTEKO")
-            Assert.Equal(0, CInt(_Vrednost("SELECT COUNT(*) FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
+            Assert.Equal(0, CInt(_Sql("SELECT COUNT(*) FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)))
         Finally
-            _Vrednost("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
+            _Sql("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
             File.Delete(sDatoteka)
         End Try
     End Sub
@@ -144,12 +88,12 @@ Public Class OstaloTests
             AppVars._MDIParent._IzvediMeni("TECAJIINTERNET")
             ' Run twice: a rate is replaced, not added again; JPY is not in VALUTA.
             AppVars._MDIParent._IzvediMeni("TECAJIINTERNET")
-            Assert.Equal(2, CInt(_Vrednost("SELECT COUNT(*) FROM TECAJ WHERE DATUM=@p0", sDatum)))
-            Assert.Equal(1.0512D, CDec(_Vrednost("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='USD' AND DATUM=@p0", sDatum)))
-            Assert.Equal(0.9378D, CDec(_Vrednost("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='CHF' AND DATUM=@p0", sDatum)))
+            Assert.Equal(2, CInt(_Sql("SELECT COUNT(*) FROM TECAJ WHERE DATUM=@p0", sDatum)))
+            Assert.Equal(1.0512D, CDec(_Sql("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='USD' AND DATUM=@p0", sDatum)))
+            Assert.Equal(0.9378D, CDec(_Sql("SELECT SREDNJI FROM TECAJ WHERE DEVIZA='CHF' AND DATUM=@p0", sDatum)))
         Finally
             CynoTia.My.MySettings.Default.TecajnicaURL = sNaslov
-            _Vrednost("DELETE FROM TECAJ WHERE DATUM=@p0", sDatum)
+            _Sql("DELETE FROM TECAJ WHERE DATUM=@p0", sDatum)
             File.Delete(sSeznam)
         End Try
     End Sub
@@ -159,20 +103,20 @@ Public Class OstaloTests
         Baza._Zacni()
         Dim sGlave As String = ""
         Dim nVrstic As Integer = -1
-        _VModalnem(Of SplosnaGrid)(Sub(frm)
-                                       sGlave = String.Join(",", frm._objDataGridView.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
-                                       ' F4 on the grid, as the user presses it: a new rate on a new date, saved.
-                                       _PritisniNapise("DATUM", "02.01.2020", "Shrani")
-                                       frm.GetType.GetMethod("_objDataGridView_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {frm._objDataGridView, New KeyEventArgs(Keys.F4)})
-                                       nVrstic = frm._objTmpDT.Select("DATUM='2020-01-02'").Length
-                                   End Sub)
+        _PritisniVDialogu(_VOknu(Of SplosnaGrid)(Sub(frm)
+                                                     sGlave = String.Join(",", frm._objDataGridView.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
+                                                     ' F4 on the grid, as the user presses it: a new rate on a new date, saved.
+                                                     _PritisniVDialogu("DATUM|02.01.2020", "Shrani")
+                                                     frm.GetType.GetMethod("_objDataGridView_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {frm._objDataGridView, New KeyEventArgs(Keys.F4)})
+                                                     nVrstic = frm._objTmpDT.Select("DATUM='2020-01-02'").Length
+                                                 End Sub))
         Try
             AppVars._MDIParent._IzvediMeni("TECAJ")
             Assert.Equal("Datum,Valuta,Enota,Srednji tečaj", sGlave)
             Assert.Equal(1, nVrstic)
-            Assert.Equal(1, CInt(_Vrednost("SELECT COUNT(*) FROM TECAJ WHERE DATUM='20200102'")))
+            Assert.Equal(1, CInt(_Sql("SELECT COUNT(*) FROM TECAJ WHERE DATUM='20200102'")))
         Finally
-            _Vrednost("DELETE FROM TECAJ WHERE DATUM='20200102'")
+            _Sql("DELETE FROM TECAJ WHERE DATUM='20200102'")
         End Try
     End Sub
 
@@ -180,7 +124,7 @@ Public Class OstaloTests
     Public Sub Pomoc_PrikazeBesediloPomociGlavnegaOkna()
         Baza._Zacni()
         Dim sBesedilo As String = ""
-        _VModalnem(Of SplosnaRTF)(Sub(frm) sBesedilo = _Besedila(frm))
+        _PritisniVDialogu(_VOknu(Of SplosnaRTF)(Sub(frm) sBesedilo = String.Concat(_Vse(frm).OfType(Of RichTextBox).Select(Function(r) r.Text))))
         AppVars._MDIParent._IzvediMeni("POMOC")
         Assert.Contains("Ukaze izberete v meniju glavnega okna", sBesedilo)
     End Sub
@@ -188,23 +132,16 @@ Public Class OstaloTests
     <Fact>
     Public Sub Nadgradnja_SeUstaviPriPreverjanjuLicenceInNeSpremeniNicesar()
         Baza._Zacni()
-        Dim sProginf As String = CStr(_Vrednost("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF"))
-        Dim bOkno As Boolean = False
-        Dim objUra As New Timer With {.Interval = 200}
-        AddHandler objUra.Tick, Sub()
-                                    For Each frm As Form In Application.OpenForms
-                                        If frm.Modal Then bOkno = True : frm.Close()
-                                    Next
-                                End Sub
-        objUra.Start()
+        Dim sProginf As String = CStr(_Sql("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF"))
+        ' No dialog may come up: one that does is closed.
+        _PritisniVDialogu("<zapri>")
         AppVars._MDIParent._IzvediMeni("NADGRADI")
         Application.DoEvents()
-        objUra.Stop()
-        Assert.False(bOkno)
-        Assert.Equal(sProginf, CStr(_Vrednost("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF")))
-        Assert.Equal(0, CInt(_Vrednost("SELECT COUNT(*) FROM NADGRADI WHERE DATUM_CEKIRANJA IS NOT NULL OR ZACETEK_NALAGANJA IS NOT NULL OR SPOROCILO_LOG IS NOT NULL")))
+        Assert.Equal(0, _Odgovorjenih())
+        Assert.Equal(sProginf, CStr(_Sql("SELECT SIFRA + '|' + TIP_BAZE + '|' + CONVERT(varchar(8), ZAD_NADGRADNJA, 112) FROM PROGINF")))
+        Assert.Equal(0, CInt(_Sql("SELECT COUNT(*) FROM NADGRADI WHERE DATUM_CEKIRANJA IS NOT NULL OR ZACETEK_NALAGANJA IS NOT NULL OR SPOROCILO_LOG IS NOT NULL")))
         ' The licence code decodes to nothing: its last three characters are no user code.
-        Assert.Equal("", New Encription()._Decrypt(CStr(_Vrednost("SELECT SIFRA FROM PROGINF"))))
+        Assert.Equal("", New Encription()._Decrypt(CStr(_Sql("SELECT SIFRA FROM PROGINF"))))
     End Sub
 
     <Fact>
@@ -231,22 +168,22 @@ Public Class OstaloTests
     <Fact>
     Public Sub Fifo_IzdajaPoPrvihPrejemih()
         Baza._Zacni()
-        _Vrednost("UPDATE SKUPAJ SET FIFOCENA=0 WHERE SKLAD1='  3'")
+        _Sql("UPDATE SKUPAJ SET FIFOCENA=0 WHERE SKLAD1='  3'")
         AppVars._MDIParent._IzvediMeni("FIFO")
         ' 10 at 5.00 and 10 at 5.50 received, 15 issued: (10*5.00 + 5*5.50)/15.
-        Assert.Equal(5.1667D, CDec(_Vrednost("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026N00000002'")))
-        Assert.Equal(5.5D, CDec(_Vrednost("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026D00000004'")))
+        Assert.Equal(5.1667D, CDec(_Sql("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026N00000002'")))
+        Assert.Equal(5.5D, CDec(_Sql("SELECT FIFOCENA FROM SKUPAJ WHERE STEVILKA='2026D00000004'")))
     End Sub
 
     <Fact>
     Public Sub Place_ObrazecIzSlovarjaZGumbi()
         Baza._Zacni()
         Dim sNaslov As String = "", sUre As String = "", sGumbi As String = ""
-        _VModalnem(Of OSSplosna)(Sub(frm)
-                                     sNaslov = frm.Text
-                                     sUre = mDic._VAR("URE", frm)
-                                     sGumbi = String.Join(",", frm.Controls.Find("Button", True).Select(Function(b) b.Text))
-                                 End Sub)
+        _PritisniVDialogu(_VOknu(Of OSSplosna)(Sub(frm)
+                                                   sNaslov = frm.Text
+                                                   sUre = mDic._VAR("URE", frm)
+                                                   sGumbi = String.Join(",", frm.Controls.Find("Button", True).Select(Function(b) b.Text))
+                                               End Sub))
         AppVars._MDIParent._IzvediMeni("PLACE")
         Assert.Equal("Obračun plač", sNaslov)
         Assert.Equal("168", sUre)
@@ -262,13 +199,13 @@ Public Class OstaloTests
             Assert.Equal("Exchange rates", Prevodi._Prevedi("Tečajna lista"))
             Assert.Equal("Exchange rates", Prevodi._Prevedi("&Tečajna lista"))
             Assert.Equal("Tecaj v16", Prevodi._Prevedi("Tecaj v16"))
-            Assert.Equal("", _Vrednost("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Tecaj v16' AND TIP='EN'"))
+            Assert.Equal("", _Sql("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Tecaj v16' AND TIP='EN'"))
             Assert.Equal("Tečajna lista", Prevodi._Prevedi_VSlo("Exchange rates"))
             AppVars._gsTipPrevoda = ""
             Assert.Equal("Tečajna lista", Prevodi._Prevedi("Tečajna lista"))
         Finally
             AppVars._gsTipPrevoda = sTip
-            _Vrednost("DELETE FROM SLOVAR WHERE SLOBESEDA='Tecaj v16'")
+            _Sql("DELETE FROM SLOVAR WHERE SLOBESEDA='Tecaj v16'")
         End Try
     End Sub
 
@@ -281,11 +218,11 @@ Public Class OstaloTests
                                                          aVrstice.Add(String.Join("|", r.ItemArray.Where(Function(o) TypeOf o Is String).Concat({CDec(r("Saldo")).ToString(Globalization.CultureInfo.InvariantCulture)})))
                                                      Next
                                                  End Sub
-        _VModalnem(objBeri)
+        _PritisniVDialogu(_VOknu(objBeri))
         Ostalo._Pregled_Saldakontov("K", "       1", True)
         Assert.Equal({"12-000|26-0001|-0.25", "12-000|26-0003|0.37"}, aVrstice.ToArray)
         aVrstice.Clear()
-        _VModalnem(objBeri)
+        _PritisniVDialogu(_VOknu(objBeri))
         Ostalo._Pregled_Saldakontov("D", "       2")
         Assert.Equal({"22-000|-121.80"}, aVrstice.ToArray)
     End Sub

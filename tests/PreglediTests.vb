@@ -5,13 +5,6 @@ Imports System.Text.RegularExpressions
 ''' <summary>Dictionary reports, their exports, the charts and mailing a report as PDF (jobs 8-11).</summary>
 <Collection("Baza")>
 Public Class PreglediTests
-    Private Shared Sub _Izvedi(ByVal sSQL As String)
-        Using h As New HDABase("P", 120)
-            h._sSQL = sSQL
-            h._ExecuteStoredProcedure()
-        End Using
-    End Sub
-
     ''' <summary>The text of each laid-out line of one kind, its cells joined by "|".</summary>
     Private Shared Function _Vrstice(ByVal dt As DataTable, ByVal sStatus As String, Optional ByVal nStran As Integer = 0) As List(Of String)
         Dim a As New List(Of String)
@@ -59,31 +52,15 @@ Public Class PreglediTests
         Return sb.ToString
     End Function
 
-    ''' <summary>Starts as the program does, with its main window shown for the MDI children.</summary>
-    Private Shared Sub _Zacni()
-        Baza._Zacni()
-        AppVars._MDIParent.Show()
-    End Sub
-
-    Private Shared Function _ZadnjiPregled() As HiBrowsePreview
-        Return AppVars._MDIParent.MdiChildren.OfType(Of HiBrowsePreview).Last
-    End Function
-
     ''' <summary>The number of the last job the printer "PDF" (cups-pdf) was given.</summary>
     Private Shared Function _ZadnjiPosel() As Integer
-        Dim p As New Process With {.StartInfo = New ProcessStartInfo("lpstat", "-W all -o PDF") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
-        p.Start()
-        Dim s As String = p.StandardOutput.ReadToEnd
-        p.WaitForExit()
-        Return Regex.Matches(s, "^PDF-(\d+)", RegexOptions.Multiline).Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).DefaultIfEmpty(0).Max
+        Return Regex.Matches(_Lpstat(), "^PDF-(\d+)", RegexOptions.Multiline).Cast(Of Match).Select(Function(m) CInt(m.Groups(1).Value)).DefaultIfEmpty(0).Max
     End Function
 
     <Fact>
     Public Sub Pregled_FromTheMenuShowsTheLaidOutRowsAndPrintsThem()
-        _Zacni()
-        _PritisniVDialogu("Button")
-        AppVars._MDIParent._IzvediMeni("P_SIFRBLAG")
-        Dim frm As HiBrowsePreview = _ZadnjiPregled()
+        _Meni("P_SIFRBLAG", "Button")
+        Dim frm As HiBrowsePreview = _Zadnje(Of HiBrowsePreview)()
         Try
             Dim dt As DataTable = frm._objMojDT
             Assert.Equal("Pregled blaga", frm.Text)
@@ -110,25 +87,21 @@ Public Class PreglediTests
         Assert.Contains("Grupa:|ORO|Naziv vsebuje:||", _Vrstice(iz._objHiBrowseDT, "HEADER1"))
 
         Dim pg As PreglediPogoji = _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "o")
-        For Each c As CheckBox In _Vsi(pg).OfType(Of CheckBox)
+        For Each c As CheckBox In _Vse(pg).OfType(Of CheckBox)
             c.Checked = (c.Text = "Samo artikli z zalogo")
         Next
-        _Vsi(pg).OfType(Of RadioButton).Single(Function(r) r.Text = "Nazivu").Checked = True
+        _Vse(pg).OfType(Of RadioButton).Single(Function(r) r.Text = "Nazivu").Checked = True
         iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
         Assert.Equal({"Kladivo 500 g", "Vijak M8x40 pocinkan"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
         Assert.Contains("Število artiklov:|2|||Skupaj:|140,00|690,00|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
     End Sub
 
-    Private Shared Function _Vsi(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(_Vsi(x)))
-    End Function
-
     <Fact>
     Public Sub Pregled_LongReportBreaksPagesUnderTheFooterAndRepeatsTheHeader()
         Baza._Zacni()
-        _Izvedi("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
+        _Sql("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
         For i As Integer = 1 To 90
-            _Izvedi("INSERT INTO BLAGO (SIFRABLAGA, NAZIV, ME, GRUPA, CENIK1, AKTIVNA) VALUES ('TPRELOM" & i.ToString("000") & "', 'Prelomni artikel " & i & "', 'KOS', 'PIS', 1, 1)")
+            _Sql("INSERT INTO BLAGO (SIFRABLAGA, NAZIV, ME, GRUPA, CENIK1, AKTIVNA) VALUES (@p0, @p1, 'KOS', 'PIS', 1, 1)", "TPRELOM" & i.ToString("000"), "Prelomni artikel " & i)
         Next
         Try
             Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "Prelomni"))
@@ -144,7 +117,7 @@ Public Class PreglediTests
                 If nStran > 1 Then Assert.Contains("Šifra|Naziv|EM|Grupa|Cena|Zaloga|Vrednost|", _Vrstice(dt, "HEADERN", nStran))
             Next
         Finally
-            _Izvedi("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
+            _Sql("DELETE FROM BLAGO WHERE SIFRABLAGA LIKE 'TPRELOM%'")
         End Try
     End Sub
 
@@ -181,16 +154,10 @@ Public Class PreglediTests
         End Try
     End Sub
 
-    Private Shared Function _Graf() As GrafiForma
-        Return AppVars._MDIParent.MdiChildren.OfType(Of GrafiForma).Last
-    End Function
-
     <Fact>
     Public Sub Graf_FromTheMenuChartsTheSalesByMonth()
-        _Zacni()
-        _PritisniVDialogu("Button")
-        AppVars._MDIParent._IzvediMeni("PRODAJAGRAFI")
-        Dim frm As GrafiForma = _Graf()
+        _Meni("PRODAJAGRAFI", "Button")
+        Dim frm As GrafiForma = _Zadnje(Of GrafiForma)()
         Try
             Dim c As ZedGraph.CurveItem = frm.ZedGraphControl1.GraphPane.CurveList.Single
             Assert.Equal("PRODAJA", c.Label.Text)
@@ -203,7 +170,8 @@ Public Class PreglediTests
 
     <Fact>
     Public Sub Graf_ASecondTextColumnNamesTheSeries()
-        _Zacni()
+        Baza._Zacni()
+        AppVars._MDIParent.Show()
         Dim frm As New GrafiForma With {._sTabelaDic = "P_PRODAJEGRAF", ._bPoPosolovalncah = True, ._sWhere = " and s.DATUM>='20260401'"}
         frm.Show()
         Try
@@ -220,21 +188,13 @@ Public Class PreglediTests
 
     <Fact>
     Public Sub Graf_BookkeepingChartFromTheMenuTakesTheWorkingYear()
-        _Zacni()
-        _PritisniVDialogu("Button")
-        AppVars._MDIParent._IzvediMeni("GRAFIKNJ")
-        Dim frm As GrafiForma = _Graf()
+        _Meni("GRAFIKNJ", "Button")
+        Dim frm As GrafiForma = _Zadnje(Of GrafiForma)()
         Try
             Dim p As ZedGraph.GraphPane = frm.ZedGraphControl1.GraphPane
             Assert.Equal({"BREME", "DOBRO"}, p.CurveList.Select(Function(c) c.Label.Text).ToArray)
             Assert.Matches("^ and +k\.Leto=" & AppVars._gsLetoGK & " *$", frm._sWhere)
-            Dim nBreme As Double
-            Using h As New HDABase("P", 120)
-                h._sSQL = "SELECT SUM(Breme) FROM KNJ WHERE Leto=" & AppVars._gsLetoGK
-                h._OpenConnection()
-                h._InitializeCommand()
-                nBreme = h._cobjComm.ExecuteScalar
-            End Using
+            Dim nBreme As Double = _Sql("SELECT SUM(Breme) FROM KNJ WHERE Leto=@p0", AppVars._gsLetoGK)
             Assert.Equal(nBreme, Enumerable.Range(0, p.CurveList(0).Points.Count).Sum(Function(i) p.CurveList(0).Points(i).Y), 2)
         Finally
             frm.Close()
@@ -243,15 +203,13 @@ Public Class PreglediTests
 
     <Fact>
     Public Sub Posta_MailsTheReportAsPdfThroughOutlookAndThroughMapi()
-        _Zacni()
-        _PritisniVDialogu("Button")
-        AppVars._MDIParent._IzvediMeni("P_SIFRBLAG")
-        Dim frm As HiBrowsePreview = _ZadnjiPregled()
+        _Meni("P_SIFRBLAG", "Button")
+        Dim frm As HiBrowsePreview = _Zadnje(Of HiBrowsePreview)()
         Dim sMapa As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "outbox")
         Directory.CreateDirectory(sMapa)
         Try
             For Each sOutlook As String In {"1", "0"}
-                _Izvedi("UPDATE NASTAVITVE SET VREDNOST='" & sOutlook & "' WHERE UPORABNIK='" & AppVars._gsUporabnik & "' AND SPREMENLJIVKA='OFFICEOUTLOOK'")
+                _Sql("UPDATE NASTAVITVE SET VREDNOST=@p0 WHERE UPORABNIK=@p1 AND SPREMENLJIVKA='OFFICEOUTLOOK'", sOutlook, AppVars._gsUporabnik)
                 Dim aPrej As String() = Directory.GetFiles(sMapa, "*.eml")
                 frm.ToolStripButton2.PerformClick()
                 Dim sPosta As String = File.ReadAllText(Directory.GetFiles(sMapa, "*.eml").Except(aPrej).Single)
@@ -260,7 +218,7 @@ Public Class PreglediTests
             Next
             Assert.Contains("Vijak M8x40 pocinkan", _BesediloPdf(Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf")))
         Finally
-            _Izvedi("UPDATE NASTAVITVE SET VREDNOST='1' WHERE UPORABNIK='" & AppVars._gsUporabnik & "' AND SPREMENLJIVKA='OFFICEOUTLOOK'")
+            _Sql("UPDATE NASTAVITVE SET VREDNOST='1' WHERE UPORABNIK=@p0 AND SPREMENLJIVKA='OFFICEOUTLOOK'", AppVars._gsUporabnik)
             frm.Close()
         End Try
     End Sub

@@ -4,57 +4,8 @@ Imports CynoTia
 <Collection("Baza")>
 Public Class SifrantiTests
     Private Function _OdpriSifrant(ByVal sIme As String) As SifrantF3Parcialno
-        Baza._Zacni()
-        AppVars._MDIParent.Show()
-        AppVars._MDIParent._IzvediMeni(sIme)
-        Return AppVars._MDIParent.MdiChildren.OfType(Of SifrantF3Parcialno).Last
-    End Function
-
-    ''' <summary>Runs each step on the topmost modal form until the step says it is done.</summary>
-    Private Shared Sub _VDialogih(ByVal ParamArray aKoraki() As Func(Of Form, Boolean))
-        Dim n As Integer = 0, nTikov As Integer = 0
-        Dim objUra As New Timer With {.Interval = 300}
-        AddHandler objUra.Tick, Sub()
-                                    Dim frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal And f.Visible)
-                                    If frm Is Nothing Then Exit Sub
-                                    nTikov += 1
-                                    If nTikov > 100 Then objUra.Stop() : frm.Close() : Exit Sub
-                                    If aKoraki(n)(frm) Then
-                                        n += 1 : nTikov = 0
-                                        If n = aKoraki.Length Then objUra.Stop()
-                                    End If
-                                End Sub
-        objUra.Start()
-    End Sub
-
-    ''' <summary>A step that presses the button named or captioned sGumb.</summary>
-    Private Shared Function _Pritisni(ByVal sGumb As String) As Func(Of Form, Boolean)
-        Return Function(frm)
-                   Dim objGumb As Button = frm.Controls.Find(sGumb, True).OfType(Of Button).FirstOrDefault(Function(b) b.Visible)
-                   If objGumb Is Nothing Then objGumb = _Gumbi(frm).FirstOrDefault(Function(b) b.Visible And b.Text.Replace("&", "") = sGumb)
-                   If objGumb Is Nothing Then Return False
-                   frm.BeginInvoke(New MethodInvoker(AddressOf objGumb.PerformClick))
-                   Return True
-               End Function
-    End Function
-
-    Private Shared Iterator Function _Gumbi(ByVal c As Control) As IEnumerable(Of Button)
-        For Each o As Control In c.Controls
-            If TypeOf o Is Button Then Yield CType(o, Button)
-            For Each b As Button In _Gumbi(o) : Yield b : Next
-        Next
-    End Function
-
-    Private Shared Function _Vrednost(ByVal sSQL As String, ByVal ParamArray aVrednosti() As String) As Object
-        Using h As New HDABase("P", 120)
-            h._sSQL = sSQL
-            h._OpenConnection()
-            h._InitializeCommand()
-            For i As Integer = 0 To aVrednosti.Length - 1
-                h._AddParameter("@P" & i, "VARCHAR", -1, aVrednosti(i))
-            Next
-            Return h._cobjComm.ExecuteScalar
-        End Using
+        _Meni(sIme)
+        Return _Zadnje(Of SifrantF3Parcialno)()
     End Function
 
     <Fact>
@@ -77,23 +28,23 @@ Public Class SifrantiTests
         Dim sPredlog As String = mDic._VAR("SIFRABLAGA", frm)
         Try
             Assert.Equal("4", Trim(sPredlog))
-            _VDialogih(_Pritisni("_OKButton"), _Pritisni("_OKButton"))
+            _PritisniVDialogu("_OKButton", "_OKButton")
             frm._GumbShrani.PerformClick()
-            Assert.Null(_Vrednost("SELECT NAZIV FROM BLAGO WHERE SIFRABLAGA=@P0", sPredlog))
+            Assert.Null(_Sql("SELECT NAZIV FROM BLAGO WHERE SIFRABLAGA=@p0", sPredlog))
             mDic._VAR("NAZIV", frm, "Testni artikel")
             frm._GumbShrani.PerformClick()
-            Assert.Equal("Testni artikel", _Vrednost("SELECT NAZIV FROM BLAGO WHERE SIFRABLAGA=@P0", sPredlog))
+            Assert.Equal("Testni artikel", _Sql("SELECT NAZIV FROM BLAGO WHERE SIFRABLAGA=@p0", sPredlog))
             Assert.Equal("5", Trim(mDic._VAR("SIFRABLAGA", frm)))
         Finally
             frm.Close()
-            _Vrednost("DELETE FROM BLAGO WHERE SIFRABLAGA=@P0; DELETE FROM BLAGOLOC WHERE SIFRABLAGAL=@P0; DELETE FROM BLAGNAZ WHERE SIFRABLAGA=@P0", sPredlog)
+            _Sql("DELETE FROM BLAGO WHERE SIFRABLAGA=@p0; DELETE FROM BLAGOLOC WHERE SIFRABLAGAL=@p0; DELETE FROM BLAGNAZ WHERE SIFRABLAGA=@p0", sPredlog)
         End Try
     End Sub
 
     <Fact>
     Public Sub KontrolaPrometa_BlocksTheDeleteOfAnItemWithTurnoverOnly()
         Baza._Zacni()
-        _VDialogih(_Pritisni("_OKButton"))
+        _PritisniVDialogu("_OKButton")
         Assert.False(Ostalo._Kontrola_prometa("            2", "BLAGO"))
         Assert.True(Ostalo._Kontrola_prometa("           99", "BLAGO"))
     End Sub
@@ -101,7 +52,7 @@ Public Class SifrantiTests
     <Fact>
     Public Sub TiskajSifrant_ShowsThePreviewOfTheCodeList()
         Dim frm As SifrantF3Parcialno = _OdpriSifrant("BLAGO")
-        _VDialogih(_Pritisni("_objTiskajBtn"))
+        _PritisniVDialogu("_objTiskajBtn")
         SifrantPrintanje._TiskajSifrant("BLAGO")
         Dim objPredogled As HiBrowsePreview = AppVars._MDIParent.MdiChildren.OfType(Of HiBrowsePreview).Single
         Dim aCelice As IEnumerable(Of String) = objPredogled._objMojDT.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(o) o.ToString))
@@ -114,24 +65,23 @@ Public Class SifrantiTests
     Public Sub NastavitevTiskanja_SavesThePrintedColumnsOnlyWhenTheyAddUpTo100()
         Baza._Zacni()
         Dim aVrstica As DataRow = Nothing
-        _VDialogih(Function(f)
-                       Dim frm As SplosnaGrid = TryCast(f, SplosnaGrid)
-                       If frm Is Nothing Then Return False
-                       aVrstica = frm._objTmpDT.Select("polje='KODA'")(0)
-                       aVrstica("izpis") = "DA"
-                       Return _Pritisni("Shrani")(f)
-                   End Function,
-                   _Pritisni("_OKButton"),
-                   Function(f)
-                       If Not TypeOf f Is SplosnaGrid Then Return False
-                       aVrstica("izpis") = "NE"
-                       aVrstica("opis") = "EAN"
-                       Return _Pritisni("Shrani")(f)
-                   End Function)
+        _PritisniVDialogu(Function(f As Form)
+                              Dim frm As SplosnaGrid = TryCast(f, SplosnaGrid)
+                              If frm Is Nothing Then Return False
+                              aVrstica = frm._objTmpDT.Select("polje='KODA'")(0)
+                              aVrstica("izpis") = "DA"
+                              Return True
+                          End Function, "Shrani", "_OKButton",
+                          Function(f As Form)
+                              If Not TypeOf f Is SplosnaGrid Then Return False
+                              aVrstica("izpis") = "NE"
+                              aVrstica("opis") = "EAN"
+                              Return True
+                          End Function, "Shrani")
         SifrantPrintanje._Nastavitev_SifrantPrintanje("BLAGO")
-        Assert.Equal(6, CInt(_Vrednost("SELECT COUNT(*) FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND IZPIS=1")))
-        Assert.Equal("EAN", _Vrednost("SELECT OPIS FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND POLJE='KODA'"))
-        _Vrednost("DELETE FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND IZPIS=0")
+        Assert.Equal(6, CInt(_Sql("SELECT COUNT(*) FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND IZPIS=1")))
+        Assert.Equal("EAN", _Sql("SELECT OPIS FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND POLJE='KODA'"))
+        _Sql("DELETE FROM I_SIFRANT WHERE SIFRANT='BLAGO' AND IZPIS=0")
     End Sub
 
     <Fact>
@@ -158,20 +108,10 @@ Public Class SifrantiTests
     Public Sub ZalogaInKartica_ShowTheItemsStockPerWarehouseAndItsMovements()
         Baza._Zacni()
         Dim objZaloga, objKartica As DataTable
-        _VDialogih(Function(f)
-                       If Not TypeOf f Is SplosnaGrid Then Return False
-                       objZaloga = CType(f, SplosnaGrid)._objTmpDT
-                       f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
-                       Return True
-                   End Function)
+        _PritisniVDialogu(_VOknu(Of SplosnaGrid)(Sub(f) objZaloga = f._objTmpDT))
         Ostalo._SpecifikacijaBlagaSklad("            2", False)
         Assert.Equal(50D, CDec(objZaloga.Select("skladisce='  1'")(0)("saldoblaga")))
-        _VDialogih(Function(f)
-                       If Not TypeOf f Is SplosnaGrid Then Return False
-                       objKartica = CType(f, SplosnaGrid)._objTmpDT
-                       f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
-                       Return True
-                   End Function)
+        _PritisniVDialogu(_VOknu(Of SplosnaGrid)(Sub(f) objKartica = f._objTmpDT))
         Ostalo._Kartice_Grid(Nothing, "            2", "", "", False, False, "", False, False, False, False)
         Assert.Equal(4, objKartica.Rows.Count)
     End Sub
@@ -181,14 +121,10 @@ Public Class SifrantiTests
         Baza._Zacni()
         Dim sMapa As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
         Dim nPrej As Integer = If(IO.Directory.Exists(sMapa), IO.Directory.GetFiles(sMapa).Length, 0)
-        _VDialogih(Function(f)
-                       If f.Controls.Find("HiText", True).Length = 0 Then Return False
-                       mDic._VAR("TISK_OVOJ_TOPY", f, "55")
-                       Return _Pritisni("Tiskaj")(f)
-                   End Function, _Pritisni("OK"), _Pritisni("Prekini"))
+        _PritisniVDialogu("TISK_OVOJ_TOPY|55", "Tiskaj", "OK", "Prekini")
         Ostalo._Tiskanje_Ovojnica("       2", "Železnina Novak d.o.o.", "Industrijska 5", "2000 Maribor", "", "Slovenija")
-        Assert.Equal(55D, CDec(_Vrednost("SELECT VREDNOST FROM GLOBNAST WHERE SPREMENLJIVKA='TISK_OVOJ_TOPY'")))
-        _Vrednost("UPDATE GLOBNAST SET VREDNOST='60' WHERE SPREMENLJIVKA='TISK_OVOJ_TOPY'")
+        Assert.Equal(55D, CDec(_Sql("SELECT VREDNOST FROM GLOBNAST WHERE SPREMENLJIVKA='TISK_OVOJ_TOPY'")))
+        _Sql("UPDATE GLOBNAST SET VREDNOST='60' WHERE SPREMENLJIVKA='TISK_OVOJ_TOPY'")
         AppVars._VARGLOB("TISK_OVOJ_TOPY", "N", 60, False)
         Dim dKonec As Date = Now.AddSeconds(30)
         Do While Now < dKonec AndAlso Not (IO.Directory.Exists(sMapa) AndAlso IO.Directory.GetFiles(sMapa).Length > nPrej)
