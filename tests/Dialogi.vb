@@ -7,8 +7,8 @@ Public Module Dialogi
     ''' <summary>Each step acts on the topmost modal dialog: the name or caption of a button presses it
     ''' ("field|value" steps before it type into that dialog first), "=text" answers an InputBox (its OK
     ''' is the AcceptButton), "&lt;zapri&gt;" closes a dialog without buttons, and a Sub or Function(frm As Form)
-    ''' is a step of the test's own (a Function is done when it gives True). A step a dialog could not
-    ''' take for 30 s closes it, so CI cannot hang; _Odgovorjenih tells how many steps were done.</summary>
+    ''' is a step of the test's own (a Function is done when it gives True). A dialog that takes no step
+    ''' for 30 s is closed, so CI cannot hang; _Odgovorjenih tells how many steps were done.</summary>
     Public Sub _PritisniVDialogu(ByVal ParamArray aKoraki() As Object)
         Dim n As Integer = 0, nTikov As Integer = 0
         Dim objUra As New Timer With {.Interval = 300}

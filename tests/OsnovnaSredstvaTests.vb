@@ -83,7 +83,7 @@ Public Class OsnovnaSredstvaTests
             Assert.Contains("2027", AppVars._MDIParent.ToolStripLabel1.Text)
         Finally
             _Sql("DELETE FROM zgodovinaos WHERE (tip = 'K' AND datspremembe = '20261231') OR (tip = 'Z' AND datspremembe = '20270101'); " &
-                    "DELETE FROM obracunos WHERE leto = 2027; DELETE FROM obros WHERE leto = 2027")
+                 "DELETE FROM obracunos WHERE leto = 2027; DELETE FROM obros WHERE leto = 2027")
             AppVars._gsLetoGK = "2026"
             AppVars._MDIParent.ToolStripLabel1.Text = "Leto za vnos podatkov:2026"
         End Try
@@ -101,7 +101,7 @@ Public Class OsnovnaSredstvaTests
             ' A 'K' row in the year closes it: no more depreciation for it.
             AppVars._gsLetoGK = "2026"
             _Sql("INSERT INTO zgodovinaos (sifraos, datspremembe, opis, tip, nabavna, popnabavna) VALUES ('1', '20261231', 'Končna vrednost', 'K', 12000, 2400); " &
-                    "DELETE FROM obracunos WHERE leto = 2026")
+                 "DELETE FROM obracunos WHERE leto = 2026")
             _PritisniVDialogu("_OKButton")
             AppVars._MDIParent._IzvediMeni("OS_OBRACUNAM")
             Assert.Equal(0D, _Stevilo("SELECT count(*) FROM obracunos WHERE leto = 2026"))
