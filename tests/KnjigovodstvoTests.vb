@@ -210,7 +210,21 @@ Public Class KnjigovodstvoTests
         Finally
             _Sql("DELETE FROM NASTNAZIVA WHERE ImeSpr=@p0", "TESTNAST")
         End Try
+
+        ' The user's settings dialog (mDic._AZUR_NASTAVITEV) saves a ticked setting into NASTAVITVE.
+        Try
+            _Meni("NASTAVITVEUPORABNIKA", Function(frm As Form) _Oznaci(frm, "OpenOffice"), "Shrani")
+            Assert.Equal("1", _Sql("SELECT VREDNOST FROM NASTAVITVE WHERE UPORABNIK=@p0 AND SPREMENLJIVKA=@p1", "001", "OPENOFFICE"))
+        Finally
+            _Sql("UPDATE NASTAVITVE SET VREDNOST=@p0 WHERE UPORABNIK=@p1 AND SPREMENLJIVKA=@p2", "0", "001", "OPENOFFICE")
+        End Try
     End Sub
+
+    Private Function _Oznaci(ByVal frm As Form, ByVal sNapis As String) As Boolean
+        Dim objPolje As CheckBox = _Vse(frm).OfType(Of CheckBox).FirstOrDefault(Function(c) c.Text = sNapis)
+        If objPolje IsNot Nothing Then objPolje.Checked = True
+        Return objPolje IsNot Nothing
+    End Function
 
     <Fact>
     Public Sub PaymentOrdersAndCompensations_ShowTheirRows()

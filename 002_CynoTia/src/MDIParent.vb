@@ -43,6 +43,7 @@ Public Class MDIParent
             Case "PRENOSNL_DRUGABAZA" : Knjigovodstvo._PrenosNL_DRUGABAZA()
             Case "ZAMENJAJTEMELJ" : Knjigovodstvo._ZamenjajTemelj()
             Case "UPORABNIK" : Knjigovodstvo._Uporabnik()
+            Case "NASTAVITVEUPORABNIKA" : mDic._AZUR_NASTAVITEV(_sIme, "OFFICE")
             Case "VIRMANI" : Knjigovodstvo._VIRMANI()
             Case "KOMPENZACIJE" : Knjigovodstvo._KOMPENZACIJE()
             Case "KREIRAJBAZOOS" : MFunkcijeOS._KreirajBazoOS(AppVars._gsBaza.Split(";"c)(1).ToUpper.Replace("DATABASE=", ""))
