@@ -13,9 +13,11 @@ start)
     bash stubs/SqlServer/sqlserver.sh load "$f" "$db"
   done
   mkdir -p /tmp/CynoTia && cp $sql/dtecbs-l.xml /tmp/CynoTia/
-  if ! lpstat -r >/dev/null 2>&1; then
+  # lpstat -r exits 0 whether or not the scheduler runs: its words tell.
+  running() { LC_ALL=C lpstat -r 2>/dev/null | grep -q "is running"; }
+  if ! running; then
     mkdir -p /run/cups && cupsd
-    for i in $(seq 1 20); do lpstat -r >/dev/null 2>&1 && break; sleep 0.5; done
+    for i in $(seq 1 20); do running && break; sleep 0.5; done
   fi
   lpstat -p PDF >/dev/null 2>&1 ||
     lpadmin -p PDF -E -v cups-pdf:/ -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd
