@@ -107,7 +107,7 @@ Public Class SifrantiTests
     <Fact>
     Public Sub ZalogaInKartica_ShowTheItemsStockPerWarehouseAndItsMovements()
         Baza._Zacni()
-        Dim objZaloga, objKartica As DataTable
+        Dim objZaloga As DataTable = Nothing, objKartica As DataTable = Nothing
         _PritisniVDialogu(_VOknu(Of SplosnaGrid)(Sub(f) objZaloga = f._objTmpDT))
         Ostalo._SpecifikacijaBlagaSklad("            2", False)
         Assert.Equal(50D, CDec(objZaloga.Select("skladisce='  1'")(0)("saldoblaga")))

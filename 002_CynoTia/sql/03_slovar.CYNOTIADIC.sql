@@ -50,3 +50,18 @@ INSERT INTO MENU VALUES
     ('UNZIP', 'Razpakiranje arhiva (zip)', 'OSTALO', 7, '', 1, 0, 1, 0, 0),
     ('ORODJA', 'Orodna vrstica', 'ToolStrip', 1, '', 1, 0, 1, 0, 0)
 GO
+-- A dictionary table (the rows of a form, a code list, a report or a grid: F3_Forma, F4_Polje, P_HiText, ...);
+-- every one has these columns. The later scripts create theirs through it.
+IF OBJECT_ID('_NovaTabelaSlovarja') IS NOT NULL DROP PROCEDURE _NovaTabelaSlovarja
+GO
+CREATE PROCEDURE _NovaTabelaSlovarja @sIme varchar(60)
+AS
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name = @sIme)
+EXEC ('CREATE TABLE [' + @sIme + '] (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(254),
+    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
+    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
+    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
+    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
+    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
+    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))')
+GO

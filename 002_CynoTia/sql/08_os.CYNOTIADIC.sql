@@ -7,14 +7,7 @@
 -- saving one turns the table its datafield names (<<GSLETOGK>> = the working year's two digits) into
 -- a synonym of that table in the chosen database; the fields are NASTNAZIVA values (SQLSamoProg is
 -- the one _NadgradnjaBazeOS adds). Shrani saves and runs _KreirajBazoOS.
-IF OBJECT_ID('NASTAVITVEPROGRAMA') IS NULL
-CREATE TABLE NASTAVITVEPROGRAMA (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
-    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
-    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
-    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
-    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
-    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
-    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+EXEC _NovaTabelaSlovarja 'NASTAVITVEPROGRAMA'
 GO
 IF NOT EXISTS (SELECT * FROM NASTAVITVEPROGRAMA WHERE TIP = 'P_Forma')
 INSERT INTO NASTAVITVEPROGRAMA (TIP, ZAPST, OPIS, WIDTH, HEIGHT) VALUES ('P_Forma', 1, 'Nastavitve programa', 600, 320)
@@ -35,14 +28,7 @@ INSERT INTO NASTAVITVEPROGRAMA (TIP, ZAPST, OPIS) VALUES ('P_Button', 1, 'Shrani
 GO
 -- UVOZI_IZ_MDB: MFunkcijeOS.UVOZI_IZ_MDB asks for the Access file (FILEMDB, kept in NASTNAZIVA);
 -- Naprej imports it.
-IF OBJECT_ID('UVOZI_IZ_MDB') IS NULL
-CREATE TABLE UVOZI_IZ_MDB (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
-    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
-    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
-    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
-    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
-    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
-    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+EXEC _NovaTabelaSlovarja 'UVOZI_IZ_MDB'
 GO
 IF NOT EXISTS (SELECT * FROM UVOZI_IZ_MDB WHERE TIP = 'P_Forma')
 INSERT INTO UVOZI_IZ_MDB (TIP, ZAPST, OPIS, WIDTH, HEIGHT) VALUES ('P_Forma', 1, 'Uvoz osnovnih sredstev iz Accessa', 640, 200)
@@ -58,14 +44,7 @@ GO
 -- SIFRAOS and stay short: wrapped in the printed selection it goes to OBLIKEETIKET.VIRPODATKOV,
 -- nvarchar(500)); the buttons whose caption holds "Tiskaj" print the chosen rows or all of them
 -- with the layout NalepkaOS (08_os.CYNOTIA.sql).
-IF OBJECT_ID('IZPISNALEPK') IS NULL
-CREATE TABLE IZPISNALEPK (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
-    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
-    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
-    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
-    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
-    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
-    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+EXEC _NovaTabelaSlovarja 'IZPISNALEPK'
 GO
 IF NOT EXISTS (SELECT * FROM IZPISNALEPK WHERE TIP = 'P_Forma')
 INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS, WIDTH, HEIGHT) VALUES ('P_Forma', 1, 'Nalepke osnovnih sredstev', 760, 480)
@@ -87,14 +66,7 @@ INSERT INTO IZPISNALEPK (TIP, ZAPST, OPIS) VALUES ('P_Button', 1, 'Tiskaj označ
 GO
 -- BLAGNAZ: the extra-description picker of MFunkcijeOS._VrniDodatenOpisBlago (SifrantF3All over
 -- the item's BLAGNAZ rows; TIP is returned, NAZIV is its description).
-IF OBJECT_ID('BLAGNAZ') IS NULL
-CREATE TABLE BLAGNAZ (TIP varchar(30) NOT NULL, ZAPST int NOT NULL DEFAULT 0, OPIS nvarchar(100), DATAFIELD varchar(60),
-    ALIGNMENT int NOT NULL DEFAULT 0, WIDTH int NOT NULL DEFAULT 0, HEIGHT int NOT NULL DEFAULT 0, [LEFT] int NOT NULL DEFAULT 0,
-    [TOP] int NOT NULL DEFAULT 0, TAB int, SIRINAOPISA int, SIRINAVNOSA int, SIRINAOPISAPOLJA int, MAXDOLZINA int,
-    NASTDOLZINA varchar(30), NUMBERFORMAT varchar(40), STEVDEC int, DEFAULTVREDNOST nvarchar(100), OBVEZNO bit NOT NULL DEFAULT 0,
-    [VISIBLE] int NOT NULL DEFAULT 1, SIFRANT varchar(60), VRNIPOLJE varchar(60), VRNIOPIS varchar(100),
-    DOVOLINOVOSIFRO bit NOT NULL DEFAULT 0, F3_ORDERBY varchar(60), PREGLED bit, POMOC nvarchar(254), BACKCOLOR varchar(20),
-    GLOBNAST varchar(50), FORMULA nvarchar(254), C_SELECT nvarchar(max), C_WHERE nvarchar(max), C_ORDERBY nvarchar(254))
+EXEC _NovaTabelaSlovarja 'BLAGNAZ'
 GO
 IF NOT EXISTS (SELECT * FROM BLAGNAZ WHERE TIP = 'F3_Forma')
 INSERT INTO BLAGNAZ (TIP, ZAPST, OPIS, C_SELECT) VALUES ('F3_Forma', 1, 'Dodatni opisi', 'SELECT * FROM BLAGNAZ')
