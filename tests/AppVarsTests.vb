@@ -12,8 +12,7 @@ Public Class AppVarsTests
         AppVars._VARGLOB("TestNastavitev", "S", "abc")
         AppVars._VARGLOB("TestNastavitev", "S", "xyz", True)
         ' Read back from the table, not from the cache.
-        AppVars._gobjGlobnNastDT = New DataTable
-        mDic._MyFillDataTable(AppVars._gobjGlobnNastDT, "P", "select * from globnast", 120)
+        AppVars._gobjGlobnNastDT = Nothing
         Assert.Equal("abc", AppVars._VARGLOB("TESTNASTAVITEV", "S"))
         _Sql("DELETE FROM GLOBNAST WHERE SPREMENLJIVKA=@p0", "TESTNASTAVITEV")
     End Sub

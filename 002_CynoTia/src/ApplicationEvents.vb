@@ -43,8 +43,8 @@ Namespace My
                 AppVars._gsTipPrevoda = .TipPrevoda
             End With
             IO.Directory.CreateDirectory(AppVars._gsPotDoIzpisov)
-            AppVars._gobjGlobnNastDT = New DataTable
-            mDic._MyFillDataTable(AppVars._gobjGlobnNastDT, "P", "select * from globnast", 120)
+            ' The GLOBNAST cache is read anew by the first _VARGLOB below.
+            AppVars._gobjGlobnNastDT = Nothing
             AppVars._gnDdvV = AppVars._VARGLOB("DDVV", "N")
             AppVars._gnDdvN = AppVars._VARGLOB("DDVN", "N")
             AppVars._gDomValuta = AppVars._VARGLOB("DOMVALUTA", "S")

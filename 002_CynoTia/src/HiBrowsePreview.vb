@@ -38,12 +38,17 @@ Public Class HiBrowsePreview
 
     Private Sub _Osvezi()
         _objStranLbl.Text = _nStran & " / " & _nMaxStran
-        Dim g As Graphics = _objStran.CreateGraphics
-        Dim _nPx As Single = g.DpiX / 25.4F * _nPovecava
-        g.Dispose()
+        Dim _nPx As Single = _PikslovNaMm()
         _objStran.Size = New Size(CInt(IIf(_bLezece, 297, 210) * _nPx), CInt(IIf(_bLezece, 210, 297) * _nPx))
         _objStran.Invalidate()
     End Sub
+
+    ''' <summary>Screen pixels to the millimetre of the page at the zoom shown.</summary>
+    Private Function _PikslovNaMm() As Single
+        Using g As Graphics = _objStran.CreateGraphics
+            Return g.DpiX / 25.4F * _nPovecava
+        End Using
+    End Function
 
     Private Sub _objStran_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles _objStran.Paint
         ' The whole page is drawn: libgdiplus misplaces a partial clip once the page unit changes.
@@ -76,9 +81,7 @@ Public Class HiBrowsePreview
     ''' <summary>Finds the row and column under the mouse and raises HBPPCellClick.</summary>
     Private Sub _objStran_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles _objStran.MouseClick
         If _objMojDT Is Nothing Then Exit Sub
-        Dim g As Graphics = _objStran.CreateGraphics
-        Dim _nPx As Single = g.DpiX / 25.4F * _nPovecava
-        g.Dispose()
+        Dim _nPx As Single = _PikslovNaMm()
         Dim x As Single = e.X / _nPx, y As Single = e.Y / _nPx
         For Each dr As DataRow In _objMojDT.Select("Page=" & _nStran)
             If IsDBNull(dr("CurrentY")) OrElse Not (y >= dr("CurrentY") And y < dr("CurrentY") + JeNul(dr("MaxHeight"), 0)) Then Continue For

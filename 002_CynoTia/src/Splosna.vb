@@ -13,8 +13,10 @@ Public Class Splosna
     ''' </summary>
     Public Function _Azuriraj_SAMOForma(ByVal _sTip As String) As Boolean
         Using _hDa As New HDABase("D", 120)
-            _hDa._sSQL = "select * from " & _sTabelaDic & " where tip='" & Replace(_sTip, "'", "''") & "'"
-            _hDa._FillDataReader()
+            _hDa._sSQL = "select * from " & _sTabelaDic & " where tip=@tip"
+            _hDa._InitializeCommand()
+            _hDa._AddParameter("@tip", "NVARCHAR", -1, _sTip)
+            _hDa._FillDataReaderParam()
             If Not _hDa._objDataReader.Read Then Return False
             Me.Width = IIf(_hDa._objDataReader.Item("Width") > _MDIParent.Width, _MDIParent.Width - 50, _hDa._objDataReader.Item("Width"))
             Me.Height = IIf(_hDa._objDataReader.Item("Height") > _MDIParent.Height, _MDIParent.Height - 50, _hDa._objDataReader.Item("Height"))

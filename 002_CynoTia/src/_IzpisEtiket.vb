@@ -11,7 +11,7 @@ Public Class _IzpisEtiket
 
     Private _sOpisEtikete As String
     Private _objOblikaDR As DataRow
-    Private _objPoljaDT As New DataTable
+    Private _objPoljaDT As DataTable
     Private _objPodatkiDT As New DataTable
     Private _nZapis As Integer
 
@@ -20,12 +20,10 @@ Public Class _IzpisEtiket
     End Sub
 
     Public Sub _Izpisi()
-        Dim _objOblikaDT As New DataTable
-        Dim _sOpis As String = Replace(_sOpisEtikete, "'", "''")
-        _MyFillDataTable(_objOblikaDT, "P", "select * from oblikeetiket where opisetikete='" & _sOpis & "'", 120)
+        Dim _objOblikaDT As DataTable = _VrsticeEtikete("oblikeetiket")
         If _objOblikaDT.Rows.Count = 0 Then Exit Sub
         _objOblikaDR = _objOblikaDT.Rows(0)
-        _MyFillDataTable(_objPoljaDT, "P", "select * from etikete where opisetikete='" & _sOpis & "'", 120)
+        _objPoljaDT = _VrsticeEtikete("etikete")
         _MyFillDataTable(_objPodatkiDT, "P", _objOblikaDR("virpodatkov").ToString, 120)
         If _objPodatkiDT.Rows.Count = 0 Then Exit Sub
 
@@ -40,6 +38,18 @@ Public Class _IzpisEtiket
             pd.Print()
         End Using
     End Sub
+
+    ''' <summary>The rows of _sTabela that belong to this label (opisetikete).</summary>
+    Private Function _VrsticeEtikete(ByVal _sTabela As String) As DataTable
+        Dim dt As New DataTable
+        Using h As New HDABase("P", 120)
+            h._sSQL = "select * from " & _sTabela & " where opisetikete=@opis"
+            h._InitializeCommand()
+            h._AddParameter("@opis", "NVARCHAR", -1, _sOpisEtikete)
+            h._FillDataTableParm(dt)
+        End Using
+        Return dt
+    End Function
 
     Private Function _Mera(ByVal _sPolje As String) As Single
         Return CSng(JeNul(_objOblikaDR(_sPolje), 0))

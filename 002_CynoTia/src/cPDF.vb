@@ -136,9 +136,8 @@ Public Class cPDF
     ''' <summary>Places a JPEG file into the box.</summary>
     Public Sub PDFImage(ByVal _sDatoteka As String, ByVal x As Single, ByVal y As Single, ByVal w As Single, ByVal h As Single)
         If Not File.Exists(_sDatoteka) Then Exit Sub
-        _objSlike.Add(_sDatoteka)
         Dim img As Image = Image.FromFile(_sDatoteka)
-        _objSlike(_objSlike.Count - 1) = _sDatoteka & "|" & img.Width & "|" & img.Height & "|" & IIf(CType(img.PixelFormat, Integer) = CType(Imaging.PixelFormat.Format8bppIndexed, Integer), "DeviceGray", "DeviceRGB") & "|" & Convert.ToBase64String(File.ReadAllBytes(_sDatoteka))
+        _objSlike.Add(_sDatoteka & "|" & img.Width & "|" & img.Height & "|" & IIf(CType(img.PixelFormat, Integer) = CType(Imaging.PixelFormat.Format8bppIndexed, Integer), "DeviceGray", "DeviceRGB") & "|" & Convert.ToBase64String(File.ReadAllBytes(_sDatoteka)))
         img.Dispose()
         _Ukaz("q " & N(w * MM) & " 0 0 " & N(h * MM) & " " & P(x, y + h) & " cm /I" & (_objSlike.Count - 1) & " Do Q")
     End Sub

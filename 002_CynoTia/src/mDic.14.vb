@@ -219,8 +219,4 @@ Partial Module mDic
             _HisLog(ex.ToString, False)
         End Try
     End Function
-    ''' <summary>
-    ''' Doubles single quotes so the text can sit inside a quoted SQL literal. For example, O'Neil
-    ''' becomes O''Neil.
-    ''' </summary>
 End Module

@@ -663,6 +663,10 @@ Partial Module mDic
 
     End Sub
 
+    ''' <summary>
+    ''' Doubles single quotes so the text can sit inside a quoted SQL literal. For example, O'Neil
+    ''' becomes O''Neil.
+    ''' </summary>
     Private Function _SqlNiz(ByVal s As String) As String
         If s Is Nothing Then Return s
         Return Replace(s, "'", "''")
