@@ -13,6 +13,13 @@ start)
     bash stubs/SqlServer/sqlserver.sh load "$f" "$db"
   done
   mkdir -p /tmp/CynoTia && cp $sql/dtecbs-l.xml /tmp/CynoTia/
+  # The Slovene locale in code page 1250, which the program's Encoding.Default stands for (the RTF
+  # exports declare \ansicpg1250). Mono takes Encoding.Default from the locale's code set name, so
+  # glibc's CP1250 charmap is used under the name .NET knows, WINDOWS-1250.
+  if ! LANG=sl_SI.WINDOWS-1250 locale charmap 2>/dev/null | grep -qx WINDOWS-1250; then
+    zcat /usr/share/i18n/charmaps/CP1250.gz | sed 's/^<code_set_name>.*/<code_set_name> WINDOWS-1250/' >/tmp/CynoTia/WINDOWS-1250
+    localedef -i sl_SI -f /tmp/CynoTia/WINDOWS-1250 sl_SI.WINDOWS-1250
+  fi
   # lpstat -r exits 0 whether or not the scheduler runs: its words tell.
   running() { LC_ALL=C lpstat -r 2>/dev/null | grep -q "is running"; }
   if ! running; then

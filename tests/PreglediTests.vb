@@ -124,31 +124,34 @@ Public Class PreglediTests
     <Fact>
     Public Sub Izvoz_EveryFormatHoldsTheReportsCells()
         Baza._Zacni()
-        Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG"))
+        Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SUPERRABAT", _Pogoji("P_SUPERRABAT", "r.DATUMOD<=<<vrednost>> AND r.DATUMDO>=<<vrednost>>", "15.12.26"))
         Dim dt As DataTable = iz._objHiBrowseDT
-        Dim sDat As String = Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG")
+        Dim sDat As String = Path.Combine(AppVars._gsPotDoIzpisov, "P_SUPERRABAT")
         Dim sRtfTabela As String = Path.Combine(CurDir, "T_HRTF" & AppVars._gsUporabnik & ".rtf")
+        Dim enc1250 As Text.Encoding = Text.Encoding.GetEncoding(1250)
         Try
             Exporti_KNJ._CreateExcelFile(sDat, dt)
-            Assert.Contains("=""Vijak M8x40 pocinkan""", File.ReadAllText(sDat & ".xls"))
+            Assert.Contains("=""Gradnje Kovač d.o.o.""", File.ReadAllText(sDat & ".xls"))
             _PritisniVDialogu("_YesButton")
-            Exporti_KNJ._IzvozExcel(sDat, dt, "", 0.76, "P_SIFRBLAG", Nothing, False)
-            Assert.Contains("<td>Kladivo 500 g</td><td>KOS</td><td>ORO</td><td>12.90</td><td>50.00</td><td>645.00</td>", File.ReadAllText(sDat & ".xls"))
+            Exporti_KNJ._IzvozExcel(sDat, dt, "", 0.76, "P_SUPERRABAT", Nothing, False)
+            Dim sXls As String = File.ReadAllText(sDat & ".xls")
+            Assert.Contains("<td>Velja na dan:</td><td>12/15/26</td>", sXls)
+            Assert.Contains("<td>Gradnje Kova&#269; d.o.o.</td><td>01/01/26</td><td>12/31/26</td><td>100.00</td>", sXls)
             Exporti_KNJ._WordRTF_Table(sDat & ".rtf", dt)
-            Assert.Contains("Servis orodja", File.ReadAllText(sRtfTabela, Text.Encoding.Default))
+            Assert.Contains("Gradnje Kovač d.o.o.", File.ReadAllText(sRtfTabela, enc1250))
             Exporti_KNJ._WordRTF(sDat & ".rtf", dt)
-            Assert.Contains("Servis orodja", File.ReadAllText(Path.Combine(AppVars._gsPotDoIzpisov, "T_HRTF" & AppVars._gsUporabnik & ".rtf"), Text.Encoding.Default))
+            Assert.Contains("OBRAČUN SUPER RABATOV", File.ReadAllText(Path.Combine(AppVars._gsPotDoIzpisov, "T_HRTF" & AppVars._gsUporabnik & ".rtf"), enc1250))
             Exporti_KNJ._IzvozWordPredogled(sDat, dt)
-            Assert.Contains("Kladivo 500 g", File.ReadAllText(sDat & ".doc"))
+            Assert.Matches("Gradnje Kovač d\.o\.o\. +01\.01\.26 +31\.12\.26 +100,00", File.ReadAllText(sDat & ".doc"))
             Exporti_KNJ._IzvozHTML(sDat, dt)
-            Assert.Contains("645,00", File.ReadAllText(sDat & ".HTML"))
+            Assert.Contains("214,50", File.ReadAllText(sDat & ".HTML"))
             Exporti_KNJ._izvozPDF(sDat & ".pdf", dt, False)
             Dim sPdf As String = _BesediloPdf(sDat & ".pdf")
-            For Each s As String In {"PREGLED BLAGA", "Vijak M8x40 pocinkan", "645,00", "690,00"}
+            For Each s As String In {"OBRAČUN SUPER RABATOV", "Gradnje Kovač d.o.o.", "214,50", "330,60"}
                 Assert.Contains(s, sPdf)
             Next
             Exporti_KNJ._izvozPDF_ANSI(sDat & "_ANSI.pdf", dt, False)
-            Assert.Contains("(Vijak M8x40 pocinkan) Tj", File.ReadAllText(sDat & "_ANSI.pdf"))
+            Assert.Contains("(Gradnje Kova", File.ReadAllText(sDat & "_ANSI.pdf"))
         Finally
             File.Delete(sRtfTabela)
         End Try

@@ -43,6 +43,12 @@ Namespace My
                 AppVars._gsTipPrevoda = .TipPrevoda
             End With
             IO.Directory.CreateDirectory(AppVars._gsPotDoIzpisov)
+            ' The program's short date is dd.MM.yy (_PretvoriVSlovenskiDatum prints the reports' dates
+            ' in it, the workbook export reads them so).
+            Dim objKultura As Globalization.CultureInfo = CType(Globalization.CultureInfo.CurrentCulture.Clone, Globalization.CultureInfo)
+            objKultura.DateTimeFormat.ShortDatePattern = "dd.MM.yy"
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = objKultura
+            Threading.Thread.CurrentThread.CurrentCulture = objKultura
             ' The GLOBNAST cache is read anew by the first _VARGLOB below.
             AppVars._gobjGlobnNastDT = Nothing
             AppVars._gnDdvV = AppVars._VARGLOB("DDVV", "N")

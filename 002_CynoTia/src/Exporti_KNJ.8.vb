@@ -90,11 +90,11 @@ Partial Module Exporti_KNJ
                             _objFont = New Font(_aDescription(0), CSng(_aDescription(1)), _oFontStyle)
 
                             If _objDR("PORC" & _Col).ToString = "D" Then
-                                OriginalSize = _ObjG.MeasureString(" ", _objFont)
+                                OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString(" ", _objFont))
                                 _nVelBesedila = OriginalSize.Width
-                                OriginalSize = _ObjG.MeasureString(_sDodatniStolpci, _objFont)
-                                _oMinLenght = _ObjG.MeasureString(_sBesednaMIN, _objFont)
-                                _oSizeFDodatniStolpci = _ObjG.MeasureString(_oldaSpremenljivkaDodatniStolpci, _objFont)
+                                OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString(_sDodatniStolpci, _objFont))
+                                _oMinLenght = _VEnotahStrani(_ObjG, _ObjG.MeasureString(_sBesednaMIN, _objFont))
+                                _oSizeFDodatniStolpci = _VEnotahStrani(_ObjG, _ObjG.MeasureString(_oldaSpremenljivkaDodatniStolpci, _objFont))
                                 If _Col > 1 Then
                                     If _objDR("PORC" & _Col - 1).ToString = "L" Then
                                         If OriginalSize.Width < _objDR("cxc" & _Col) - _objDR("cxc" & _Col - 1) - _oMinLenght.Width - _oSizeFDodatniStolpci.Width Then
@@ -123,9 +123,9 @@ Partial Module Exporti_KNJ
                                 ' The last column and an "L" before a "D" get none.
                                 If _Col + 1 <= _objDR("maxcol") Then
                                     If _objDR("PORC" & _Col + 1).ToString = "L" Then
-                                        OriginalSize = _ObjG.MeasureString(" ", _objFont)
+                                        OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString(" ", _objFont))
                                         _nVelBesedila = OriginalSize.Width
-                                        OriginalSize = _ObjG.MeasureString(_sDodatniStolpci, _objFont)
+                                        OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString(_sDodatniStolpci, _objFont))
                                         If _objDR("cxc" & _Col + 1) - _objDR("cxc" & _Col) > OriginalSize.Width Then
                                             _Spc = (_objDR("cxc" & _Col + 1) - _objDR("cxc" & _Col) - OriginalSize.Width) / _nVelBesedila + 0.5
                                         End If
@@ -140,7 +140,7 @@ Partial Module Exporti_KNJ
                         _oFontStyle2 = New FontStyle
                         _oFontStyle = _oFontStyle2 = Drawing.FontStyle.Regular
                         _objFont = New Font("Arial", 3, _oFontStyle)
-                        OriginalSize = _ObjG.MeasureString("_", _objFont)
+                        OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString("_", _objFont))
                         _nVelBesedila = OriginalSize.Width
                         _sDodatniStolpci = ""
                         Dim _Koliko As Integer

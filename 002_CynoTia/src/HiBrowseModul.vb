@@ -82,7 +82,7 @@ Module HiBrowseModul
    
     ' Mono measures text in pixels of 96 to the inch (on a printer too) even when the page unit
     ' is millimetres; this turns such a size into millimetres, as the layout expects.
-    Private Function _VEnotahStrani(ByVal _objFormGraphics As Graphics, ByVal _objStrSiz As SizeF) As SizeF
+    Friend Function _VEnotahStrani(ByVal _objFormGraphics As Graphics, ByVal _objStrSiz As SizeF) As SizeF
         If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
             Return New SizeF(_objStrSiz.Width * 25.4F / 96, _objStrSiz.Height * 25.4F / 96)
         End If
