@@ -244,6 +244,11 @@ Public Class KnjigovodstvoTests
         Finally
             _Sql("UPDATE VIRMANI SET Vrednost=@p0 WHERE ZapSt=1", 122)
         End Try
+        ' A blank new order is not saved: the mandatory number is asked for, and the form stays open.
+        _PritisniVDialogu("Shrani", "_OKButton", "Prekini")
+        _Gumb(frm, "Nov").PerformClick()
+        Assert.Equal(3, _Odgovorjenih())
+        Assert.Equal(2, objMreza.RowCount)
         frm.Close()
 
         _Meni("KOMPENZACIJE")

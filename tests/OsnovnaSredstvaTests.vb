@@ -84,6 +84,8 @@ Public Class OsnovnaSredstvaTests
         Finally
             _Sql("DELETE FROM zgodovinaos WHERE (tip = 'K' AND datspremembe = '20261231') OR (tip = 'Z' AND datspremembe = '20270101'); " &
                  "DELETE FROM obracunos WHERE leto = 2027; DELETE FROM obros WHERE leto = 2027")
+            Knjigovodstvo._NastNaziva("PISI", "LetoGlavna", AppVars._gsUporabnik, "2026")
+            Knjigovodstvo._NastNaziva("PISI", "LetoDavcna", AppVars._gsUporabnik, "2026")
             AppVars._gsLetoGK = "2026"
             AppVars._MDIParent.ToolStripLabel1.Text = "Leto za vnos podatkov:2026"
         End Try
@@ -141,6 +143,9 @@ Public Class OsnovnaSredstvaTests
             Assert.Contains("2030", AppVars._MDIParent.ToolStripLabel1.Text)
             Assert.Equal(_Stevilo("SELECT count(*) FROM KONTO26"), _Stevilo("SELECT count(*) FROM KONTO30"))
             Assert.Equal("2030", Knjigovodstvo._NastNaziva("BERI", "LetoGlavna", AppVars._gsUporabnik, "").ToString)
+            ' The next start takes the chosen year.
+            CynoTia.My.MyApplication._NaloziNastavitve()
+            Assert.Equal("2030", AppVars._gsLetoGK.ToString)
         Finally
             _Sql("IF EXISTS (SELECT * FROM sys.tables WHERE name = N'KONTO30') DROP TABLE KONTO30")
             Knjigovodstvo._NastNaziva("PISI", "LetoGlavna", AppVars._gsUporabnik, "2026")

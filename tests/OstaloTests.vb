@@ -201,11 +201,18 @@ Public Class OstaloTests
             Assert.Equal("Tecaj v16", Prevodi._Prevedi("Tecaj v16"))
             Assert.Equal("", _Sql("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Tecaj v16' AND TIP='EN'"))
             Assert.Equal("Tečajna lista", Prevodi._Prevedi_VSlo("Exchange rates"))
+            ' A translated button hands back its Slovene caption.
+            _Sql("INSERT INTO SLOVAR (SLOBESEDA, TIP, PREBESEDA) VALUES ('Naprej', 'EN', 'Next')")
+            Dim frm As New PreglediPogoji With {._sTabelaDic = "P_SIFRBLAG"}
+            frm._Azuriraj()
+            _PritisniVDialogu("Next")
+            frm.ShowDialog()
+            Assert.Equal("Naprej", frm.Tag)
             AppVars._gsTipPrevoda = ""
             Assert.Equal("Tečajna lista", Prevodi._Prevedi("Tečajna lista"))
         Finally
             AppVars._gsTipPrevoda = sTip
-            _Sql("DELETE FROM SLOVAR WHERE SLOBESEDA='Tecaj v16'")
+            _Sql("DELETE FROM SLOVAR WHERE SLOBESEDA='Naprej' OR (TIP='EN' AND PREBESEDA='')")
         End Try
     End Sub
 

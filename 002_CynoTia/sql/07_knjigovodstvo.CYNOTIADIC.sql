@@ -420,7 +420,7 @@ INSERT INTO KONTO26 (TIP, ZAPST, OPIS, WIDTH, HEIGHT, C_SELECT, SIFRANT) VALUES
 GO
 IF NOT EXISTS (SELECT * FROM KONTO26 WHERE TIP = 'F3_Stolpec')
 INSERT INTO KONTO26 (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT) VALUES
-    ('F3_Stolpec', 1, 'Konto', 'Konto', 70, 0, NULL),
+    ('F3_Stolpec', 1, 'KONTO', 'Konto', 70, 0, NULL),
     ('F3_Stolpec', 2, 'Naziv', 'Naziv', 260, 0, NULL),
     ('F3_Stolpec', 3, 'Tip', 'Tip', 40, 0, NULL),
     ('F3_Stolpec', 4, 'Nacin', 'Način', 80, 0, NULL),

@@ -61,8 +61,7 @@ INSERT INTO SKUPAJ (STEVILKA, ZAP_ST, TIPAKCIJE, OZNAKADOK, DATUM, SIFRABLAGA, S
     ('2026D00000004', 1, 'D', 'D', '20260209', '            2', '  3', 10, 5.50, 0, 0, 55, 0, 22),
     ('2026N00000002', 1, 'P', 'N', '20260216', '            2', '  3', 15, 0, 12.90, 0, 193.50, 0, 22)
 GO
--- SLOVAR: an English translation (setting TipPrevoda = EN) of the menu (Prevodi._Prevedi). Button
--- captions stay untranslated: a dialog's Tag is its pressed button's caption.
+-- SLOVAR: an English translation (setting TipPrevoda = EN) of the menu (Prevodi._Prevedi).
 IF NOT EXISTS (SELECT * FROM SLOVAR WHERE TIP = 'EN' AND PREBESEDA <> '')
 INSERT INTO SLOVAR (SLOBESEDA, TIP, PREBESEDA) VALUES
     ('Šifranti', 'EN', 'Code lists'),

@@ -35,8 +35,9 @@ Namespace My
                 AppVars._gsMaster = .Master
                 AppVars._gsCilj = .Cilj
                 AppVars._gsUporabnik = .Uporabnik
-                AppVars._gsLetoGK = .LetoGK
-                AppVars._gsLetoDK = .LetoGK
+                ' The working year the user chose last (NastNaziva), else the setting's.
+                AppVars._gsLetoGK = Knjigovodstvo._NastNaziva("BERI", "LETOGLAVNA", .Uporabnik, .LetoGK)
+                AppVars._gsLetoDK = Knjigovodstvo._NastNaziva("BERI", "LETODAVCNA", .Uporabnik, .LetoGK)
                 AppVars._gsPotDoIzpisov = .PotDoIzpisov
                 AppVars._gsProvider = .Provider
                 AppVars._gnVelikostFonta = Val(.VelikostFonta)

@@ -252,7 +252,9 @@ Partial Module Knjigovodstvo
 
                         End If
 
-                        If _cGlobalna = "NAZIVI" Then
+                        If _cGlobalna = "NAZIVI" And spremenljivka = "ELEKT_PR" Then
+                            _NastNaziva("PISI", "ELEKT_PR", AppVars._gsUporabnik, polje._Vsebina)
+                        ElseIf _cGlobalna = "NAZIVI" Then
 
                             Using MyDABase As New HDABase("P", 120)
                                 MyDABase._sSQL = "SELECT * FROM Proginf"

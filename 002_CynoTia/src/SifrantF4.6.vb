@@ -123,12 +123,12 @@ Partial Public Class SifrantF4
     End Sub
 
     ''' <summary>
-    ''' Wires the generated controls: dictionary buttons by caption to save, delete, cancel and
-    ''' print, combos to _MojCombo_KeyDown, rich-text boxes to _MojRTB_SelectionChanged.
+    ''' Wires the generated controls: dictionary buttons by Slovene caption to save, delete, cancel
+    ''' and print, combos to _MojCombo_KeyDown, rich-text boxes to _MojRTB_SelectionChanged.
     ''' </summary>
     Public Sub _Preusmeritve()
         For Each c As Control In Me.Controls.Find("Button", True)
-            Dim s As String = Replace(c.Text, "&", "").ToUpper
+            Dim s As String = Prevodi._Prevedi_VSlo(Replace(c.Text, "&", "")).ToUpper
             If s.Contains("SHRANI") Then
                 AddHandler c.Click, AddressOf _GumbShrani_Click
             ElseIf s.Contains("BRIŠI") Or s.Contains("BRISI") Then

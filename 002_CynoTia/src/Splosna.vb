@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The dialog built at run time from a dictionary table (_sTabelaDic): fields in the upper panel,
-''' buttons in the lower panel. A pressed button leaves its caption (without "&") in Tag and closes
-''' the dialog. The other dictionary forms inherit this one.
+''' buttons in the lower panel. A pressed button leaves its Slovene caption (without "&") in Tag and
+''' closes the dialog. The other dictionary forms inherit this one.
 ''' </summary>
 Public Class Splosna
 
@@ -71,8 +71,11 @@ Public Class Splosna
         Next
     End Sub
 
+    ' A button that would close the form leaves it open while a mandatory field is empty; the
+    ' caption goes back in Slovene, whatever language the button shows.
     Private Sub _Gumb_Click(ByVal sender As Object, ByVal e As EventArgs)
-        _GumbKlik(Replace(CType(sender, Button).Text, "&", ""))
+        If CType(sender, Button).DialogResult <> DialogResult.Cancel AndAlso Not Knjigovodstvo._KontrolaObveznihPolj(sender, Me) Then Exit Sub
+        _GumbKlik(Prevodi._Prevedi_VSlo(Replace(CType(sender, Button).Text, "&", "")))
     End Sub
 
     Protected Overridable Sub _GumbKlik(ByVal _sNapis As String)

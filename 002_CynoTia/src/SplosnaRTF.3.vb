@@ -34,8 +34,8 @@ Partial Public Class SplosnaRTF
     End Sub
 
     ''' <summary>
-    ''' The generated buttons hand their caption back in Tag ("&amp;" removed) and close the form;
-    ''' the generated fields are checked by _MojHiText_Validating.
+    ''' The generated buttons hand their Slovene caption back in Tag ("&amp;" removed) and close the
+    ''' form once the mandatory fields are filled; the fields are checked by _MojHiText_Validating.
     ''' </summary>
     Public Sub _Preusmeritve()
         For Each c As Control In Me.Controls.Find("Button", True)
@@ -47,7 +47,8 @@ Partial Public Class SplosnaRTF
     End Sub
 
     Private Sub _Gumb_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Tag = Replace(CType(sender, Button).Text, "&", "")
+        If CType(sender, Button).DialogResult <> DialogResult.Cancel AndAlso Not Knjigovodstvo._KontrolaObveznihPolj(sender, Me) Then Exit Sub
+        Me.Tag = Prevodi._Prevedi_VSlo(Replace(CType(sender, Button).Text, "&", ""))
         Me.Close()
     End Sub
 
