@@ -42,11 +42,14 @@ Public Class SifrantiTests
     End Sub
 
     <Fact>
-    Public Sub KontrolaPrometa_BlocksTheDeleteOfAnItemWithTurnoverOnly()
+    Public Sub KontrolaPrometa_BlocksTheDeleteOfAnItemOrCustomerWithTurnoverOnly()
         Baza._Zacni()
-        _PritisniVDialogu("_OKButton")
+        _PritisniVDialogu("_OKButton", "_OKButton")
         Assert.False(Ostalo._Kontrola_prometa("            2", "BLAGO"))
         Assert.True(Ostalo._Kontrola_prometa("           99", "BLAGO"))
+        Assert.False(Ostalo._Kontrola_prometa("       2", "STRANKE"))
+        Assert.True(Ostalo._Kontrola_prometa("      99", "STRANKE"))
+        Assert.Equal(2, _Odgovorjenih())
     End Sub
 
     <Fact>
