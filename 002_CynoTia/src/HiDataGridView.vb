@@ -163,7 +163,7 @@ Partial Public Class HiDataGridView
 
                         VirtualMode = True
                         Rows.Clear()
-                        _objTabelaDT.Clear()
+                        _objTabelaDT.Reset()
 
                         Baza._sSQL = "select count(*) from " & _ImeTabeleL & IIf(_FilterL = "", "", " where " & _FilterL)
                         _SteviloVsehVrsticL = Baza._Izvedi_Sql
