@@ -64,9 +64,9 @@ Public Class PreglediTests
         Try
             Dim dt As DataTable = frm._objMojDT
             Assert.Equal("Pregled blaga", frm.Text)
-            Assert.Equal({"1|Vijak M8x40 pocinkan|KOS|PIS|0,50|90,00|45,00|", "2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|", "3|Servis orodja|URA|STO|35,00|0,00|0,00|"},
+            Assert.Equal({"1|Vijak M8x40 pocinkan|KOS|PIS|0,50|90,00|45,00|", "2|Kladivo 500 g|KOS|ORO|12,90|55,00|709,50|", "3|Servis orodja|URA|STO|35,00|0,00|0,00|"},
                          _Vrstice(dt, "VRSTICA").ToArray)
-            Assert.Contains("Število artiklov:|3|||Skupaj:|140,00|690,00|", _Vrstice(dt, "KONEC"))
+            Assert.Contains("Število artiklov:|3|||Skupaj:|145,00|754,50|", _Vrstice(dt, "KONEC"))
             Assert.Contains("Pregled blaga|Stran:|1|", _Vrstice(dt, "FOOTER"))
 
             Dim nPrej As Integer = _ZadnjiPosel()
@@ -83,7 +83,7 @@ Public Class PreglediTests
     Public Sub Pregled_ConditionsMakeTheWhereAndTheOrderOfTheRows()
         Baza._Zacni()
         Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG", "b.GRUPA='<<vrednost>>'", "ORO"))
-        Assert.Equal({"2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").ToArray)
+        Assert.Equal({"2|Kladivo 500 g|KOS|ORO|12,90|55,00|709,50|"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").ToArray)
         Assert.Contains("Grupa:|ORO|Naziv vsebuje:||", _Vrstice(iz._objHiBrowseDT, "HEADER1"))
 
         Dim pg As PreglediPogoji = _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "o")
@@ -93,7 +93,7 @@ Public Class PreglediTests
         _Vse(pg).OfType(Of RadioButton).Single(Function(r) r.Text = "Nazivu").Checked = True
         iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
         Assert.Equal({"Kladivo 500 g", "Vijak M8x40 pocinkan"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
-        Assert.Contains("Število artiklov:|2|||Skupaj:|140,00|690,00|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
+        Assert.Contains("Število artiklov:|2|||Skupaj:|145,00|754,50|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
     End Sub
 
     <Fact>
@@ -133,7 +133,7 @@ Public Class PreglediTests
             Assert.Contains("=""Vijak M8x40 pocinkan""", File.ReadAllText(sDat & ".xls"))
             _PritisniVDialogu("_YesButton")
             Exporti_KNJ._IzvozExcel(sDat, dt, "", 0.76, "P_SIFRBLAG", Nothing, False)
-            Assert.Contains("<td>Kladivo 500 g</td><td>KOS</td><td>ORO</td><td>12.90</td><td>50.00</td><td>645.00</td>", File.ReadAllText(sDat & ".xls"))
+            Assert.Contains("<td>Kladivo 500 g</td><td>KOS</td><td>ORO</td><td>12.90</td><td>55.00</td><td>709.50</td>", File.ReadAllText(sDat & ".xls"))
             Exporti_KNJ._WordRTF_Table(sDat & ".rtf", dt)
             Assert.Contains("Servis orodja", File.ReadAllText(sRtfTabela, Text.Encoding.Default))
             Exporti_KNJ._WordRTF(sDat & ".rtf", dt)
@@ -141,10 +141,10 @@ Public Class PreglediTests
             Exporti_KNJ._IzvozWordPredogled(sDat, dt)
             Assert.Contains("Kladivo 500 g", File.ReadAllText(sDat & ".doc"))
             Exporti_KNJ._IzvozHTML(sDat, dt)
-            Assert.Contains("645,00", File.ReadAllText(sDat & ".HTML"))
+            Assert.Contains("709,50", File.ReadAllText(sDat & ".HTML"))
             Exporti_KNJ._izvozPDF(sDat & ".pdf", dt, False)
             Dim sPdf As String = _BesediloPdf(sDat & ".pdf")
-            For Each s As String In {"PREGLED BLAGA", "Vijak M8x40 pocinkan", "645,00", "690,00"}
+            For Each s As String In {"PREGLED BLAGA", "Vijak M8x40 pocinkan", "709,50", "754,50"}
                 Assert.Contains(s, sPdf)
             Next
             Exporti_KNJ._izvozPDF_ANSI(sDat & "_ANSI.pdf", dt, False)
