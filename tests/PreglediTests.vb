@@ -64,9 +64,9 @@ Public Class PreglediTests
         Try
             Dim dt As DataTable = frm._objMojDT
             Assert.Equal("Pregled blaga", frm.Text)
-            Assert.Equal({"1|Vijak M8x40 pocinkan|KOS|PIS|0,50|90,00|45,00|", "2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|", "3|Servis orodja|URA|STO|35,00|0,00|0,00|"},
+            Assert.Equal({"1|Vijak M8x40 pocinkan|KOS|PIS|0,50|90,00|45,00|", "2|Kladivo 500 g|KOS|ORO|12,90|55,00|709,50|", "3|Servis orodja|URA|STO|35,00|0,00|0,00|"},
                          _Vrstice(dt, "VRSTICA").ToArray)
-            Assert.Contains("Število artiklov:|3|||Skupaj:|140,00|690,00|", _Vrstice(dt, "KONEC"))
+            Assert.Contains("Število artiklov:|3|||Skupaj:|145,00|754,50|", _Vrstice(dt, "KONEC"))
             Assert.Contains("Pregled blaga|Stran:|1|", _Vrstice(dt, "FOOTER"))
 
             Dim nPrej As Integer = _ZadnjiPosel()
@@ -83,7 +83,7 @@ Public Class PreglediTests
     Public Sub Pregled_ConditionsMakeTheWhereAndTheOrderOfTheRows()
         Baza._Zacni()
         Dim iz As HiBrowseIzpisPoDICu = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", _Pogoji("P_SIFRBLAG", "b.GRUPA='<<vrednost>>'", "ORO"))
-        Assert.Equal({"2|Kladivo 500 g|KOS|ORO|12,90|50,00|645,00|"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").ToArray)
+        Assert.Equal({"2|Kladivo 500 g|KOS|ORO|12,90|55,00|709,50|"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").ToArray)
         Assert.Contains("Grupa:|ORO|Naziv vsebuje:||", _Vrstice(iz._objHiBrowseDT, "HEADER1"))
 
         Dim pg As PreglediPogoji = _Pogoji("P_SIFRBLAG", "b.NAZIV LIKE '%<<vrednost>>%'", "o")
@@ -93,7 +93,7 @@ Public Class PreglediTests
         _Vse(pg).OfType(Of RadioButton).Single(Function(r) r.Text = "Nazivu").Checked = True
         iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
         Assert.Equal({"Kladivo 500 g", "Vijak M8x40 pocinkan"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
-        Assert.Contains("Število artiklov:|2|||Skupaj:|140,00|690,00|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
+        Assert.Contains("Število artiklov:|2|||Skupaj:|145,00|754,50|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
     End Sub
 
     <Fact>
