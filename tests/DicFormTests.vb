@@ -30,6 +30,11 @@ Public Class DicFormTests
         Assert.NotEqual("", objGrupa._OpisSifre.ToString)
         objGrupa._Vsebina = "NI_TAKE"
         Assert.False(objGrupa._NapolniOpis())
+        ' A typed numeric code is padded as the list holds it: customer "       2".
+        Dim objDobavitelj As HiText = mDic._VrniHitext("DOBAVITELJ", frm)
+        objDobavitelj._Vsebina = "2"
+        Assert.True(objDobavitelj._NapolniOpis())
+        Assert.Equal("       2", objDobavitelj._Vsebina)
     End Sub
 
     <Fact>

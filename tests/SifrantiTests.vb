@@ -12,6 +12,14 @@ Public Class SifrantiTests
     Public Sub Sifrant_StrankeFromTheMenu_SearchesAndFiltersItsRows()
         Dim frm As SifrantF3Parcialno = _OdpriSifrant("STRANKE")
         Assert.Equal(3, frm._objDataGridView.RowCount)
+        ' The list comes sorted by NAZIV1 ascending: a click on its header sorts it descending, the next ascending.
+        Dim objKlik As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnColumnHeaderMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim nStolpec As Integer = frm._objDataGridView.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName.ToUpper = "NAZIV1").Index
+        For Each sPrvi As String In {"Železnina Novak d.o.o.", "Gradnje Kovač d.o.o."}
+            objKlik.Invoke(frm._objDataGridView, {New DataGridViewCellMouseEventArgs(nStolpec, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))})
+            frm._objDataGridView.Refresh()
+            Assert.Equal(sPrvi, frm._objDataGridView._GetDataTableRow(0)("NAZIV1").ToString)
+        Next
         frm.ToolStripTextBox1.Text = "Žel"
         Assert.Equal("Železnina Novak d.o.o.", frm._objDataGridView._CurrentRowDR("NAZIV1").ToString)
         frm.ToolStripComboBox1.Text = "Kraj"
@@ -131,5 +139,18 @@ Public Class SifrantiTests
             Threading.Thread.Sleep(500)
         Loop
         Assert.True(IO.Directory.GetFiles(sMapa).Length > nPrej)
+
+        ' Stranke > Pogledi > "Tiskanje ovojnic" prints one envelope per selected customer.
+        Dim frm As SifrantF3Parcialno = _OdpriSifrant("STRANKE")
+        nPrej = IO.Directory.GetFiles(sMapa).Length
+        frm._objDataGridView.Refresh()
+        frm._objDataGridView.SelectAll()
+        frm._objMenu.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(m) m.Tag = "OVOJNICA").PerformClick()
+        frm.Close()
+        dKonec = Now.AddSeconds(30)
+        Do While Now < dKonec AndAlso IO.Directory.GetFiles(sMapa).Length < nPrej + 3
+            Threading.Thread.Sleep(500)
+        Loop
+        Assert.Equal(nPrej + 3, IO.Directory.GetFiles(sMapa).Length)
     End Sub
 End Class

@@ -226,7 +226,8 @@ INSERT INTO KARTICE (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT
     ('F3_KarticaBlago', 14, 'POPUST', 'Popust', 60, 1, '###,##0.00')
 GO
 -- TISK_OVOJNICA: the envelope and label form (Ostalo._Tiskanje_Ovojnica). Offsets in millimetres go
--- unquoted into GLOBNAST, so they are whole numbers without grouping.
+-- unquoted into GLOBNAST, so they are whole numbers without grouping. So does the envelope code, so
+-- SIF_OVOJNIC's codes are plain numbers and its field has no length, which HiText would pad them to.
 EXEC _NovaTabelaSlovarja 'TISK_OVOJNICA'
 GO
 IF NOT EXISTS (SELECT * FROM TISK_OVOJNICA WHERE TIP = 'P_Forma')
@@ -241,7 +242,7 @@ INSERT INTO TISK_OVOJNICA (TIP, ZAPST, DATAFIELD, OPIS, ALIGNMENT, [LEFT], [TOP]
     ('P_HiText', 4, 'NASLOVS', 'Naslov:', 0, 10, 4, NULL, 120, 35, NULL, NULL, 0, NULL, NULL, NULL, 0, 1, NULL, NULL, NULL, 0),
     ('P_HiText', 5, 'KRAJS', 'Pošta in kraj:', 0, 10, 5, NULL, 120, 35, NULL, NULL, 0, NULL, NULL, NULL, 0, 1, NULL, NULL, NULL, 0),
     ('P_HiText', 6, 'DRZAVAS', 'Država:', 0, 10, 6, NULL, 120, 35, NULL, NULL, 0, NULL, NULL, NULL, 0, 1, NULL, NULL, NULL, 0),
-    ('P_HiText', 7, 'TISK_OVOJ_SIFRA', 'Ovojnica:', 0, 10, 8, NULL, 120, 3, NULL, 180, 0, NULL, NULL, NULL, 0, 1, 'SIF_OVOJNIC', 'SIFRA', 'NAZIV', 0),
+    ('P_HiText', 7, 'TISK_OVOJ_SIFRA', 'Ovojnica:', 0, 10, 8, NULL, 120, NULL, 36, 180, 0, NULL, NULL, NULL, 0, 1, 'SIF_OVOJNIC', 'SIFRA', 'NAZIV', 0),
     ('P_HiText', 8, 'TISK_OVOJ_LEFTX', 'Odmik levo (mm):', 1, 10, 9, NULL, 120, 5, NULL, NULL, 0, '####0', 0, NULL, 0, 1, NULL, NULL, NULL, 0),
     ('P_HiText', 9, 'TISK_OVOJ_TOPY', 'Odmik zgoraj (mm):', 1, 10, 10, NULL, 120, 5, NULL, NULL, 0, '####0', 0, NULL, 0, 1, NULL, NULL, NULL, 0),
     ('P_HiText', 10, 'TISK_OVOJ_FONTH', 'Velikost pisave:', 1, 10, 11, NULL, 120, 5, NULL, NULL, 0, '####0', 0, NULL, 0, 1, NULL, NULL, NULL, 0),

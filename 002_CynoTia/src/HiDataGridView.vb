@@ -8,7 +8,7 @@ Partial Public Class HiDataGridView
     Public _ImeTabeleLOsnovni As String = ""
     Private _FilterL As String = ""
     Public _objTabelaDT As New DataTable
-    Private _SortOrderL As SortOrder = SortOrder.Ascending
+    Private _SortOrderL As System.Windows.Forms.SortOrder = System.Windows.Forms.SortOrder.Ascending
     Private _SortedColumnL As DataGridViewColumn
     Private _PrvaVrstica As Integer
     Private _PositionL As Integer
@@ -130,7 +130,7 @@ Partial Public Class HiDataGridView
             End Try
         End Set
     End Property
-    Public ReadOnly Property SortOrder() As SortOrder
+    Public ReadOnly Property SortOrder() As System.Windows.Forms.SortOrder
         Get
             SortOrder = _SortOrderL
         End Get

@@ -206,6 +206,7 @@ Public Class HiText
     ''' Looks the code up in _Sifrant by the first _VrniPolje column: _objSifDT gets the row, the
     ''' description the _VrniOpis columns (one a line, a leading "_" joins with a space), and with
     ''' "XNAPOLNI;i;j" the fields with _Index i and j get the columns their own _VrniOpis names.
+    ''' A typed numeric code is first padded to _NajvecjaDolzina as the pick list pads it (mDic._JeCifraSifra).
     ''' False only when the code is not in the list. XKEY and BREZVALIDATING fields are not looked up.
     ''' </summary>
     Public Function _NapolniOpis() As Boolean
@@ -216,6 +217,7 @@ Public Class HiText
                 _OpisSifre = ""
                 Return True
             End If
+            _Vsebina = _JeCifraSifra(_Vsebina, _NajvecjaDolzina)
             _objSifDT = New DataTable
             Using hda As New HDABase("P", 120)
                 hda._sSQL = "SELECT * FROM " & _Tabela() & " WHERE " & Split(_VrniPolje, ";")(0) & "=@vrednost"

@@ -135,7 +135,7 @@ Partial Public Class SifrantF3Parcialno
                                 ' object with the customer code set before each print. With no
                                 ' selection nothing is printed.
                                 For Each oDataGridViewRow In _objDataGridView.SelectedRows
-                                    _PrintO._sSifraStranke = oDataGridViewRow.DataBoundItem("sifra").ToString
+                                    _PrintO._sSifraStranke = _objDataGridView._GetDataTableRow(oDataGridViewRow.Index)("sifra").ToString
                                     _PrintO._TiskanjeOvojnic()
                                 Next
                                 _PrintO = Nothing
