@@ -137,7 +137,7 @@ Partial Public Class HiBrowsePrint
         Dim y0 As Single = y + IIf(_nCRLF > _nH0, _nCRLF - _nH0, 0)
         For z As Integer = 0 To UBound(v)
             Dim w As Single = _Mera(v(z), f).Width
-            Dim tx As Single = IIf(_sPor = "D", x - w, IIf(_sPor = "C", x - w / 2, x))
+            Dim tx As Single = IIf(_sPor = "D" Or _sPor = "R", x - w, IIf(_sPor = "C", x - w / 2, x))
             g.DrawString(v(z), fz, b, tx * k, (y0 + z * _nH0) * k, sf)
         Next
         b.Dispose()
@@ -164,10 +164,10 @@ Partial Public Class HiBrowsePrint
         Return a
     End Function
 
-    ''' <summary>Left edge of cell k: CXC is the left edge for L, the right for D, the centre for C.</summary>
+    ''' <summary>Left edge of cell k: CXC is the left edge for L, the right for D or R (the code-list print), the centre for C.</summary>
     Private Shared Function _ZacetekCelice(ByVal dr As DataRow, ByVal k As Integer, ByVal _nSir As Single) As Single
         Select Case dr("PorC" & k).ToString
-            Case "D" : Return dr("CXC" & k) - _nSir
+            Case "D", "R" : Return dr("CXC" & k) - _nSir
             Case "C" : Return dr("CXC" & k) - _nSir / 2
             Case Else : Return dr("CXC" & k)
         End Select

@@ -558,6 +558,11 @@ Partial Public Class HiDataGridView
 
     End Sub
 
+    ''' <summary>A key the KeyDown handler handled is not processed again: Mono's OnKeyDown processes it after the handler.</summary>
+    Protected Overrides Function ProcessDataGridViewKey(ByVal e As System.Windows.Forms.KeyEventArgs) As Boolean
+        Return e.Handled OrElse MyBase.ProcessDataGridViewKey(e)
+    End Function
+
     Private Sub _me_Keyup(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
 
         Try
