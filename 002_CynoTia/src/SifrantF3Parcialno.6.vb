@@ -528,6 +528,8 @@ Partial Public Class SifrantF3Parcialno
                             Next
                         End If
                     End Using
+                    ' The virtual-mode grid shows the re-read row at its next paint.
+                    _objDataGridView.Invalidate()
 
                 End If
 
