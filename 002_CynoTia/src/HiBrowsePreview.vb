@@ -89,7 +89,7 @@ Public Class HiBrowsePreview
             For k As Integer = 1 To JeNul(dr("MaxCol"), 0)
                 If IsDBNull(dr("CXC" & k)) Then Continue For
                 Dim w As Single = Val(Split(Replace(dr("FontC" & k).ToString & ";;;;;;;;", "|", ""), ";")(7))
-                Dim x0 As Single = dr("CXC" & k) - IIf(dr("PorC" & k).ToString = "D" Or dr("PorC" & k).ToString = "R", w, IIf(dr("PorC" & k).ToString = "C", w / 2, 0))
+                Dim x0 As Single = HiBrowsePrint._ZacetekCelice(dr, k, w)
                 If x >= x0 And (x < x0 + w Or w = 0) Then _nStolpec = k
             Next
             Dim a As New HBPPCellClickEventArgs

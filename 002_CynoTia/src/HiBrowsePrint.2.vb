@@ -137,7 +137,7 @@ Partial Public Class HiBrowsePrint
         Dim y0 As Single = y + IIf(_nCRLF > _nH0, _nCRLF - _nH0, 0)
         For z As Integer = 0 To UBound(v)
             Dim w As Single = _Mera(v(z), f).Width
-            Dim tx As Single = IIf(_sPor = "D" Or _sPor = "R", x - w, IIf(_sPor = "C", x - w / 2, x))
+            Dim tx As Single = _Zacetek(_sPor, x, w)
             g.DrawString(v(z), fz, b, tx * k, (y0 + z * _nH0) * k, sf)
         Next
         b.Dispose()
@@ -164,12 +164,17 @@ Partial Public Class HiBrowsePrint
         Return a
     End Function
 
-    ''' <summary>Left edge of cell k: CXC is the left edge for L, the right for D or R (the code-list print), the centre for C.</summary>
-    Private Shared Function _ZacetekCelice(ByVal dr As DataRow, ByVal k As Integer, ByVal _nSir As Single) As Single
-        Select Case dr("PorC" & k).ToString
-            Case "D", "R" : Return dr("CXC" & k) - _nSir
-            Case "C" : Return dr("CXC" & k) - _nSir / 2
-            Case Else : Return dr("CXC" & k)
+    ''' <summary>Left edge of cell k, from its anchor CXC and alignment PorC (_Zacetek).</summary>
+    Friend Shared Function _ZacetekCelice(ByVal dr As DataRow, ByVal k As Integer, ByVal _nSir As Single) As Single
+        Return _Zacetek(dr("PorC" & k).ToString, dr("CXC" & k), _nSir)
+    End Function
+
+    ''' <summary>Left edge of a text _nSir wide: the anchor x is the left edge for L, the right for D or R (the code-list print), the centre for C.</summary>
+    Private Shared Function _Zacetek(ByVal _sPor As String, ByVal x As Single, ByVal _nSir As Single) As Single
+        Select Case _sPor
+            Case "D", "R" : Return x - _nSir
+            Case "C" : Return x - _nSir / 2
+            Case Else : Return x
         End Select
     End Function
 
