@@ -71,12 +71,20 @@ Public Class Splosna
         Next
     End Sub
 
-    ' A button that would close the form leaves it open while a mandatory field is empty; the
-    ' caption goes back in Slovene, whatever language the button shows.
     Private Sub _Gumb_Click(ByVal sender As Object, ByVal e As EventArgs)
-        If CType(sender, Button).DialogResult <> DialogResult.Cancel AndAlso Not Knjigovodstvo._KontrolaObveznihPolj(sender, Me) Then Exit Sub
-        _GumbKlik(Prevodi._Prevedi_VSlo(Replace(CType(sender, Button).Text, "&", "")))
+        Dim sNapis As String = _NapisGumba(sender, Me)
+        If sNapis IsNot Nothing Then _GumbKlik(sNapis)
     End Sub
+
+    ''' <summary>
+    ''' The caption a generated button of frm hands back, in Slovene whatever language it shows, or
+    ''' Nothing while a mandatory field is empty (a Cancel button, which closes the form anyway, is
+    ''' not checked). SplosnaRTF's buttons hand back the same.
+    ''' </summary>
+    Friend Shared Function _NapisGumba(ByVal sender As Object, ByVal frm As Form) As String
+        If CType(sender, Button).DialogResult <> DialogResult.Cancel AndAlso Not Knjigovodstvo._KontrolaObveznihPolj(sender, frm) Then Return Nothing
+        Return Prevodi._Prevedi_VSlo(Replace(CType(sender, Button).Text, "&", ""))
+    End Function
 
     Protected Overridable Sub _GumbKlik(ByVal _sNapis As String)
         Me.Tag = _sNapis

@@ -47,8 +47,9 @@ Partial Public Class SplosnaRTF
     End Sub
 
     Private Sub _Gumb_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        If CType(sender, Button).DialogResult <> DialogResult.Cancel AndAlso Not Knjigovodstvo._KontrolaObveznihPolj(sender, Me) Then Exit Sub
-        Me.Tag = Prevodi._Prevedi_VSlo(Replace(CType(sender, Button).Text, "&", ""))
+        Dim sNapis As String = Splosna._NapisGumba(sender, Me)
+        If sNapis Is Nothing Then Exit Sub
+        Me.Tag = sNapis
         Me.Close()
     End Sub
 
