@@ -115,10 +115,11 @@ CREATE TABLE BLAGOLOC (SIFRABLAGAL nvarchar(30) NOT NULL, CENAVTOCKA decimal(18,
     REZNABCENA decimal(18,4), REZALOGA decimal(18,4), CS_ZNABCENA decimal(18,4), CS_ZALOGA decimal(18,4), CS_ZBTEZA decimal(18,4),
     CS_ZSTKOLET decimal(18,4), MINZALOGA decimal(18,4))
 GO
+-- Item 2's total: 50 in warehouse 1 (SBLAGD below) and 5 in warehouse 3 (09_ostalo).
 IF NOT EXISTS (SELECT * FROM BLAGOLOC)
 INSERT INTO BLAGOLOC (SIFRABLAGAL, IMEVALUTE, DATUMPRVIP, DATUMZNAB, ZNABCENA, ZALOGACELA, DOBZALOGA, ODPBLGSALDO, REZZALOGA, MINZALOGA) VALUES
     ('            1', 'EUR', '20260105', '20260112', 0.3, 90, 0, 0, 5, 20),
-    ('            2', 'EUR', '20260112', '20260112', 8.0, 50, 0, 0, 0, 5),
+    ('            2', 'EUR', '20260112', '20260112', 8.0, 55, 0, 0, 0, 5),
     ('            3', 'EUR', NULL, NULL, 0, 0, 0, 0, 0, 0)
 GO
 -- BLAGNAZ and STRNAZ: extra descriptions; positional INSERTs in SifrantF4.2.vb/.5.vb fix the order.

@@ -61,11 +61,9 @@ INSERT INTO SKUPAJ (STEVILKA, ZAP_ST, TIPAKCIJE, OZNAKADOK, DATUM, SIFRABLAGA, S
     ('2026D00000004', 1, 'D', 'D', '20260209', '            2', '  3', 10, 5.50, 0, 0, 55, 0, 22),
     ('2026N00000002', 1, 'P', 'N', '20260216', '            2', '  3', 15, 0, 12.90, 0, 193.50, 0, 22)
 GO
--- The stock these leave in warehouse 3 (10 + 10 - 15 = 5), and the item's total: 50 in warehouse 1 and these 5.
+-- The stock these leave in warehouse 3 (10 + 10 - 15 = 5; BLAGOLOC's total counts it).
 IF NOT EXISTS (SELECT * FROM SBLAGD WHERE SKLADISCE = '  3')
 INSERT INTO SBLAGD (SIFRABLAGA, SKLADISCE, SALDOBLAGA, DOBSALDO, ODPBLGSALDO) VALUES ('            2', '  3', 5, 0, 0)
-GO
-UPDATE BLAGOLOC SET ZALOGACELA = 55 WHERE SIFRABLAGAL = '            2' AND ZALOGACELA = 50
 GO
 -- SLOVAR: an English translation (setting TipPrevoda = EN) of the menu (Prevodi._Prevedi).
 IF NOT EXISTS (SELECT * FROM SLOVAR WHERE TIP = 'EN' AND PREBESEDA <> '')
