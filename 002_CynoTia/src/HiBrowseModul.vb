@@ -165,9 +165,9 @@ Module HiBrowseModul
             ' The copy of the font keeps only bold and italic and drops underline and strikeout,
             ' so the line drawn above is the only underline.
             _objFormGraphics.DrawString(_sNiz, _objUnderlineFont, _objDrawBrush, x, y, objFormat)
-        ElseIf Type.GetType("Mono.Runtime") IsNot Nothing AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
+        ElseIf HiBrowsePrint._TiskalnikNaMm() <> 0 AndAlso _objFormGraphics.PageUnit = GraphicsUnit.Millimeter Then
             ' Mono's printer surface places text in points, whatever the page unit (the envelopes print here).
-            HiBrowsePrint._Besedilo(_objFormGraphics, {_sNiz}, _objDrawFont, _objColor, x, y, 0, "L", 72 / 25.4F)
+            HiBrowsePrint._Besedilo(_objFormGraphics, {_sNiz}, _objDrawFont, _objColor, x, y, 0, "L", HiBrowsePrint._TiskalnikNaMm())
         Else
             _objFormGraphics.DrawString(_sNiz, _objDrawFont, _objDrawBrush, x, y, objFormat)
         End If

@@ -22,7 +22,7 @@ Partial Public Class HiBrowsePrint
         e.Graphics.PageUnit = GraphicsUnit.Millimeter
         ' Mono's printer surface places text in points, whatever the page unit, and takes font
         ' sizes as pixels of 96 to the inch.
-        _NarisiStran(e.Graphics, _objMojDT, _nCurrentPage, _nFontFaktor, _nDX, _nDY, IIf(Type.GetType("Mono.Runtime") Is Nothing, 0, 72 / 25.4F))
+        _NarisiStran(e.Graphics, _objMojDT, _nCurrentPage, _nFontFaktor, _nDX, _nDY, _TiskalnikNaMm())
         _nCurrentPage += 1
         e.HasMorePages = _nCurrentPage <= _nToPage
     End Sub
@@ -116,7 +116,15 @@ Partial Public Class HiBrowsePrint
     End Sub
 
     ''' <summary>
-    ''' Writes the lines of a cell from its anchor x (mm, by the alignment L, D or C), the first one
+    ''' The k of _Besedilo on a printer page: 0 (the page's own units), but on Mono, whose printer
+    ''' surface places text in points whatever the page unit, points to the millimetre.
+    ''' </summary>
+    Friend Shared Function _TiskalnikNaMm() As Single
+        Return IIf(Type.GetType("Mono.Runtime") Is Nothing, 0, 72 / 25.4F)
+    End Function
+
+    ''' <summary>
+    ''' Writes the lines of a cell from its anchor x (mm, by the alignment L, D or R, or C), the first one
     ''' on the row's tallest first line. Text is measured and drawn in device pixels, which GDI+ and
     ''' Mono's libgdiplus place alike (the latter ignores the page unit for text).
     ''' </summary>

@@ -60,7 +60,7 @@ Public Class _IzpisEtiket
         g.PageUnit = GraphicsUnit.Millimeter
         ' Places are taken from the paper's edge; Mono's printer surface places text in points.
         Dim dx As Single = -e.PageSettings.HardMarginX * 0.254F, dy As Single = -e.PageSettings.HardMarginY * 0.254F
-        Dim k As Single = IIf(Type.GetType("Mono.Runtime") Is Nothing, 0, 72 / 25.4F)
+        Dim k As Single = HiBrowsePrint._TiskalnikNaMm()
         Dim _nSirLista As Single = e.PageSettings.PaperSize.Width * 0.254F, _nVisLista As Single = e.PageSettings.PaperSize.Height * 0.254F
         Dim _nSir As Single = Math.Max(_Mera("sirinaetikete"), 1), _nVis As Single = Math.Max(_Mera("visinaetikete"), 1)
         Dim _nStolpcev As Integer = Math.Max(1, Int((_nSirLista - _Mera("levirob") - _Mera("desnirob") + _Mera("vodoravnirazmak")) / (_nSir + _Mera("vodoravnirazmak"))))
