@@ -28,6 +28,7 @@ Module ExportFileSQL_KNJ
 
         fs = New System.IO.FileStream(_sFullFileName,
         System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
+        Try
         Dim binarne(fs.Length - 1) As Byte
         fs.Read(binarne, 0, Convert.ToInt32(fs.Length))
         infofil = New System.IO.FileInfo(_sFullFileName)
@@ -81,7 +82,9 @@ Module ExportFileSQL_KNJ
                 End With
             End Using
         End If
-        fs.Close()
+        Finally
+            fs.Close()
+        End Try
 
     End Sub
 
@@ -174,11 +177,11 @@ Module ExportFileSQL_KNJ
     Public Sub _xShraniFileXSQLServer(ByVal _sFullFileName As String, Optional ByVal _sStranka As String = "", Optional ByVal _sSifrablaga As String = "", Optional ByVal _sStevilka As String = "")
         Dim fininfo As New System.IO.FileInfo(_sFullFileName)
 
-        Dim reader
+        Dim reader = "0x" & BitConverter.ToString(File.ReadAllBytes(_sFullFileName)).Replace("-", "")
         Dim _objHDABase = New HDABase("P", 120)
         With _objHDABase
             Try
-                ._sSQL = "INSERT INTO datoteka_Binary ([file],[path],[ext],[size],[binary],[stranka],sifrablaga,stevilka) values('" & _VarenSQLNiz(fininfo.Name) & "','" & _VarenSQLNiz(_sFullFileName) & "', '" & _VarenSQLNiz(fininfo.Extension) & " ' ,1," & reader & " ,'" & _VarenSQLNiz(_sStranka) & "','" & _VarenSQLNiz(_sStevilka) & "', '" & _VarenSQLNiz(_sSifrablaga) & "')"
+                ._sSQL = "INSERT INTO Datoteke_Binary ([file],[path],[ext],[size],[binary],[stranka],sifrablaga,stevilka) values('" & _VarenSQLNiz(fininfo.Name) & "','" & _VarenSQLNiz(_sFullFileName) & "', '" & _VarenSQLNiz(fininfo.Extension) & " ' ,1," & reader & " ,'" & _VarenSQLNiz(_sStranka) & "','" & _VarenSQLNiz(_sSifrablaga) & "', '" & _VarenSQLNiz(_sStevilka) & "')"
                 ._ExecuteStoredProcedure()
             Finally
                 If _objHDABase IsNot Nothing Then
@@ -222,8 +225,11 @@ Module ExportFileSQL_KNJ
                         ._objDataReader.Read()
                         jefile = CType(._objDataReader(0), SByte())
                         Output = New java.io.FileOutputStream(_sFileName)
-                        Output.write(jefile)
-                        Output.close()
+                        Try
+                            Output.write(jefile)
+                        Finally
+                            Output.close()
+                        End Try
                     Else
                         ._objDataReader.Close()
                         ._sSQL = "select binary from Datoteke_Binary where [file]='" & _VarenSQLNiz(samoime) & "'"
@@ -232,8 +238,11 @@ Module ExportFileSQL_KNJ
                             ._objDataReader.Read()
                             jefile = CType(._objDataReader(0), SByte())
                             Output = New java.io.FileOutputStream(_sFileName)
-                            Output.write(jefile)
-                            Output.close()
+                            Try
+                                Output.write(jefile)
+                            Finally
+                                Output.close()
+                            End Try
                         Else
                             Call _MojMsg("Slike ni več v bazi! " & _sPotFullFileName, "", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information, Windows.Forms.MessageBoxDefaultButton.Button1, "", "")
                             Return Nothing
