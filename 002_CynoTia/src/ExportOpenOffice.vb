@@ -19,12 +19,11 @@ Module ExportOpenOffice
                 ' logo is loaded.
                 _myImage.Dispose()
                 _myImage = Nothing
-                Call InsertPicture(CurDir.ToString & "\" & _aLogoTipi(_iCounterSlik)._sPotDoLogotipa)
-                ' The index assumes the i-th graphic in the document is the logo just inserted,
-                ' which holds only when the document had no graphics before this loop. Size is the
+                Dim _oLogo As Object = InsertPicture(CurDir.ToString & "\" & _aLogoTipi(_iCounterSlik)._sPotDoLogotipa)
+                ' The size is applied to the graphic object returned for the logo just inserted. Size is the
                 ' stored value times 37, e.g. _nHeight 10 gives 370.
                 Call SetSize( _
-                GetGraphicObject(_iCounterSlik), _
+                _oLogo, _
                 _aLogoTipi(_iCounterSlik)._nHeight * 37, _
                 _aLogoTipi(_iCounterSlik)._nWidth * 37)
             Next
@@ -37,11 +36,11 @@ Module ExportOpenOffice
 
         Try
             Call _OdpriWriterDoc(_sFileName)
-            Call InsertPicture(AppVars._gsPotDoIzpisov & "\" & _sLogoDatoteke_Binary)
+            Dim _oLogo As Object = InsertPicture(AppVars._gsPotDoIzpisov & "\" & _sLogoDatoteke_Binary)
 
             Dim args1(-1) As Object
             Dim doc1, dispatch1 As Object
-            doc1 = ThisComponent.CurrentController.Frame
+            doc1 = _oLogo
             doc1.setpropertyvalue("IsTransparent", 1)
             doc1.setpropertyvalue("WrapTextMode", "THROUGHT")
 
@@ -65,8 +64,8 @@ Module ExportOpenOffice
     End Sub
     Sub SetPos_XY(MyObject As Object, x As Long, Y As Long)
      Dim oPoint As Point
-     oPoint.X = 1000
-     oPoint.Y = 1000
+     oPoint.X = x
+     oPoint.Y = Y
      MyObject.SetPosition(oPoint)
     End Sub
     ''' <summary>
@@ -111,7 +110,7 @@ Module ExportOpenOffice
     Dim MyShape As Object
 
     ' Overload the previous object with the same shape type
-         MyShape        = MyGraphicObject.createInstance("com.sun.star.drawing.GraphicObjectShape")
+         MyShape        = ThisComponent.createInstance("com.sun.star.drawing.GraphicObjectShape")
 
     ' Set wrap superposition options
         MyShape.WrapFormat.Type          = 3
