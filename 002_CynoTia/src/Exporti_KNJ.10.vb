@@ -12,6 +12,8 @@ Imports CynoTia.HDataGridViewDoubleBuffer
 
 Partial Module Exporti_KNJ
 
+    Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
+
     ''' <summary>
     ''' Writes the table to a new workbook, saves it as "_sOutputFileName.xls" and opens it with its
     ''' associated program. Errors are only logged and never reach the caller.
@@ -44,6 +46,7 @@ Partial Module Exporti_KNJ
         Dim mObjectBook As Microsoft.Office.Interop.Excel.Workbook
         Dim objSheet As Microsoft.Office.Interop.Excel.Worksheet
         Dim oRange As Microsoft.Office.Interop.Excel.Range
+        Dim nExcelPid As Integer = 0
 
         Try
             ' Retry checks the file again; any other answer ends the export without writing
@@ -80,6 +83,11 @@ Partial Module Exporti_KNJ
             ' form. The user's culture is restored in Finally.
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-us")
             objExcelApp = CreateObject("Excel.Application")
+            Try
+                GetWindowThreadProcessId(New IntPtr(objExcelApp.Hwnd), nExcelPid)
+            Catch
+                nExcelPid = 0
+            End Try
             objExcelApp.Visible = False
             objExcelApp.ScreenUpdating = False
             objExcelApp.DisplayAlerts = False
@@ -247,10 +255,9 @@ nekrucek:
                                         objSheet.Cells(j + 1, k).Value = Trim(objSheet.Cells(j + 1, k).Value)
                                         ' This swaps the first two fields so en-us reads them as
                                         ' month/day. For example "05.03.24" becomes "03.05.24",
-                                        ' written as 03/05/24, which is 5 March. Only the two
-                                        ' characters after the second separator are kept as the
-                                        ' year.
-                                        sDatum = Mid(objSheet.Cells(j + 1, k).Value, 4, 2) & "." & Mid(objSheet.Cells(j + 1, k).Value, 1, 2) & "." & Mid(objSheet.Cells(j + 1, k).Value, 7, 2)
+                                        ' written as 03/05/24, which is 5 March. Everything after
+                                        ' the second separator is kept as the year.
+                                        sDatum = Mid(objSheet.Cells(j + 1, k).Value, 4, 2) & "." & Mid(objSheet.Cells(j + 1, k).Value, 1, 2) & "." & Mid(objSheet.Cells(j + 1, k).Value, 7)
                                         objSheet.Cells(j + 1, k).Value = sDatum
                                         objSheet.Cells(j + 1, k).NumberFormat = "dd/mm/yy;@"
                                         objSheet.Cells(j + 1, k).FormulaR1C1 = Replace(sDatum, ".", "/")
@@ -332,7 +339,7 @@ nekrucek:
             mObjectBook.Sheets("TABELA").select()
             ' Any existing .xls and .xlsx files were deleted above, and DisplayAlerts is off, so
             ' SaveAs does not prompt.
-            mObjectBook.SaveAs(_sOutputFileName & ".xls")
+            mObjectBook.SaveAs(_sOutputFileName & ".xls", Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
 
             ' FullName holds the saved path with its extension, which is used to open the file
             ' below.
@@ -347,10 +354,11 @@ nekrucek:
 
 
             Dim myProcess As Process
-            ' This ends every process named EXCEL, including workbooks the user had open
-            ' separately.
+            ' This ends only the EXCEL process started above.
             For Each myProcess In Process.GetProcessesByName("EXCEL")
-                myProcess.Kill()
+                If myProcess.Id = nExcelPid Then
+                    myProcess.Kill()
+                End If
             Next
 
             nCas2 = DateTime.Now.TimeOfDay
@@ -370,6 +378,12 @@ nekrucek:
             _HisLog(ex.Message & " / " & ex.ToString, False)
         Finally
             System.Threading.Thread.CurrentThread.CurrentCulture = ci
+            If Not objExcelApp Is Nothing Then
+                Try
+                    objExcelApp.Quit()
+                Catch
+                End Try
+            End If
             objExcelApp = Nothing
             mObjectBook = Nothing
             oRange = Nothing
