@@ -184,7 +184,7 @@ Partial Module Exporti_KNJ
                                 ' which Excel reads as month/day and shows as dd/mm/yy.
                                 If ((Mid(_sDIC, 3, 1) = "." And Mid(_sDIC, 6, 1) = ".") Or (Mid(_sDIC, 3, 1) = "/" And Mid(_sDIC, 6, 1) = "/")) And _BolecDat = True Then
                                     xlWorkSheet.Cells(xlRow + 1, stCol).Value = Trim(xlWorkSheet.Cells(xlRow + 1, stCol).Value)
-                                    sStr = Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 4, 2) & "." & Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 1, 2) & "." & Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 7, 2)
+                                    sStr = Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 4, 2) & "." & Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 1, 2) & "." & Mid(xlWorkSheet.Cells(xlRow + 1, stCol).Value, 7)
                                     xlWorkSheet.Cells(xlRow + 1, stCol).Value = sStr
                                     xlWorkSheet.Cells(xlRow + 1, stCol).NumberFormat = "dd/mm/yy;@"
                                     xlWorkSheet.Cells(xlRow + 1, stCol).FormulaR1C1 = Replace(sStr, ".", "/")
@@ -259,12 +259,9 @@ Partial Module Exporti_KNJ
 
             xlWorkBook = Nothing
             xlWorkSheet = Nothing
+            objExcel.Quit()
             objExcel = Nothing
             System.Threading.Thread.CurrentThread.CurrentCulture = oCultureInfo
-
-            For Each cnt_proces As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName("EXCEL")
-                cnt_proces.Kill()
-            Next
 
 
             cas2 = System.DateTime.Now.TimeOfDay
@@ -279,6 +276,14 @@ Partial Module Exporti_KNJ
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message & " / " & ex.ToString, False)
         Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = oCultureInfo
+            If objExcel IsNot Nothing Then
+                Try
+                    objExcel.DisplayAlerts = False
+                    objExcel.Quit()
+                Catch
+                End Try
+            End If
             objExcel = Nothing
             xlWorkBook = Nothing
             xlRange = Nothing
