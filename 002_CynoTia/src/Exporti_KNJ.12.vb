@@ -19,7 +19,9 @@ Partial Module Exporti_KNJ
         Dim _objWB As Microsoft.Office.Interop.Excel.Workbook
         Dim _objWorksheet As Object
         For Each _objProces As Process In Process.GetProcessesByName("EXCEL")
-            _objProces.Kill()
+            If _objProces.MainWindowHandle = IntPtr.Zero Then
+                _objProces.Kill()
+            End If
         Next
 
         _objAplikacij = New Microsoft.Office.Interop.Excel.Application
@@ -83,7 +85,7 @@ Partial Module Exporti_KNJ
             _sOutputFileName = _objWB.FullName
 
             'v primeru da je v tabeli spremenljivka "graf" kreiraj tudi graf, ki ne bo nikoli v workbooku knj!
-            If Replace(_sOutputFileName.ToString.ToUpper, "GRAF", "") <> _sOutputFileName.ToString.ToUpper Then
+            If Replace(Path.GetFileName(_sOutputFileName).ToUpper, "GRAF", "") <> Path.GetFileName(_sOutputFileName).ToUpper Then
                 'kreiramo grafi
                 Dim _nIzpisnaStVrstica As Integer
                 ' Sets the last chart column. For example, with ZObdobje 1 and KObdobje 12, the
@@ -142,6 +144,15 @@ Partial Module Exporti_KNJ
         Finally
             ' Restored here as well, so a failed export still leaves the thread culture as it was.
             System.Threading.Thread.CurrentThread.CurrentCulture = _objOldCI
+            If _objAplikacij IsNot Nothing Then
+                Try
+                    _objAplikacij.DisplayAlerts = False
+                    _objAplikacij.Quit()
+                    If Marshal.IsComObject(_objAplikacij) Then Marshal.ReleaseComObject(_objAplikacij)
+                Catch exq As Exception
+                    HLovilecNapak._HisLog(exq.Message & "/" & exq.ToString, False)
+                End Try
+            End If
             _objAplikacij = Nothing
             _objWB = Nothing
             _objWorksheet = Nothing
