@@ -14,7 +14,7 @@ Partial Module Exporti_KNJ
         Dim _objPoc As New Pocakaj
 
         Dim _objFormaZaTest As New Windows.Forms.Form
-        Dim _objGrafikaHTML As Graphics
+        Dim _objGrafikaHTML As Graphics = Nothing
 
         Dim _objPrintAja As New Printing.PrintDocument
 
@@ -28,7 +28,7 @@ Partial Module Exporti_KNJ
 
             ' The writer appends, so the delete above is what keeps an older export from being
             ' kept in front of the new page.
-            Dim _objWriter As New StreamWriter(_sOutputFileHT, True)
+            Using _objWriter As New StreamWriter(_sOutputFileHT, True)
 
             _objGrafikaHTML = _objFormaZaTest.CreateGraphics()
             _objGrafikaHTML.PageUnit = GraphicsUnit.Millimeter
@@ -106,7 +106,7 @@ Partial Module Exporti_KNJ
                             ' A picture cell has the form "/SLIKA/;name". The name after the first
                             ' ';' is both the logo key and the file name.
                             If Left(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString.ToUpper, 7) = "/SLIKA/" Then
-                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _objDataTable.Rows(_nStevec1)("currentX2"), _objDataTable.Rows(_nStevec1)("maxheight"))
+                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _nTempCY, _nHeight)
                             Else
                                 If _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/LINE/" Or _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/DLINE/" Then
                                 Else
@@ -134,6 +134,7 @@ Partial Module Exporti_KNJ
                                         If _sPodatki(4) = "True" Then _fbstyle = _fbstyle Or FontStyle.Underline
                                         _oFontDO = New Font(_sPodatki(0), CSng(CDbl(_sPodatki(1)) * _nFaktorHTML), _fbstyle)
                                         Dim xxx As SizeF = _objGrafikaHTML.MeasureString(_sTemper, _oFontDO)
+                                        _oFontDO.Dispose()
                                         ' MeasureString returns millimetres because of PageUnit,
                                         ' and the width is then scaled like the positions. For
                                         ' example, 20 mm gives 20 * 2.835 * 1.32 = 74.84.
@@ -183,6 +184,7 @@ Partial Module Exporti_KNJ
             _objWriter.WriteLine("</body>")
             _objWriter.WriteLine("</html>")
             _objWriter.Close()
+            End Using
 
             Process.Start(_sOutputFileName & ".html")
         Catch ex As Exception
@@ -190,6 +192,8 @@ Partial Module Exporti_KNJ
             ' opened.
             HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
         Finally
+            If _objGrafikaHTML IsNot Nothing Then _objGrafikaHTML.Dispose()
+            _objFormaZaTest.Dispose()
             _objPoc.Close()
             _objPoc.Dispose()
             _objPoc = Nothing
@@ -230,7 +234,7 @@ Partial Module Exporti_KNJ
             _sTekstySMin = _sTekstySMin & " font-size: " & Replace((CDbl(_OsnpodStyle(1)) * _nFaktorHTML), ",", ".") & "px" & ";"
             _sTekstySMin = _sTekstySMin & " font-weight: " & IIf(CBool(_OsnpodStyle(2)) = True, "bold", "normal") & ";"
             _sTekstySMin = _sTekstySMin & " font-style: " & IIf(CBool(_OsnpodStyle(3)) = True, "italic", "normal") & ";"
-            _sTekstySMin = _sTekstySMin & " font-underline: " & IIf(CBool(_OsnpodStyle(4)) = True, True, False) & ";"
+            _sTekstySMin = _sTekstySMin & " text-decoration: " & IIf(CBool(_OsnpodStyle(4)) = True, "underline", "none") & ";"
         End If
         _sTekstySMin = _sTekstySMin & "' "
 
