@@ -209,7 +209,7 @@ Partial Module Exporti_KNJ
                         objImg.Dispose()
                         objImg = Nothing
                     End If
-                ElseIf (Mid(objRow("Col2").ToString, 7) = "/SLIKA/") Then
+                ElseIf (Mid(objRow("Col2").ToString, 1, 7) = "/SLIKA/") Then
                     Arr = Split(objRow("Col" & 2), ";")
                     objImg = _VrniSlikoFromLogotipi(Arr(1), False)
                     If Not objImg Is Nothing Then
@@ -348,6 +348,7 @@ Partial Module Exporti_KNJ
                         Else
                             clrFColor = Color.Black
                             xfont = Nothing
+                            Continue For
                         End If
                         sTmp = objRow("Col" & i).ToString
                         Dim MyChars2 As Object
@@ -496,7 +497,7 @@ Partial Module Exporti_KNJ
                             Else
                                 ' Barcode and QR markers and blank lines draw no text.
                                 If Not (objRow("Col" & i).ToString.Contains("$EANCOL$") Or objRow("Col" & i).ToString.Contains("$QR_CODE$")) Then
-                                    If Trim(sText.ToString) <> "" Then
+                                    If Trim(sText.ToString) <> "" AndAlso objFont IsNot Nothing Then
                                         Dim tttb As New PdfSharp.Drawing.XSolidBrush
                                         tttb.Color = PdfSharp.Drawing.XColor.FromArgb(clrFColor.R, clrFColor.G, clrFColor.B)
 
@@ -591,6 +592,11 @@ Partial Module Exporti_KNJ
             MessageBox.Show(ex.Message.ToString, "Error")
         Finally
             objImg = Nothing
+            If g IsNot Nothing Then
+                g.Dispose()
+                g = Nothing
+            End If
+            stestPDF.Dispose()
         End Try
 
 
