@@ -157,20 +157,22 @@ Partial Module Exporti_KNJ
                             _objDTSQL = Nothing
                         Else
                             aBMP = _VrniSlikoFromLogotipi(aA(1))
-                            aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                            If Not aBMP Is Nothing Then aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
                         End If
                     Else
                         aBMP = _VrniSlikoFromLogotipi(aA(1))
-                        aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                        If Not aBMP Is Nothing Then aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
                     End If
-                    aBMP.Dispose()
+                    If Not aBMP Is Nothing Then aBMP.Dispose()
                     aBMP = Nothing
 
                     My.Application.DoEvents()
 
-                    _objPDF.PDFImage(aLogo,
-                                     _objDR_DVA("CXC1"),
-                                     _nMAXVRSTICA, _objDR_DVA("CurrentX2"), _objDR_DVA("MaxHeight"))
+                    If File.Exists(aLogo) Then
+                        _objPDF.PDFImage(aLogo,
+                                         _objDR_DVA("CXC1"),
+                                         _nMAXVRSTICA, _objDR_DVA("CurrentX2"), _objDR_DVA("MaxHeight"))
+                    End If
                     ' The temporary JPEG is needed only during the PDFImage call and is deleted
                     ' straight after it.
                     If File.Exists(aLogo) Then
@@ -258,7 +260,7 @@ Partial Module Exporti_KNJ
                         aBMP.Dispose()
                         aBMP = Nothing
                     End If
-                ElseIf Mid(_objDR_DVA("Col2").ToString, 7) = "/SLIKA/" Then
+                ElseIf Left(_objDR_DVA("Col2").ToString, 7) = "/SLIKA/" Then
                     aA = Split(_objDR_DVA("Col" & 2), ";")
                     aLogo = Left(aA(1), InStr(aA(1), ".")) & "jpg"
                     If Not File.Exists(aLogo) Then
@@ -384,6 +386,7 @@ Partial Module Exporti_KNJ
                         Else
                             nFB = Color.Black
                             aF = Nothing
+                            Continue For
                         End If
 
                         aX = _objDR_DVA("Col" & _K).ToString
@@ -425,6 +428,7 @@ Partial Module Exporti_KNJ
                                     File.Delete(aLogo)
                                 End If
                                 aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                                aBMP.Dispose()
                                 aBMP = Nothing
                                 _objPDF.PDFImage(aLogo, aX2 + 60, _nMAXVRSTICA - _objDR_DVA("MaxHeight"), _AX, _AY)
                             End If
@@ -445,6 +449,7 @@ Partial Module Exporti_KNJ
                                     File.Delete(aLogo)
                                 End If
                                 aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                                aBMP.Dispose()
                                 aBMP = Nothing
                                 _objPDF.PDFImage(aLogo, aX2 + 60, _nMAXVRSTICA, _AX, _AY)
                             End If
@@ -493,6 +498,7 @@ Partial Module Exporti_KNJ
                                         File.Delete(aLogo)
                                     End If
                                     aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                                    aBMP.Dispose()
                                     aBMP = Nothing
                                     _objPDF.PDFImage(aLogo, aX2 + aA(7) / 2 - _AX / 2,
                                                      _nMAXVRSTICA + _objDR_DVA("MaxHeight") / 2 - _AY / 2, _AX, _AY)
@@ -515,6 +521,7 @@ Partial Module Exporti_KNJ
                                         File.Delete(aLogo)
                                     End If
                                     aBMP.Save(aLogo, Imaging.ImageFormat.Jpeg)
+                                    aBMP.Dispose()
                                     aBMP = Nothing
                                     _objPDF.PDFImage(aLogo, aX2 + aA(7) / 2 - _AX / 2,
                                                      _nMAXVRSTICA + _objDR_DVA("MaxHeight") / 2 - _AY / 2, _AX, _AY)
