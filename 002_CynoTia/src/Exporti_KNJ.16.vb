@@ -81,7 +81,9 @@ Partial Module Exporti_KNJ
         For i = 0 To _objDGV.Rows.Count - 1
             For dl_ = 0 To _objDGV.Columns.Count - 1
                 ' Every cell, the last included, gets a trailing ";", matching the header line.
-                strPodatki = strPodatki & Convert.ToString(_objDGV.Rows(i).Cells(dl_).Value) & ";"
+                Dim sCelica As String = Convert.ToString(_objDGV.Rows(i).Cells(dl_).Value)
+                If sCelica.IndexOfAny(New Char() {";"c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then sCelica = """" & Replace(sCelica, """", """""") & """"
+                strPodatki = strPodatki & sCelica & ";"
             Next dl_
             strPodatki = strPodatki & vbCr & vbLf
         Next i
