@@ -27,6 +27,12 @@ Partial Module Exporti_KNJ
             If fix.Exists Then fix.Delete()
 
             appe.Visible = False
+            Dim _nExcelPid As Integer = 0
+            Try
+                GetWindowThreadProcessId(New IntPtr(appe.Hwnd), _nExcelPid)
+            Catch
+                _nExcelPid = 0
+            End Try
             ' Excel interop calls can fail when the thread culture differs from the installed
             ' Excel language, so en-US is forced here; the caller's culture is restored after
             ' saving and again in Finally.
@@ -138,7 +144,7 @@ VseVrstice:
                             End If
                         Else
                             'HIGRID
-                            Dim strb As String = objRow.Cells(_nCol - 1).Value.ToString.Trim
+                            Dim strb As String = Convert.ToString(objRow.Cells(_nCol - 1).Value).Trim
                             worke.Cells(_nRow, _nCol).Value = strb
                         End If
                     Next
@@ -156,7 +162,7 @@ Shrani:
             appe = Nothing
             Dim PRoc() As Process = System.Diagnostics.Process.GetProcessesByName("EXCEL")
             For Each txntKultura In PRoc
-                txntKultura.Kill()
+                If _nExcelPid <> 0 AndAlso txntKultura.Id = _nExcelPid Then txntKultura.Kill()
             Next
             Dim _txnNZV As New System.Diagnostics.Process
             ' The file is opened through its registered application.
@@ -172,6 +178,15 @@ Shrani:
             ' This runs on success and on error, so the culture and the progress window are always
             ' reset.
             System.Threading.Thread.CurrentThread.CurrentCulture = culture
+            If appe IsNot Nothing Then
+                Try
+                    If _wwe IsNot Nothing Then _wwe.Close(False)
+                    appe.Quit()
+                    If System.Runtime.InteropServices.Marshal.IsComObject(appe) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(appe)
+                Catch exq As System.Exception
+                    _HisLog(exq.Message & "/" & exq.ToString, False)
+                End Try
+            End If
             appe = Nothing
             _wwe = Nothing
             worke = Nothing
