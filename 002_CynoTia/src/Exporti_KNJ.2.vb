@@ -39,7 +39,7 @@ Partial Module Exporti_KNJ
 
 
             ' Retry checks the file again. Abort or Ignore leaves without writing anything.
-            Do While _IsFileOpen(_sOutputFileName & ".xls")
+            Do While _IsFileOpen(_Replace(_sOutputFileName, ".xls", "") & ".xls")
                 dgTIP = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
 
                 If dgTIP = DialogResult.Retry Then
@@ -49,12 +49,12 @@ Partial Module Exporti_KNJ
             Loop
             ' The writer below opens in append mode. Deleting the old file first keeps new markup
             ' from being added after the old content.
-            Dim fFile As New IO.FileInfo(_sOutputFileName & ".xls")
+            Dim fFile As New IO.FileInfo(_Replace(_sOutputFileName, ".xls", "") & ".xls")
             If fFile.Exists Then
                 fFile.Delete()
             End If
 
-            Do While _IsFileOpen(_sOutputFileName & "xlsx")
+            Do While _IsFileOpen(_Replace(_sOutputFileName, ".xls", "") & ".xlsx")
                 dgTIP = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
 
                 If dgTIP = DialogResult.Retry Then
@@ -62,7 +62,7 @@ Partial Module Exporti_KNJ
                     Exit Sub
                 End If
             Loop
-            Dim fFilex As New IO.FileInfo(_sOutputFileName & "x")
+            Dim fFilex As New IO.FileInfo(_Replace(_sOutputFileName, ".xls", "") & ".xlsx")
             If fFilex.Exists Then
                 fFilex.Delete()
             End If
@@ -149,7 +149,8 @@ Partial Module Exporti_KNJ
                                 Dim bLogo As Image = _VrniSlikoFromLogotipi(Split(_objDataTable.Rows(iSt).Item(j).ToString, ";")(1), False)
                                 bLogo.Save(CurDir().ToString & "\" & Split(_objDataTable.Rows(iSt).Item(j).ToString, ";")(1))
                                 InputString.Append("<TR height=" & CInt(bLogo.Height / 3.3) & ">")
-                                InputString.Append("<IMG SRC=" & CurDir().ToString & "\" & Split(_objDataTable.Rows(iSt).Item(j).ToString, ";")(1) & " width=" & CInt(bLogo.Width / 3.3) & " height=" & CInt(bLogo.Height / 3.3) & "/>")
+                                InputString.Append("<IMG SRC='" & CurDir().ToString & "\" & Split(_objDataTable.Rows(iSt).Item(j).ToString, ";")(1) & "' width=" & CInt(bLogo.Width / 3.3) & " height=" & CInt(bLogo.Height / 3.3) & "/>")
+                                bLogo.Dispose()
 
                             Else
                                 ' The document barcode cell produces no output.
@@ -184,7 +185,7 @@ Partial Module Exporti_KNJ
                                         ' needs a matching FontC column, or the lookup throws.
                                         iSt1 = Microsoft.VisualBasic.Right(_objDataTable.Columns.Item(j).ColumnName, Microsoft.VisualBasic.Len(_objDataTable.Columns.Item(j).ColumnName) - 3)
 
-                                        Dim iFont() As String
+                                        Dim iFont() As String = Nothing
                                         If _objDataTable.Rows(iSt).Item("FontC" & Trim(Str(iSt1))).ToString <> "" Then
                                             iFont = Split(_objDataTable.Rows(iSt).Item("FontC" & Trim(Str(iSt1))).ToString, ";")
                                         End If
@@ -201,6 +202,8 @@ Partial Module Exporti_KNJ
                                         Dim vejDate1 As Boolean = False
                                         If (Mid(sText, 3, 1) = "." And Mid(sText, 6, 1) = "." Or Mid(sText, 3, 1) = "/" And Mid(sText, 6, 1) = "/") And IsDate(sText) Then vejDate1 = True
 
+                                        sText = System.Net.WebUtility.HtmlEncode(sText)
+
                                         If iFont IsNot Nothing Then
                                             ' The third ';'-separated part of the font spec
                                             ' decides bold. A spec with fewer than three parts
@@ -212,7 +215,7 @@ Partial Module Exporti_KNJ
                                                     ' Bold non-numeric text is written as a ="..."
                                                     ' formula so the spreadsheet shows it exactly as
                                                     ' text rather than converting it.
-                                                    InputString.Append("<TD align='left' NOWRAP><B>=""" & sText.ToString & """</B></TD>")
+                                                    InputString.Append("<TD align='left' NOWRAP><B>=""" & Replace(sText, "&quot;", "&quot;&quot;") & """</B></TD>")
                                                 End If
                                             Else
                                                 If bBez01 Then
@@ -227,7 +230,7 @@ Partial Module Exporti_KNJ
                                             End If
                                         Else
                                             If bBez01 Then
-                                                InputString.Append("<TD  align='right'>" & sText.ToString & "'</TD>")
+                                                InputString.Append("<TD  align='right'>" & sText.ToString & "</TD>")
                                             Else
                                                 InputString.Append("<TD align='char' NOWRAP>" & IIf(IsNumeric(sText.ToString) And Left(sText.ToString, 1) = "0" And InStr(sText.ToString, ".") = 0 And InStr(sText.ToString, ",") = 0, "'", "") & sText.ToString & "</TD>")
                                             End If
@@ -311,7 +314,7 @@ SkipRow1:
                             If bBez01 Then
                                 InputString.Append("<TD  align='right'>" & sText.ToString & "</TD>")
                             Else
-                                InputString.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(sText.ToString) And Left(sText.ToString, 1) = "0" And InStr(sText.ToString, ".") = 0 And InStr(sText.ToString, ",") = 0, "'", "") & sText.ToString & "</TD>")
+                                InputString.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(sText.ToString) And Left(sText.ToString, 1) = "0" And InStr(sText.ToString, ".") = 0 And InStr(sText.ToString, ",") = 0, "'", "") & System.Net.WebUtility.HtmlEncode(sText) & "</TD>")
                             End If
 
                             j = j + 1
@@ -350,7 +353,7 @@ SkipRow1:
 
             ' The OpenOffice path returns before any Excel process is touched.
             If bOffice Then
-                _OdpriOpenOffice(_sOutputFileName & ".xls")
+                _OdpriOpenOffice(_Replace(_sOutputFileName, ".xls", "") & ".xls")
                 Exit Sub
             End If
 
