@@ -84,7 +84,7 @@ Partial Module Exporti_KNJ
 "'>")
 
             sBuilder.Append("<head><style> table { mso-number-format:'0';" &
-     " } </style></head")
+     " } </style></head>")
 
 
             If _objDataTable IsNot Nothing Then
@@ -160,7 +160,8 @@ _ispocriLabels:
                                 ' a row and image height of 100.
                                 sBuilder.Append("<TR height=" & CInt(slika.Height / 3.3) & ">")
 
-                                sBuilder.Append("<IMG SRC=" & (CurDir().ToString & "\" & Split(_objDataTable.Rows(j).Item(i).ToString, ";")(1)) & " width=" & CInt(slika.Width / 3.3) & " height=" & CInt(slika.Height / 3.3) & "/>")
+                                sBuilder.Append("<IMG SRC='" & (CurDir().ToString & "\" & Split(_objDataTable.Rows(j).Item(i).ToString, ";")(1)) & "' width=" & CInt(slika.Width / 3.3) & " height=" & CInt(slika.Height / 3.3) & "/>")
+                                slika.Dispose()
 
                             ElseIf Microsoft.VisualBasic.Mid(_objDataTable.Rows(j).Item(i).ToString.ToUpper, 1, 18) = "/EANKODADOKUMENTA/" Then
 
@@ -189,10 +190,11 @@ _ispocriLabels:
                                     ' looks up "FontC7".
                                     _iRow = Microsoft.VisualBasic.Right(_objDataTable.Columns(i).ColumnName, Len(_objDataTable.Columns(i).ColumnName) - 3)
                                     If _objDataTable.Rows(j).Item("FontC" & Trim(Str(_iRow))).ToString <> "" Then
-                                        ' HeaderArray is declared outside the loops. When the
-                                        ' FontC cell is empty, the value from an earlier cell is
-                                        ' used.
+                                        ' HeaderArray is declared outside the loops, so an empty
+                                        ' FontC cell clears it.
                                         HeaderArray = Split(_objDataTable.Rows(j).Item("FontC" & Trim(Str(_iRow))).ToString, ";")
+                                    Else
+                                        HeaderArray = Nothing
                                     End If
 
 
@@ -211,6 +213,7 @@ _ispocriLabels:
                                     End If
 
 
+                                    sVsebina = System.Net.WebUtility.HtmlEncode(sVsebina)
                                     If Not HeaderArray Is Nothing Then
 
 
@@ -280,7 +283,7 @@ _IzpustiLineuT:
                 sBuilder.Append("<TABLE Border=1>")
                 sBuilder.Append("<TR>")
                 For i = 0 To _objPodatkiDT.Columns.Count - 1
-                    sBuilder.Append("<TD><B>" & _objPodatkiDT.Columns(i).ColumnName & "</B></TD>")
+                    sBuilder.Append("<TD><B>" & System.Net.WebUtility.HtmlEncode(_objPodatkiDT.Columns(i).ColumnName) & "</B></TD>")
                 Next
                 sBuilder.Append("</TR>")
                 sBuilder.Append("</TABLE>")
@@ -329,9 +332,9 @@ _IzpustiLineuT:
 
 
                         If bJepiskaNum = True Then
-                            sBuilder.Append("<TD  align='right'>" & sVsebina.ToString & "</TD>")
+                            sBuilder.Append("<TD  align='right'>" & System.Net.WebUtility.HtmlEncode(sVsebina.ToString) & "</TD>")
                         Else
-                            sBuilder.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(sVsebina.ToString) And Left(sVsebina.ToString, 1) = "0" And InStr(sVsebina.ToString, ".") = 0 And InStr(sVsebina.ToString, ",") = 0, "'", "") & sVsebina.ToString & "</TD>")
+                            sBuilder.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(sVsebina.ToString) And Left(sVsebina.ToString, 1) = "0" And InStr(sVsebina.ToString, ".") = 0 And InStr(sVsebina.ToString, ",") = 0, "'", "") & System.Net.WebUtility.HtmlEncode(sVsebina.ToString) & "</TD>")
                         End If
 
 
@@ -373,7 +376,7 @@ _IzpustiLineuT:
 
 
             If bOpenOffice = True Then
-                _OdpriOpenOffice(_sOutputFileName & ".xls")
+                _OdpriOpenOffice(_sOutputFileName & IIf(boldpismo = True, ".xlsx", ".xls"))
             Else
 
                 Dim processekselfiles As Process
@@ -397,9 +400,10 @@ _IzpustiLineuT:
             End If
 
         Catch ex As Exception
-            ' Errors are only logged and not rethrown, so the caller cannot tell whether the file
-            ' was written.
+            ' Errors are logged and shown to the user but not rethrown, so the caller cannot tell
+            ' whether the file was written.
             _HisLog(ex.Message + " / " + ex.ToString + " StackTrace: " + ex.StackTrace.ToString())
+            _MojMsg(ex.Message, "Opozorilo", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
         Finally
             pocakaj.Close()
             pocakaj.Dispose()
