@@ -66,8 +66,9 @@ PreveriXls:
                 End If
 
             End If
-            ' Both .xls and .xlsx are deleted before writing because the StreamWriter opens in
-            ' append mode, and a leftover file would get the new HTML added after its old content.
+            ' Both .xls and .xlsx are deleted before writing because the StreamWriter for a name
+            ' without extension opens in append mode, and a leftover file would get the new HTML
+            ' added after its old content.
             fi = New FileInfo(_sOutputFileName & ".xls")
 
             If fi.Exists Then
@@ -97,9 +98,9 @@ PreveriXlsx:
 
             _sBuilder_HTML = New StringBuilder
             _sBuilder_HTML.Append("<html xmlns:v='urn:schemas-microsoft-com:vml'" & _
-                                      "xmlns:o='urn:schemas-microsoft-com:office:office'" & _
-                                      "xmlns:x='urn:schemas-microsoft-com:office:excel'" & _
-                                      "xmlns=' http://www.w3.org/TR/REC-html40 - http://www.w3.org/TR/REC-html40" & Chr(39) & ">")
+                                      " xmlns:o='urn:schemas-microsoft-com:office:office'" & _
+                                      " xmlns:x='urn:schemas-microsoft-com:office:excel'" & _
+                                      " xmlns=' http://www.w3.org/TR/REC-html40 - http://www.w3.org/TR/REC-html40" & Chr(39) & ">")
 
 
             If Not _objDataTable Is Nothing Then
@@ -188,8 +189,9 @@ NaslednjaKolona:
                                     ' 100-high row.
                                     _sBuilder_HTML.Append("<TR height=" & CInt(_im.Height / 3.3) & ">")
 
-                                    _sBuilder_HTML.Append("<IMG SRC=" & CurDir.ToString & "\" & Split(_objDataTable.Rows(_y)(_x).ToString, ";")(1) & " width=" &
+                                    _sBuilder_HTML.Append("<IMG SRC=""" & CurDir.ToString & "\" & Split(_objDataTable.Rows(_y)(_x).ToString, ";")(1) & """ width=" &
                                     CInt(_im.Width / 3.3) & " height=" & CInt(_im.Height / 3.3) & "/>")
+                                    _im.Dispose()
 
                                 ElseIf _objDataTable.Rows(_y)(_x).ToString <> "/LINE/" And _objDataTable.Rows(_y)(_x).ToString <> "/DLINE/" Then
 
@@ -219,10 +221,12 @@ NaslednjaKolona:
                                     ' "Col12" gives 12 and the matching style column is "FontC12".
                                     Dim _nX = CInt(Right(_objDataTable.Columns(_x).ColumnName, Len(_objDataTable.Columns(_x).ColumnName) - 3))
 
-                                    ' When FontCn is empty the array from the previous cell stays
-                                    ' in effect, so colours and bold carry over to the next cell.
+                                    ' When FontCn is empty the array is cleared, so colours and
+                                    ' bold do not carry over from the previous cell.
                                     If _objDataTable.Rows(_y)("FontC" & Trim(Str(_nX))).ToString <> "" Then
                                         _arFontCharacteristic = Split(_objDataTable.Rows(_y)("FontC" & Trim(Str(_nX))).ToString, ";")
+                                    Else
+                                        _arFontCharacteristic = Nothing
                                     End If
 
                                     '------------------ LAST CELL ------------------------------------------------------------------------
@@ -248,7 +252,8 @@ NaslednjaKolona:
                                     End If
 
 
-                                    Dim _sHTMLCell As String = "<TD>"
+                                    _sHTMLRow = System.Net.WebUtility.HtmlEncode(_sHTMLRow)
+                                    Dim _sHTMLCell As String = "<TD"
 
 
                                     Dim _sBgcolor As String = ""
@@ -261,8 +266,8 @@ NaslednjaKolona:
                                     If _ColorBack <> Color.White Then _sBgcolor = " bgcolor='" & ColorTranslator.ToHtml(_ColorBack) & "'"
                                     ' Barva znakov
                                     If _ColorFore <> Color.Black Then
-                                        _sCOLOR1 = "<font color='" & ColorTranslator.ToHtml(_ColorFore) & "' "
-                                        _sCOLOR2 = "</font>"
+                                        _sCOLOR1 = " style='color:" & ColorTranslator.ToHtml(_ColorFore) & "'"
+                                        _sCOLOR2 = ""
                                     End If
 
                                     _sCOLOR3 = _sBgcolor + " " + _sCOLOR1
@@ -289,7 +294,7 @@ NaslednjaKolona:
                                         End If
                                     Else
                                         If _buNumber Then
-                                            _sHTMLCell = _sHTMLCell & _sCOLOR3 + " align='right'>" + _sHTMLRow.ToString + "'" + _sCOLOR2
+                                            _sHTMLCell = _sHTMLCell & _sCOLOR3 + " align='right'>" + _sHTMLRow.ToString + _sCOLOR2
                                         Else
                                             _sHTMLCell = _sHTMLCell & _sCOLOR3 & " align='char' NOWRAP>" & IIf(IsNumeric(_sHTMLRow.ToString) And Left(_sHTMLRow.ToString, 1) = "0" And InStr(_sHTMLRow.ToString, ".") = 0 And InStr(_sHTMLRow.ToString, ",") = 0, "'", "") & _sHTMLRow.ToString & "" & _sCOLOR2
                                         End If
@@ -374,7 +379,7 @@ NaslednjaKolona:
                             If _bnumber Then
                                 _sBuilder_HTML.Append("<TD  align='right'>" + _sHTMLRow.ToString + "</TD>")
                             Else
-                                _sBuilder_HTML.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(_sHTMLRow.ToString) And Left(_sHTMLRow.ToString, 1) = "0" And InStr(_sHTMLRow.ToString, ".") = 0 And InStr(_sHTMLRow.ToString, ",") = 0, "'", "") & _sHTMLRow.ToString & "</TD>")
+                                _sBuilder_HTML.Append("<TD align='left' NOWRAP>" & IIf(IsNumeric(_sHTMLRow.ToString) And Left(_sHTMLRow.ToString, 1) = "0" And InStr(_sHTMLRow.ToString, ".") = 0 And InStr(_sHTMLRow.ToString, ",") = 0, "'", "") & System.Net.WebUtility.HtmlEncode(_sHTMLRow) & "</TD>")
                             End If
 
                         Next
@@ -408,9 +413,9 @@ NaslednjaKolona:
             ' extension follows the OFFICE2007 setting. The content is HTML either way.
             If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
                 If _s_OpenExcelNovejsi Then
-                    sr = New StreamWriter(_sOutputFileName, True, System.Text.Encoding.Unicode)
+                    sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
                 Else
-                    sr = New StreamWriter(_sOutputFileName, True, System.Text.Encoding.Unicode)
+                    sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
                 End If
 
             Else
@@ -425,8 +430,8 @@ NaslednjaKolona:
             sr.Close()
 
             If _bOdpriOO Then
-                If _Right(_sOutputFileName, 4).ToUpper <> ".XLS" Then
-                    _sOutputFileName = _sOutputFileName & ".XLS"
+                If _Right(_sOutputFileName, 4).ToUpper <> ".XLS" And _Right(_sOutputFileName, 5).ToUpper <> ".XLSX" Then
+                    _sOutputFileName = _sOutputFileName & IIf(_s_OpenExcelNovejsi, ".xlsx", ".xls")
                 End If
 
                 _OdpriOpenOffice(_sOutputFileName)
@@ -446,7 +451,9 @@ NaslednjaKolona:
                 Next
 
                 Dim newProcess As New System.Diagnostics.Process()
-                If _s_OpenExcelNovejsi Then
+                If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
+                    newProcess.StartInfo.FileName = _sOutputFileName
+                ElseIf _s_OpenExcelNovejsi Then
                     newProcess.StartInfo.FileName = _sOutputFileName & ".xlsx"
                 Else
                     newProcess.StartInfo.FileName = _sOutputFileName & ".xls"
