@@ -94,7 +94,7 @@ Partial Module Exporti_KNJ
             ' The header declares code page 1250 and Central European fonts, while the text is
             ' written with the system ANSI code page, so both must agree for accented characters.
             ' Paper size is A4 in twips, 210 mm * 56.7.
-            _streamW.WriteLine("{\rtf1\ansi\ansicpg1250\uc1\deff0\deflang1060\deflangfe1060\paperw11906\paperh16838\margt" & _myRound(_iIzpisiDoStrani, 0) & "\margb" & _myRound(_iRobZnizaj, 0) & "{\fonttbl{\f0\froman\fcharset238\fprq2 Times New Roman CE;}{\f1\fswiss\fcharset238\fprq2 Arial CE;}{\f2\fmodern\fcharset238\fprq1 Courier New CE;}}{\colortbl;\red0\green0\blue0;\red0\green0\blue255;\red0\green255\blue255;\red0\green255\blue0;\red255\green0\blue255;\red255\green0\blue0;\red255\green255\blue0;\red255\green255\blue255;\red0\green0\blue128;\red0\green128\blue128;\red0\green128\blue0;\red128\green0\blue128;\red128\green0\blue0;\red128\green128\blue0;\red128\green128\blue128;\red192\green192\blue192;}{\info{\title }{\author }{\keywords }{\doccomm Produced by: PsQRFilters V2.11 for QuickReport (www.pragnaan.com)}{\creatim\yr2004\mo3\dy29\hr10\min4}}\viewkind1\paperw11906\paperh16838\margl567\margr567\margt283\margb283\headery0\footery0")
+            _streamW.WriteLine("{\rtf1\ansi\ansicpg1250\uc1\deff0\deflang1060\deflangfe1060\paperw11906\paperh16838\margt" & _myRound(_iIzpisiDoStrani, 0) & "\margb" & _myRound(_iRobZnizaj, 0) & "{\fonttbl{\f0\froman\fcharset238\fprq2 Times New Roman CE;}{\f1\fswiss\fcharset238\fprq2 Arial CE;}{\f2\fmodern\fcharset238\fprq1 Courier New CE;}}{\colortbl;\red0\green0\blue0;\red0\green0\blue255;\red0\green255\blue255;\red0\green255\blue0;\red255\green0\blue255;\red255\green0\blue0;\red255\green255\blue0;\red255\green255\blue255;\red0\green0\blue128;\red0\green128\blue128;\red0\green128\blue0;\red128\green0\blue128;\red128\green0\blue0;\red128\green128\blue0;\red128\green128\blue128;\red192\green192\blue192;}{\info{\title }{\author }{\keywords }{\doccomm Produced by: PsQRFilters V2.11 for QuickReport (www.pragnaan.com)}{\creatim\yr2004\mo3\dy29\hr10\min4}}\viewkind1\paperw11906\paperh16838\margl567\margr567\headery0\footery0")
             _streamW.WriteLine("{")
 
             _iPageT = 0
@@ -165,7 +165,7 @@ Partial Module Exporti_KNJ
                         ' Word shapes are positioned in points, 20 twips each, so twip values are
                         ' divided by 20, and millimetre sizes are first multiplied by 56.7, e.g.
                         ' 30 mm gives 85.05 pt.
-                        ._xCurrent = __dataRow("CXC1") / 20
+                        ._xCurrent = __dataRow("CXC1") * 56.7 / 20
                         ._yCurrent = _yCurrent / 20
                         ._nWidth = __dataRow("CurrentX2") * 56.7 / 20
                         ._nHeight = __dataRow("MaxHeight") * 56.7 / 20
@@ -205,6 +205,9 @@ Partial Module Exporti_KNJ
                                 End If
                                 If _aFont(4) = "True" Then
                                     _stil = _stil Or FontStyle.Underline
+                                End If
+                                If Not IsNothing(_CiFont) Then
+                                    _CiFont.Dispose()
                                 End If
                                 _CiFont = New Font(_aFont(0), CSng(_aFont(1)), _stil)
                             End If
@@ -275,6 +278,9 @@ Partial Module Exporti_KNJ
                                 If _aFont(4) = "True" Then
                                     _stil = _stil Or FontStyle.Underline
                                 End If
+                                If Not IsNothing(_CiFont) Then
+                                    _CiFont.Dispose()
+                                End If
                                 _CiFont = New Font(_aFont(0), CSng(_aFont(1)), _stil)
                             End If
 
@@ -300,7 +306,7 @@ Partial Module Exporti_KNJ
                 End If
 
 
-                If __dataRow("Col" & 1) = "'LINE'" Then
+                If __dataRow("Col" & 1) = "/LINE/" Then
                     _yCurrent = _yCurrent
                 Else
                     ' Each row advances the vertical position by its height converted from
@@ -382,6 +388,8 @@ Partial Module Exporti_KNJ
                 AppWord.ActiveDocument.SaveAs(_sIme_RTF)
 
                 AppWord.ScreenUpdating = True
+                AppWord.ActiveDocument.Close()
+                AppWord.Quit()
 
                 _process = New System.Diagnostics.Process
                 _process.StartInfo.FileName = _sIme_RTF
@@ -403,7 +411,16 @@ Partial Module Exporti_KNJ
             _HisLog(ex.Message & "/" & ex.ToString & " StackTrace " & ex.StackTrace.ToString, False)
 
         Finally
+            If Not IsNothing(_streamW) Then
+                _streamW.Dispose()
+            End If
+            If Not IsNothing(_CiFont) Then
+                _CiFont.Dispose()
+            End If
             _CiFont = Nothing
+            If Not IsNothing(_G) Then
+                _G.Dispose()
+            End If
             _G = Nothing
             _stil = Nothing
             _size = Nothing
