@@ -25,6 +25,7 @@ Partial Module Exporti_KNJ
 
         Try
             If Trim(mDic.JeNul(_sRtext, "")) = "" Then Exit Sub
+            _sRtext = Replace(Replace(Replace(_sRtext, "\", "\\"), "{", "\{"), "}", "\}")
 
             ' Maps to the f0/f1/f2 entries of the font table written in the document header. Any
             ' other font falls back to f0 (Times New Roman).
@@ -208,7 +209,7 @@ Partial Module Exporti_KNJ
                     _aLogoTipi(UBound(_aLogoTipi)) = New _cLogoTipi
                     With _aLogoTipi(UBound(_aLogoTipi))
                         ._sPotDoLogotipa = aP(1)
-                        ._xCurrent = _dr("CXC1") / 20
+                        ._xCurrent = _dr("CXC1") * 56.7 / 20
                         ' Dividing by 20 turns twips into points, the unit Word's AddPicture
                         ' takes.
                         ._yCurrent = nRcurrentY1 / 20
@@ -232,6 +233,7 @@ Partial Module Exporti_KNJ
                             If aR(4) = "True" Then
                                 FS = FS Or System.Drawing.FontStyle.Underline
                             End If
+                            If fntItem IsNot Nothing Then fntItem.Dispose()
                             fntItem = New System.Drawing.Font(aR(0), CSng(aR(1)), FS)
                         End If
 
@@ -276,7 +278,7 @@ Partial Module Exporti_KNJ
 
                     Next
                 End If
-                If _dr("Col1") = "'LINE'" Then
+                If _dr("Col1") = "/LINE/" Then
                     nRcurrentY1 = nRcurrentY1
                 Else
                     ' Every row advances Y by its MaxHeight in twips. A row with MaxHeight 5 moves
@@ -324,6 +326,8 @@ Partial Module Exporti_KNJ
             ' orientation. It is then opened through the shell's default handler for .rtf.
             oWordApp.ActiveDocument.SaveAs(_sIme_RTF)
             oWordApp.ScreenUpdating = True
+            CType(oWordApp.ActiveDocument, Word._Document).Close()
+            CType(oWordApp, Word._Application).Quit()
 
             Dim proc As Process = New Process      'Defining a Process 
             proc.StartInfo.FileName = _sIme_RTF    'Setting the process start information 
@@ -336,7 +340,10 @@ Partial Module Exporti_KNJ
         Catch ex As Exception
             Call HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
         Finally
+            If fntItem IsNot Nothing Then fntItem.Dispose()
             fntItem = Nothing
+            If objFileStrem IsNot Nothing Then objFileStrem.Dispose()
+            If g IsNot Nothing Then g.Dispose()
             g = Nothing
             FS = Nothing
             sData = Nothing
