@@ -68,11 +68,11 @@ Partial Module Exporti_KNJ
                 End If
 
                 ' [REV12]
-                niz = Split(_sRtext, vbCr)
+                niz = Split(Replace(Replace(Replace(_sRtext, "\", "\\"), "{", "\{"), "}", "\}"), vbCr)
                 niz(0) = Replace(niz(0), "ß", " ")
                 ' The first line opens a fresh frame (\pard), placed relative to the page
                 ' (\pvpg\phpg) and not wrapped. Its size and position are rounded to whole units.
-                _objFileStrem.WriteLine("\par\pard\pvpg\phpg\nowrap" & "\absw" & _myRound(_nRwidth, 0) & "\absh" & _myRound(_nRheight, 0) & "\posy" & RTFposy & "\posx" & _myRound(_nRcurrentx, 0) & _
+                _objFileStrem.WriteLine("\par\pard\pvpg\phpg\nowrap" & "\absw" & _myRound(_nRwidth, 0) & "\absh" & _myRound(_nRheight, 0) & RTFposy & "\posx" & _myRound(_nRcurrentx, 0) & _
                                         "\plain\" & RTFfontname & RTFfontsize & RTFforeground & RTFbackground & RTFbold & RTFitalic & RTFunderline & RTFalignment & " " & niz(0))
                 For n = 1 To UBound(niz)
                     niz(n) = Replace(niz(n), "ß", " ")
@@ -208,8 +208,8 @@ Partial Module Exporti_KNJ
 
             ' _objDGV is required even though it is Optional; Nothing ends in the logged
             ' exception. The header takes table row 1 and grid row i goes to table row i+1, so
-            ' RowCount rows fit only when the grid's last row is the skipped new-row placeholder.
-            _objDOC.Tables.Add(objRangeopis, _objDGV.RowCount, _objDGV.ColumnCount)
+            ' one extra row is added when the grid has no skipped new-row placeholder.
+            _objDOC.Tables.Add(objRangeopis, _objDGV.RowCount + If(_objDGV.NewRowIndex < 0, 1, 0), _objDGV.ColumnCount)
 
             'define the table object
             Dim objTable As Microsoft.Office.Interop.Word.Table
@@ -252,7 +252,7 @@ Partial Module Exporti_KNJ
                                 If (InStr(_objDGV.Columns(j - 1).DefaultCellStyle.Format, "#") <> 0 And _objDGV.Rows(i - 1).DataBoundItem(j - 1).ToString <> "") Then
                                     ' Če je na celici nastavljen format za število, vrednost zapišem formatirano
                                     '--------------------------------------------------------------------------------------------
-                                    objRange.Text = FormatNumber(_objDGV.Rows(i - 1).DataBoundItem(j - 1).ToString, Len(_objDGV.Columns(j - 1).DefaultCellStyle.Format.ToString) - InStr(_objDGV.Columns(j - 1).DefaultCellStyle.Format.ToString, "."))
+                                    objRange.Text = FormatNumber(_objDGV.Rows(i - 1).DataBoundItem(j - 1).ToString, If(InStr(_objDGV.Columns(j - 1).DefaultCellStyle.Format.ToString, ".") = 0, 0, Len(_objDGV.Columns(j - 1).DefaultCellStyle.Format.ToString) - InStr(_objDGV.Columns(j - 1).DefaultCellStyle.Format.ToString, ".")))
                                 End If
                             End If
                         End If
@@ -269,6 +269,7 @@ Partial Module Exporti_KNJ
             _MojMsg("Datoteko " & _sOutputFileName & " imaš odprto! Zapri datoteko in ponovno exportiraj podatke v EXCEL!", "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, "", "")
         Catch ex As Exception
             _HisLog(ex.Message & "/" & ex.ToString, False)
+            _MojMsg("Napaka pri izvozu v WORD: " & ex.Message, "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, "", "")
         Finally
 
             _objDOC = Nothing
