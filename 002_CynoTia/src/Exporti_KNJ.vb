@@ -74,7 +74,7 @@ SttCountSllInsert9:
 
 
 SttCountSllInsert91:
-            If _IsFileOpen(_sOutputFileName + "xlsx") Then
+            If _IsFileOpen(_sOutputFileName + ".xlsx") Then
                 _obDial = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
                 If _obDial = Windows.Forms.DialogResult.Retry Then
                     GoTo SttCountSllInsert91
@@ -83,16 +83,16 @@ SttCountSllInsert91:
                 End If
             End If
 
-            Dim _fiFilex As New System.IO.FileInfo(_sOutputFileName + "x")
+            Dim _fiFilex As New System.IO.FileInfo(_sOutputFileName + ".xlsx")
             If _fiFilex.Exists Then _fiFilex.Delete()
 
             _objPocakaj.Show()
             _objPocakaj._sNaslov = "IZVOZ V EXCEL"
             _objPocakaj._Spremeni("1")
 
-            _sHTML.Append("<html xmlns:v='urn:schemas-microsoft-com:vml'" & _
-                        "xmlns:o='urn:schemas-microsoft-com:office:office'" & _
-                        "xmlns:x='urn:schemas-microsoft-com:office:excel'" & _
+            _sHTML.Append("<html xmlns:v='urn:schemas-microsoft-com:vml' " & _
+                        "xmlns:o='urn:schemas-microsoft-com:office:office' " & _
+                        "xmlns:x='urn:schemas-microsoft-com:office:excel' " & _
                         "xmlns=' http://www.w3.org/TR/REC-html40 - http://www.w3.org/TR/REC-html40'>")
 
             If Not _objDataTable Is Nothing Then
@@ -109,7 +109,7 @@ SttCountSllInsert91:
                 'priprava na kolone
                 For _nVrsta = 0 To _objDataTable.Rows.Count - 1
                     'če je header (ponavljajoči se) preskoči v vrsto dol
-                    If _nCols >= 112 Then
+                    If _nCols > 112 Then
                         If (_objDataTable.Rows(_nVrsta).Item(112).ToString.ToUpper = "HEADER1" _
                             Or _objDataTable.Rows(_nVrsta).Item(112).ToString.ToUpper = "HEADERN" _
                             Or _Left(_objDataTable.Rows(_nVrsta).Item(112).ToString.ToUpper, 6) = "HEADER") _
@@ -193,7 +193,8 @@ _1naprej:
                                 ' Scales the logo down by 3.3, e.g. a 330-pixel-high image gives
                                 ' 100.
                                 _sHTML.Append("<TR height=" & CInt(_sLogoSlika.Height / 3.3) & ">")
-                                _sHTML.Append("<IMG SRC=" & CurDir().ToString & "\" & Split(_objDataTable.Rows(_nVrsta).Item(_nCol).ToString, ";")(1) & " width=" & CInt(_sLogoSlika.Width / 3.3) & " height=" & CInt(_sLogoSlika.Height / 3.3) & "/>")
+                                _sHTML.Append("<IMG SRC='" & CurDir().ToString & "\" & Split(_objDataTable.Rows(_nVrsta).Item(_nCol).ToString, ";")(1) & "' width=" & CInt(_sLogoSlika.Width / 3.3) & " height=" & CInt(_sLogoSlika.Height / 3.3) & "/>")
+                                _sLogoSlika.Dispose()
                             ElseIf Mid(_objDataTable.Rows(_nVrsta).Item(_nCol).ToString.ToUpper, 1, 18) = "/EANKODADOKUMENTA/" Then
                                 ' Barcode cells produce no table cell at all.
                                 GoTo _nextcol
@@ -224,12 +225,14 @@ _1naprej:
                                 ' Strips the three-letter "Col" prefix to find the matching font
                                 ' column, e.g. "Col7" gives 7 and so "FontC7".
                                 _nCol_Font = CInt(Right(_objDataTable.Columns(_nCol).ColumnName, Len(_objDataTable.Columns(_nCol).ColumnName) - 3))
-                                ' _sFontColF is not reset for each cell, so a cell with an empty
-                                ' FontC column reuses the split from the previous styled cell. A
+                                ' _sFontColF is cleared for each cell whose FontC column is empty,
+                                ' so such a cell gets no styling. A
                                 ' value of "True" in the third field makes the cell bold, so every
                                 ' non-empty FontC value needs at least three fields.
                                 If (_objDataTable.Rows(_nVrsta).Item("FontC" & Trim(Str(_nCol_Font))).ToString <> "") Then
                                     _sFontColF = Split(_objDataTable.Rows(_nVrsta).Item("FontC" & Trim(Str(_nCol_Font))).ToString, ";")
+                                Else
+                                    _sFontColF = Nothing
                                 End If
                                 If _bDaj_String_NaEkran Then
                                     'pusti pač skočaj v next
@@ -256,15 +259,15 @@ _1naprej:
                                         Else
                                             ' Text is written as the formula ="value" so Excel
                                             ' shows it literally and keeps leading zeros and
-                                            ' separators. A value containing a double quote would
-                                            ' end the formula early.
-                                            _sHTML.Append("<TD align='left' NOWRAP><B>=""" & _sVal.ToString & """</B></TD>")
+                                            ' separators. Quotes and markup characters in the
+                                            ' value are escaped first.
+                                            _sHTML.Append("<TD align='left' NOWRAP><B>=""" & _XlsFormulaTekst(_sVal.ToString) & """</B></TD>")
                                         End If
                                     Else
                                         If _bDecimal_List Then
                                             _sHTML.Append("<TD  align='right'>" & _sVal.ToString & "</TD>")
                                         Else
-                                            _sHTML.Append("<TD align='left' NOWRAP>=""" & _sVal.ToString & """</TD>")
+                                            _sHTML.Append("<TD align='left' NOWRAP>=""" & _XlsFormulaTekst(_sVal.ToString) & """</TD>")
                                         End If
 
                                     End If
@@ -272,7 +275,7 @@ _1naprej:
                                     If _bDecimal_List Then
                                         _sHTML.Append("<TD  align='right'>" & _sVal.ToString & "</TD>")
                                     Else
-                                        _sHTML.Append("<TD align='left' NOWRAP>=""" & _sVal.ToString & """</TD>")
+                                        _sHTML.Append("<TD align='left' NOWRAP>=""" & _XlsFormulaTekst(_sVal.ToString) & """</TD>")
                                     End If
 
                                 End If
@@ -408,7 +411,7 @@ _vrni:
                             Else
                                 Dim _sPrefix As String = ""
                                 _sPrefix = """"
-                                _sHTML.Append("<TD align='left' NOWRAP>" & IIf(_sPrefix = "", "", "=" & _sPrefix) & _sVal.ToString & _sPrefix & "</TD>")
+                                _sHTML.Append("<TD align='left' NOWRAP>" & IIf(_sPrefix = "", "", "=" & _sPrefix) & _XlsFormulaTekst(_sVal.ToString) & _sPrefix & "</TD>")
 
                             End If
                         End If
@@ -489,5 +492,13 @@ _vrni:
             _objPocakaj = Nothing
         End Try
     End Sub
+
+    Private Function _XlsFormulaTekst(ByVal _sTekst As String) As String
+        Dim _sRez As String = _sTekst.Replace("""", """""")
+        _sRez = _sRez.Replace("&", "&amp;")
+        _sRez = _sRez.Replace("<", "&lt;")
+        _sRez = _sRez.Replace(">", "&gt;")
+        Return _sRez
+    End Function
 
 End Module
