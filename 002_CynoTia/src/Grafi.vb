@@ -33,7 +33,7 @@ Module Grafi
                         ' Top of 150.
                         _Pg.Top = (_MDIParent.Height - _Pg.Height) / 2
                     Else
-                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_Pg.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
+                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_MDIParent.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
                     End If
                     If _Pg.Left = 0 Then
                         _Pg.Left = (_MDIParent.Width - _Pg.Width) / 2
@@ -192,7 +192,7 @@ Module Grafi
                     If _Pg.Top = 0 Then
                         _Pg.Top = (_MDIParent.Height - _Pg.Height) / 2
                     Else
-                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_Pg.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
+                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_MDIParent.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
                     End If
                     If _Pg.Left = 0 Then
                         _Pg.Left = (_MDIParent.Width - _Pg.Width) / 2
@@ -290,7 +290,7 @@ Module Grafi
                     If _Pg.Top = 0 Then
                         _Pg.Top = (_MDIParent.Height - _Pg.Height) / 2
                     Else
-                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_Pg.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
+                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_MDIParent.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
                     End If
                     If _Pg.Left = 0 Then
                         _Pg.Left = (_MDIParent.Width - _Pg.Width) / 2
@@ -378,6 +378,8 @@ Module Grafi
         Dim _sDatumDo As String = ""
         Dim _sOpis As String = ""
 
+        Dim _bPredano As Boolean = False
+
         Try
             _Pg._sTabelaDic = _sImedica
 
@@ -391,7 +393,7 @@ Module Grafi
                     If _Pg.Top = 0 Then
                         _Pg.Top = (_MDIParent.Height - _Pg.Height) / 2
                     Else
-                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_Pg.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
+                        _Pg.Top = If(_Pg.Top + _Pg.Height + _MDIParent.Height = 0, _Pg.Top + _Pg.StatusStrip1.Height, IIf(_Pg.Top - _Pg.Height < 0, (_MDIParent.Height - _Pg.Height) / 2, _Pg.Top - _Pg.Height))
                     End If
                     If _Pg.Left = 0 Then
                         _Pg.Left = (_MDIParent.Width - _Pg.Width) / 2
@@ -426,8 +428,8 @@ Module Grafi
                 End If
                 _Gf._sTabelaDic = _sImedica
                 _Gf.MdiParent = _MDIParent
-                ' The chart keeps a reference to the filter dialog. Finally is empty here, so the
-                ' dialog is not closed or disposed on this path.
+                ' The chart keeps a reference to the filter dialog. Once the chart is shown, Finally
+                ' leaves it, so the dialog is not closed or disposed on this path.
                 _Gf._objPogForma = _Pg
                 _Gf.Width = _MDIParent.Width
                 _Gf.Height = _MDIParent.Height - 40
@@ -436,11 +438,16 @@ Module Grafi
                 _Gf._sOpis = _sOpis
 
                 _Gf.Show()
+                _bPredano = True
             End If
         Catch ex As Exception
             _HisLog((ex.Message & "/" & ex.ToString), False)
         Finally
-
+            If Not _bPredano Then
+                _Pg.Close()
+                _Pg.Dispose()
+                _Pg = Nothing
+            End If
         End Try
     End Sub
 End Module
