@@ -234,9 +234,9 @@ Public Class HDABase
     End Sub
 
     ''' <summary>
-    ''' Releases only the SQL reader, adapter and command. OleDb objects, the transaction and the
-    ''' shared connections are left alone, so connections stay open for other instances. A second
-    ''' call does nothing.
+    ''' Releases the SQL and OleDb readers, adapters and commands. The transaction and the shared
+    ''' connections are left alone, so connections stay open for other instances. A second call
+    ''' does nothing.
     ''' </summary>
     Private Sub _Dispose(ByVal disposing As Boolean)
         If Not Me._disposed Then
@@ -255,6 +255,19 @@ Public Class HDABase
                 If Not _cobjComm Is Nothing Then
                     _cobjComm.Dispose()
                     _cobjComm = Nothing
+                End If
+
+                If Not _objDataReaderOleDB Is Nothing Then
+                    _objDataReaderOleDB.Close()
+                    _objDataReaderOleDB = Nothing
+                End If
+                If Not _objDataAdapOleDB Is Nothing Then
+                    _objDataAdapOleDB.Dispose()
+                    _objDataAdapOleDB = Nothing
+                End If
+                If Not _cobjCommOleDB Is Nothing Then
+                    _cobjCommOleDB.Dispose()
+                    _cobjCommOleDB = Nothing
                 End If
 
             End If
@@ -306,30 +319,28 @@ Public Class HDABase
                     Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
                 End If
             Catch exOleDb As System.Data.OleDb.OleDbException
-                ' For "B" an OleDb failure does not ask: the dBase connection is rebuilt and
-                ' opening is retried as often as it fails.
+                ' For "B" an OleDb failure first rebuilds the dBase connection, then asks like the
+                ' other letters.
                 If _sTipBaze = "B" Then
                     AppVars._objConnBaza.Dispose()
                     AppVars._objConnBaza = Nothing
                     AppVars._objConnBaza = New OleDbConnection("Provider=" & IIf(IntPtr.Size = 8, "Microsoft.ACE.OLEDB.12.0", "Microsoft.Jet.OLEDB.4.0") & ";" & "Data Source=" & AppVars._gsDBF & ";" & "Extended Properties=dBase IV;User ID=;Password=;")
+                End If
+                If mDic._MojMsg("NAPAKA NA MREŽI: _OpenConnection (OleDb)", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
                     Continue Do
                 Else
-                    If mDic._MojMsg("NAPAKA NA MREŽI: _OpenConnection (OleDb)", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
-                        Continue Do
-                    Else
-                        Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
-                    End If
+                    Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
                 End If
             Catch ex As Exception
-                ' The same silent rebuild for "B" on any other exception, with the old connection
-                ' closed before it is disposed.
+                ' The same rebuild for "B" on any other exception, with the old connection
+                ' closed before it is disposed, followed by the prompt.
                 If _sTipBaze = "B" Then
                     AppVars._objConnBaza.Close()
                     AppVars._objConnBaza.Dispose()
                     AppVars._objConnBaza = Nothing
                     AppVars._objConnBaza = New OleDbConnection("Provider=" & IIf(IntPtr.Size = 8, "Microsoft.ACE.OLEDB.12.0", "Microsoft.Jet.OLEDB.4.0") & ";" & "Data Source=" & AppVars._gsDBF & ";" & "Extended Properties=dBase IV;User ID=;Password=;")
-                    Continue Do
-                ElseIf mDic._MojMsg("NAPAKA NA MREŽI: _OpenConnection", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                End If
+                If mDic._MojMsg("NAPAKA NA MREŽI: _OpenConnection", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
                     Continue Do
                 Else
                     Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
@@ -340,8 +351,8 @@ Public Class HDABase
     End Sub
 
     ''' <summary>
-    ''' Builds a command on this instance's connection only when none exists. "" has no branch here,
-    ''' so no SQL command is built for it. For "A", "B" and "E" the OleDb command is built on every
+    ''' Builds a command on this instance's connection only when none exists. "" shares the "P"
+    ''' branch. For "A", "B" and "E" the OleDb command is built on every
     ''' call.
     ''' </summary>
     Public Sub _InitializeCommand()
@@ -351,7 +362,7 @@ Public Class HDABase
             Do
                 Try
 
-                    If _sTipBaze = "P" Or _sTipBaze = "M" Then
+                    If _sTipBaze = "P" Or _sTipBaze = "" Or _sTipBaze = "M" Then
                         _cobjComm = New SqlCommand(_sSQL, AppVars._objConnBazaSQL)
                     ElseIf _sTipBaze = "D" Then
                         _cobjComm = New SqlCommand(_sSQL, AppVars._objConnDicSQL)
@@ -367,12 +378,12 @@ Public Class HDABase
                         _cobjCommOleDB = New OleDbCommand(_sSQL, AppVars._objConnBaza)
                     End If
 
-                    ' A statement that does not start with one of these four words followed by a
-                    ' space is taken as a stored procedure name. "exec p", "WITH ...", a leading
-                    ' blank or "select" followed by a tab or newline all end up as
-                    ' StoredProcedure. Methods that need plain text set CommandType again after
-                    ' this call.
-                    If Not _sSQL.ToUpper.StartsWith("SELECT ") And Not _sSQL.ToUpper.StartsWith("INSERT ") And Not _sSQL.ToUpper.StartsWith("UPDATE ") And Not _sSQL.ToUpper.StartsWith("DELETE ") Then
+                    ' A statement that does not start, after any leading white space, with one of
+                    ' these four words followed by a space, tab or line break is taken as a stored
+                    ' procedure name ("exec p", "WITH ..."). Methods that need plain text set
+                    ' CommandType again after this call.
+                    Dim _sZacetek As String = _sSQL.TrimStart().Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").ToUpper
+                    If Not _sZacetek.StartsWith("SELECT ") And Not _sZacetek.StartsWith("INSERT ") And Not _sZacetek.StartsWith("UPDATE ") And Not _sZacetek.StartsWith("DELETE ") Then
                         'Ce vsebuje SELECT ali INSERT ali UPDATE ali DELETE
                         'je potrebno najprej napisat "exec stroredprocedure"
                         If _sTipBaze = "A" Or _sTipBaze = "B" Or _sTipBaze = "E" Then
@@ -569,7 +580,9 @@ Public Class HDABase
 
     'Metoda, ki polni podani DataTable
     Public Sub _FillDataTableParm(ByRef _objDataTable As DataTable)
+        Dim bRetry As Boolean
         Do
+            bRetry = False
             Try
                 Try
                     _OpenConnection()
@@ -581,28 +594,30 @@ Public Class HDABase
                     End If
                 Catch ex As SqlException
                     If mDic._MojMsg("NAPAKA NA MREŽI: _FillDataTableParm (SQL)", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                        bRetry = True
                         Continue Do
                     Else
                         Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
                     End If
                 Catch ex As Exception
                     If mDic._MojMsg("NAPAKA NA MREŽI: _FillDataTableParm", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                        bRetry = True
                         Continue Do
                     Else
                         Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
                     End If
                 End Try
             Finally
-                If Not _cobjComm Is Nothing Then
+                If Not bRetry AndAlso Not _cobjComm Is Nothing Then
                     _cobjComm.Dispose()
                     _cobjComm = Nothing
-                    _objDataAdap.Dispose()
+                    If Not _objDataAdap Is Nothing Then _objDataAdap.Dispose()
                     _objDataAdap = Nothing
                 End If
-                If Not _cobjCommOleDB Is Nothing Then
+                If Not bRetry AndAlso Not _cobjCommOleDB Is Nothing Then
                     _cobjCommOleDB.Dispose()
                     _cobjCommOleDB = Nothing
-                    _objDataAdapOleDB.Dispose()
+                    If Not _objDataAdapOleDB Is Nothing Then _objDataAdapOleDB.Dispose()
                     _objDataAdapOleDB = Nothing
                 End If
 
@@ -787,7 +802,7 @@ Public Class HDABase
             Try
                 objDataTable = Nothing
                 _OpenConnection()
-                If _sTip = "P" Then
+                If _sTip = "P" Or _sTip = "D" Or _sTip = "I" Then
                     ' Counts objects of any type with this name, so a table with the same name
                     ' also counts as a query.
                     _sSQL = "SELECT count(*) FROM sysobjects WHERE name ='" & Replace(_sQuery, "'", "''") & "'"
@@ -904,7 +919,7 @@ Public Class HDABase
 
     ''' <summary>
     ''' Runs _sSQL inside a transaction kept in _cobjTrans across calls. The first call begins it on
-    ''' the main SQL connection whatever the letter is, and later calls join it. The caller commits
+    ''' the connection of this instance's command, and later calls join it. The caller commits
     ''' or rolls back through _cobjTrans. Failures are logged and thrown with no prompt.
     ''' </summary>
     Public Function _ExecuteTransaction() As Integer
@@ -919,7 +934,7 @@ Public Class HDABase
                 _cobjComm.CommandType = CommandType.Text
             End If
             If _cobjTrans Is Nothing Then
-                _cobjTrans = AppVars._objConnBazaSQL.BeginTransaction
+                _cobjTrans = _cobjComm.Connection.BeginTransaction
                 ' Only the command that exists when the transaction begins is attached. Methods
                 ' that dispose _cobjComm end that link.
                 _cobjComm.Transaction = _cobjTrans
@@ -969,7 +984,7 @@ Public Class HDABase
             _cobjCommOleDB.Dispose()
             _cobjCommOleDB = Nothing
         End If
-        If _sTipBaze = "P" Then
+        If _sTipBaze = "P" Or _sTipBaze = "" Or _sTipBaze = "M" Then
             ' The command starts with no text; the batch is set just before it executes.
             _cobjComm = New SqlCommand(_sSqlNiz, AppVars._objConnBazaSQL)
         ElseIf _sTipBaze = "D" Then
@@ -986,11 +1001,11 @@ Public Class HDABase
             _cobjCommOleDB = New OleDbCommand(_sSqlSkupaj, AppVars._objConnBaza)
         End If
 
-        ' dBase runs without a transaction. _sSqlSkupaj is split at every ";" and each non-empty
-        ' piece runs in order. The split overwrites the caller's array because it is passed ByRef,
-        ' and any failure here goes straight to the caller.
-        If _sTipBaze = "B" Then
-            _objArrSQL = Split(_sSqlSkupaj, ";")
+        ' The OleDb letters run without a transaction. When _sSqlSkupaj is given it is split at
+        ' every ";" into the caller's array, which is overwritten because it is passed ByRef, and
+        ' each non-empty entry runs in order. Any failure here goes straight to the caller.
+        If _sTipBaze = "A" Or _sTipBaze = "B" Or _sTipBaze = "E" Then
+            If _sSqlSkupaj <> "" Then _objArrSQL = Split(_sSqlSkupaj, ";")
             _cobjCommOleDB.CommandType = CommandType.Text
             For nIndex = 0 To UBound(_objArrSQL)
                 If Not _objArrSQL(nIndex) Is Nothing Then
@@ -1001,15 +1016,20 @@ Public Class HDABase
                 End If
 
             Next
+            bExe = True
         Else
-            ' "C", "O" and "N" begin on their own connection; every other letter begins on the
-            ' main SQL connection.
+            ' "C", "O", "N", "D" and "I" begin on their own connection; every other letter begins
+            ' on the main SQL connection.
             If _sTipBaze = "C" Then
                 oTrans = AppVars._objConnCiljSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             ElseIf _sTipBaze = "O" Then
                 oTrans = AppVars._objConnOblakSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             ElseIf _sTipBaze = "N" Then
                 oTrans = AppVars._objConnNadgradiSQL.BeginTransaction(IsolationLevel.ReadCommitted)
+            ElseIf _sTipBaze = "D" Then
+                oTrans = AppVars._objConnDicSQL.BeginTransaction(IsolationLevel.ReadCommitted)
+            ElseIf _sTipBaze = "I" Then
+                oTrans = AppVars._objConnIzpisiSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             Else
                 oTrans = AppVars._objConnBazaSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             End If
@@ -1041,8 +1061,8 @@ Public Class HDABase
                     _cobjComm.CommandTimeout = _nTimeOut
                     _cobjComm.CommandText = _sSqlNiz
                     _cobjComm.ExecuteNonQuery()
-                    oTrans.Commit()
                 End If
+                oTrans.Commit()
             Catch exSql As Exception
                 Try
                     bExe = False
@@ -1052,7 +1072,7 @@ Public Class HDABase
 
 
                     HLovilecNapak._HisLog("Napaka pri izvajanju paketa!" & vbLf & vbCr & exSql.Message & "/" & exSql.ToString(), False)
-                Catch exRol As SqlException
+                Catch exRol As Exception
                     If Not (oTrans.Connection Is Nothing) Then
                         System.Console.WriteLine("An exception of type " & exRol.GetType().ToString() & _
                             " was encountered while attempting to roll back the transaction.")
@@ -1341,13 +1361,16 @@ Public Class HDABase
     Public Sub _FillDataReaderParam()
         ' Executes the command the caller prepared with parameters. No _InitializeCommand runs
         ' here, so its type and timeout are whatever the caller left.
+        Dim bRetry As Boolean
         Do
+            bRetry = False
             Try
                 _OpenConnection()
                 _objDataReader = _cobjComm.ExecuteReader()
 
             Catch ex As SqlException
                 If mDic._MojMsg(ex.Number.ToString & "-error number:" & ex.Message & "/" & ex.ToString() & " NAPAKA NA MREŽI: _FillDataReaderParam (SQL)", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                    bRetry = True
                     Continue Do
                 Else
                     Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
@@ -1355,14 +1378,17 @@ Public Class HDABase
             Catch ex As Exception
 
                 If mDic._MojMsg("NAPAKA NA MREŽI: _FillDataReaderParam", "NAPAKA", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Retry Then
+                    bRetry = True
                     Continue Do
                 Else
                     Throw New System.Exception("NAPAKA NA MREŽI (VB)!")
                 End If
 
             Finally
-                _cobjComm.Dispose()
-                _cobjComm = Nothing
+                If Not bRetry Then
+                    _cobjComm.Dispose()
+                    _cobjComm = Nothing
+                End If
 
             End Try
             Exit Do
@@ -1379,6 +1405,7 @@ Public Class HDABase
             Try
                 _InitializeCommand()
                 _OpenConnection()
+                If Not _objDataReader Is Nothing Then _objDataReader.Close()
                 _objDataReader = _cobjComm.ExecuteReader()
 
                 If _objDataReader.HasRows Then
