@@ -142,10 +142,11 @@ Public Class HDABaseACC
                 ElseIf (_sTipBaze = "I") Then
                     _cobjComm = New OleDbCommand(_sSQL, AppVars._objConnIzpisi)
                 End If
-                ' Text not starting with SELECT, INSERT, UPDATE or DELETE plus a space, in any
-                ' case, is run as a stored procedure name. A leading blank or a line break instead
-                ' of the space also ends up here.
-                If Not (_sSQL.ToUpper.StartsWith("SELECT ") Or _sSQL.ToUpper.StartsWith("INSERT ") Or _sSQL.ToUpper.StartsWith("UPDATE ") Or _sSQL.ToUpper.StartsWith("DELETE ")) Then
+                ' Text not starting with SELECT, INSERT, UPDATE or DELETE plus a space, tab or line
+                ' break, in any case and after any leading white space, is run as a stored
+                ' procedure name.
+                Dim _sZacetek As String = _sSQL.TrimStart().Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").ToUpper
+                If Not (_sZacetek.StartsWith("SELECT ") Or _sZacetek.StartsWith("INSERT ") Or _sZacetek.StartsWith("UPDATE ") Or _sZacetek.StartsWith("DELETE ")) Then
                     _cobjComm.CommandType = CommandType.StoredProcedure
                 End If
 
@@ -201,10 +202,14 @@ Public Class HDABaseACC
             HLovilecNapak._HisLog(ex.ToString, False)
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
-            _cobjComm.Dispose()
-            _cobjComm = Nothing
-            _objDataAdap.Dispose()
-            _objDataAdap = Nothing
+            If Not _cobjComm Is Nothing Then
+                _cobjComm.Dispose()
+                _cobjComm = Nothing
+            End If
+            If Not _objDataAdap Is Nothing Then
+                _objDataAdap.Dispose()
+                _objDataAdap = Nothing
+            End If
         End Try
 
     End Sub
@@ -233,10 +238,14 @@ Public Class HDABaseACC
             HLovilecNapak._HisLog(ex.ToString, False)
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
-            _cobjComm.Dispose()
-            _cobjComm = Nothing
-            _objDataAdap.Dispose()
-            _objDataAdap = Nothing
+            If Not _cobjComm Is Nothing Then
+                _cobjComm.Dispose()
+                _cobjComm = Nothing
+            End If
+            If Not _objDataAdap Is Nothing Then
+                _objDataAdap.Dispose()
+                _objDataAdap = Nothing
+            End If
         End Try
 
     End Sub
@@ -289,8 +298,10 @@ Public Class HDABaseACC
         Finally
             ' Only the command is disposed. The reader stays in _objDataReader for the caller, and
             ' Dispose closes it.
-            _cobjComm.Dispose()
-            _cobjComm = Nothing
+            If Not _cobjComm Is Nothing Then
+                _cobjComm.Dispose()
+                _cobjComm = Nothing
+            End If
         End Try
 
     End Sub
@@ -439,15 +450,24 @@ Public Class HDABaseACC
             _InitializeCommand()
             ' Forces text mode even when the text was classified as a stored procedure above.
             _cobjComm.CommandType = CommandType.Text
-            ' Splitting on ";" runs each piece as its own command only when there are at least two
-            ' separators. For example, "A;B;C" gives UBound 2 and three ExecuteNonQuery calls,
-            ' while "A;B" gives UBound 1 and is sent as one text. The returned count always comes
-            ' from the last call.
+            ' Splitting on ";" runs each non-empty piece as its own command whenever there is at
+            ' least one separator. For example, "A;B;C" gives three ExecuteNonQuery calls, "A;B"
+            ' gives two and "A;" gives one. The returned count always comes from the last call.
             sSql = Split(_cobjComm.CommandText, ";")
-            If UBound(sSql) > 1 Then
+            If UBound(sSql) > 0 Then
+                Dim sKos As String = ""
                 For nCntr = 0 To UBound(sSql)
-                    _cobjComm.CommandText = sSql(nCntr)
-                    lRet = _cobjComm.ExecuteNonQuery()
+                    sKos &= sSql(nCntr)
+                    ' A ";" inside a quoted value leaves an odd count of apostrophes: join the next piece.
+                    If nCntr < UBound(sSql) AndAlso (Len(sKos) - Len(Replace(sKos, "'", ""))) Mod 2 = 1 Then
+                        sKos &= ";"
+                    Else
+                        If sKos.Trim <> "" Then
+                            _cobjComm.CommandText = sKos
+                            lRet = _cobjComm.ExecuteNonQuery()
+                        End If
+                        sKos = ""
+                    End If
                 Next
             Else
                 lRet = _cobjComm.ExecuteNonQuery()
@@ -483,7 +503,10 @@ Public Class HDABaseACC
             HLovilecNapak._HisLog(ex.ToString, False)
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
-
+            If Not _cobjComm Is Nothing Then
+                _cobjComm.Dispose()
+                _cobjComm = Nothing
+            End If
         End Try
 
         Return _objReturn
@@ -592,7 +615,7 @@ Public Class HDABaseACC
             If _objDataReader.HasRows = True Then
                 While _objDataReader.Read
                     'iščemo ali že obstaja zapis
-                    _rowDataTable = _objDataTable.Select(_sKey & "='" & _objDataReader(_sKey) & "'")
+                    _rowDataTable = _objDataTable.Select(_sKey & "='" & _objDataReader(_sKey).ToString.Replace("'", "''") & "'")
                     If _rowDataTable.Length > 0 Then
                         _rowAddDT = _rowDataTable(0)
                     Else
@@ -624,6 +647,10 @@ Public Class HDABaseACC
             HLovilecNapak._HisLog(ex.ToString, False)
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
+            If Not _objDataReader Is Nothing Then
+                _objDataReader.Close()
+                _objDataReader = Nothing
+            End If
             _cobjComm.Dispose()
             _cobjComm = Nothing
         End Try
