@@ -50,7 +50,7 @@ Partial Public Class HDABaseSTAR
 
 
     ''' <summary>
-    ''' Only the SQL reader, adapter and command are released. Connections are not closed here
+    ''' Only the SQL and OleDb readers, adapters and commands are released. Connections are not closed here
     ''' because other instances share them.
     ''' </summary>
     Private Sub _Dispose(ByVal disposing As Boolean)
@@ -67,6 +67,18 @@ Partial Public Class HDABaseSTAR
                 If Not (_cobjComm Is Nothing) Then
                     _cobjComm.Dispose()
                     _cobjComm = Nothing
+                End If
+                If Not (_objDataReaderOleDB Is Nothing) Then
+                    _objDataReaderOleDB.Close()
+                    _objDataReaderOleDB = Nothing
+                End If
+                If Not (_objDataAdapOleDB Is Nothing) Then
+                    _objDataAdapOleDB.Dispose()
+                    _objDataAdapOleDB = Nothing
+                End If
+                If Not (_cobjCommOleDB Is Nothing) Then
+                    _cobjCommOleDB.Dispose()
+                    _cobjCommOleDB = Nothing
                 End If
             End If
 
@@ -98,10 +110,14 @@ Partial Public Class HDABaseSTAR
             Throw New Exception(ex.Message, ex.InnerException)
         Finally
             ' A fresh command and adapter are built on every call and dropped afterwards.
-            _cobjComm.Dispose()
-            _cobjComm = Nothing
-            _objDataAdap.Dispose()
-            _objDataAdap = Nothing
+            If _cobjComm IsNot Nothing Then
+                _cobjComm.Dispose()
+                _cobjComm = Nothing
+            End If
+            If _objDataAdap IsNot Nothing Then
+                _objDataAdap.Dispose()
+                _objDataAdap = Nothing
+            End If
         End Try
     End Sub
 
@@ -189,7 +205,7 @@ Partial Public Class HDABaseSTAR
             _cobjCommOleDB.Dispose()
             _cobjCommOleDB = Nothing
         End If
-        If _sTipBaze = "P" Then
+        If _sTipBaze = "" Or _sTipBaze = "P" Or _sTipBaze = "M" Then
             _cobjComm = New SqlCommand(_sSQLizr, _objConnBazaSQL)
         ElseIf _sTipBaze = "D" Then
             _cobjComm = New SqlCommand(_sSQLizr, _objConnDicSQL)
@@ -202,7 +218,7 @@ Partial Public Class HDABaseSTAR
         End If
 
         ' The dBase path runs each statement on its own, without a transaction: statements already
-        ' run stay applied if a later one throws, and the result stays False. _objArrSQL is ByRef,
+        ' run stay applied if a later one throws. _objArrSQL is ByRef,
         ' so the caller gets back the split array.
         If _sTipBaze = "B" Then
             ' Empty pieces are skipped, so "a;b;" splits into "a", "b", "" and runs two
@@ -217,9 +233,14 @@ Partial Public Class HDABaseSTAR
                     End If
                 End If
             Next
+            _ExecuteSqlTransaction = True
         Else
             If _sTipBaze = "C" Then
                 SqlTran = _objConnCiljSQL.BeginTransaction(IsolationLevel.ReadCommitted)
+            ElseIf _sTipBaze = "D" Then
+                SqlTran = _objConnDicSQL.BeginTransaction(IsolationLevel.ReadCommitted)
+            ElseIf _sTipBaze = "I" Then
+                SqlTran = _objConnIzpisiSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             Else
                 SqlTran = _objConnBazaSQL.BeginTransaction(IsolationLevel.ReadCommitted)
             End If
@@ -251,8 +272,8 @@ Partial Public Class HDABaseSTAR
                 If _sSQLizr <> "" Then
                     _cobjComm.CommandText = _sSQLizr
                     _cobjComm.ExecuteNonQuery()
-                    SqlTran.Commit()
                 End If
+                SqlTran.Commit()
             Catch ex As Exception
                 Try
                     _ExecuteSqlTransaction = False
@@ -260,7 +281,7 @@ Partial Public Class HDABaseSTAR
                     ' never rethrown, so the caller sees only False.
                     SqlTran.Rollback()
                     HLovilecNapak._HisLog("Napaka pri izvajanju paketa!" & vbLf & vbCr & ex.Message & "/" & ex.ToString, False)
-                Catch exRollback As SqlException
+                Catch exRollback As Exception
                     If Not SqlTran.Connection Is Nothing Then
                         Console.WriteLine("An exception of type " & exRollback.GetType().ToString() &
                             " was encountered while attempting to roll back the transaction.")
