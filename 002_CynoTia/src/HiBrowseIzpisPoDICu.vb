@@ -59,10 +59,12 @@ Public Class HiBrowseIzpisPoDICu
     Public _nKjeSmoX As Single
     ''' <summary>
     ''' Full page size on a new instance. _Inicializacija turns these into the printable width and
-    ''' the Y limit without resetting them first, so each call starts from whatever the fields hold.
+    ''' the Y limit; the full size held on its first call is kept and restored on later calls.
     ''' </summary>
     Public _nDolStrani As Single = 297 'mm
     Public _nSirStrani As Single = 210 'mm
+    Private _nDolStraniPolna As Single = 0
+    Private _nSirStraniPolna As Single = 0
     Public _nVisina As Single
     Public _sVrednost As String
     Public _objVrsticaDT As New DataTable
@@ -223,6 +225,14 @@ Public Class HiBrowseIzpisPoDICu
 
         ' The row columns must exist before _IzpisiPoDicu writes any row.
         _CreateHiBROWTaBRAM()
+
+        If _nSirStraniPolna = 0 Then
+            _nSirStraniPolna = _nSirStrani
+            _nDolStraniPolna = _nDolStrani
+        Else
+            _nSirStrani = _nSirStraniPolna
+            _nDolStrani = _nDolStraniPolna
+        End If
 
         ' A5 is tested before the orientation, so an A5 layout is never rotated. For A5 each side
         ' margin grows by an eighth of the width and the length becomes three quarters: 210 / 8 =
@@ -575,24 +585,34 @@ Public Class HiBrowseIzpisPoDICu
             ' The count covers every stored file of the code; the second and third pictures are
             ' loaded by their _2 and _3 names, and MaxHeight keeps the tallest of them.
             If _nImg > 1 Then
+                If Not _oFooteLogoImage Is Nothing Then _oFooteLogoImage.Dispose()
                 _oFooteLogoImage = _VrniSlikoFromBlago(_JeCifraSifra(_objZaPoljeDR("sifrablaga").ToString, _VARGLOB("DOLZINASIFREB", "N", Nothing, False)) & "_2.JPG", False)
                 _objZapWritHB("Col2") = "/SLIKABLAGO/;" & _JeCifraSifra(_objZaPoljeDR("sifrablaga").ToString, _VARGLOB("DOLZINASIFREB", "N", Nothing, False)) & "_2.JPG"
                 _objZapWritHB("CXC2") = _nRobLevi + (_nSirStrani / _nImg) + (_nSirStrani / _nImg - _nImgWidth) / 2
                 _objZapWritHB("MaxCol") = 2
-                _objZapWritHB("FontC2") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width 'MAX VISINA SLIKE
-                If (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width > _objZapWritHB("MaxHeight") Then
-                    _objZapWritHB("MaxHeight") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
+                If Not _oFooteLogoImage Is Nothing Then
+                    _objZapWritHB("FontC2") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width 'MAX VISINA SLIKE
+                    If (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width > _objZapWritHB("MaxHeight") Then
+                        _objZapWritHB("MaxHeight") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
+                    End If
+                Else
+                    _objZapWritHB("FontC2") = 0 'MAX VISINA SLIKE
                 End If
             End If
 
             If _nImg > 2 Then
+                If Not _oFooteLogoImage Is Nothing Then _oFooteLogoImage.Dispose()
                 _oFooteLogoImage = _VrniSlikoFromBlago(_JeCifraSifra(_objZaPoljeDR("sifrablaga").ToString, _VARGLOB("DOLZINASIFREB", "N", Nothing, False)) & "_3.JPG", False)
                 _objZapWritHB("Col3") = "/SLIKABLAGO/;" & _JeCifraSifra(_objZaPoljeDR("sifrablaga").ToString, _VARGLOB("DOLZINASIFREB", "N", Nothing, False)) & "_3.JPG"
                 _objZapWritHB("CXC3") = _nRobLevi + 2 * (_nSirStrani / _nImg) + (_nSirStrani / _nImg - _nImgWidth) / 2
                 _objZapWritHB("MaxCol") = 3
-                _objZapWritHB("FontC3") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width 'MAX VISINA SLIKE
-                If (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width > _objZapWritHB("MaxHeight") Then
-                    _objZapWritHB("MaxHeight") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
+                If Not _oFooteLogoImage Is Nothing Then
+                    _objZapWritHB("FontC3") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width 'MAX VISINA SLIKE
+                    If (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width > _objZapWritHB("MaxHeight") Then
+                        _objZapWritHB("MaxHeight") = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
+                    End If
+                Else
+                    _objZapWritHB("FontC3") = 0 'MAX VISINA SLIKE
                 End If
             End If
 
@@ -600,16 +620,12 @@ Public Class HiBrowseIzpisPoDICu
             If Not _bBrezIzpisa Then
                 _objHiBrowseDT.Rows.Add(_objZapWritHB)
             End If
+            _nVisina = _objZapWritHB("MaxHeight")
             _objZapWritHB = Nothing
-            If Not _oFooteLogoImage Is Nothing Then
-                _nVisina = (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
-            End If
 
             If Not _bBrezIzpisa Then
 
-                If Not _oFooteLogoImage Is Nothing Then
-                    _nKjesmoY += (_nImgWidth * _oFooteLogoImage.Height) / _oFooteLogoImage.Width
-                End If
+                _nKjesmoY += _nVisina
             End If
             If Not _oFooteLogoImage Is Nothing Then
                 _oFooteLogoImage.Dispose()
@@ -863,6 +879,7 @@ Public Class HiBrowseIzpisPoDICu
                                 End If
                             End If
                         End If
+                        If Not _objFont Is Nothing Then _objFont.Dispose()
                         _objFont = New System.Drawing.Font(CType(_objNIZ(10), String), _nFSize, _ofontStyle)
                         ' Background defaults to white; a colour spec starting with "CS" leaves it
                         ' white here.
@@ -893,7 +910,7 @@ Public Class HiBrowseIzpisPoDICu
                                 '
                                 '   Tukaj oblikujemo pozitivno in negativno število
                                 '
-                                _Idx = _VrniBarvo(_sNiz, _objNIZ(5))
+                                If Not _sPluTmp.StartsWith("CS") Then _Idx = _VrniBarvo(_sNiz, _objNIZ(5))
                                 If IsNumeric(_sNiz) Then _sNiz = Format(CType(_sNiz, Double), _objNIZ(3))
                             End If
                         End If
@@ -1196,7 +1213,7 @@ Public Class HiBrowseIzpisPoDICu
                         ' width;field 6 of the spec. Field 1 must stay the size, because the
                         ' passes below rewrite that field. Background and foreground are Win32
                         ' colour values, with white being 16777215.
-                        _objZapWritHB("FontC" & _nIdxCTRL) = _objNIZ(17) & _objNIZ(10).ToString & ";" & _objFont.Size & ";" & _objNIZ(13) & ";" & _objNIZ(14) & ";" & _objNIZ(15) & ";" & _Idx & ";" & System.Drawing.ColorTranslator.ToWin32(_colorFonta) & _objNIZ(18) & ";" & _nSirinaDIC & ";" & _objNIZ(19)
+                        _objZapWritHB("FontC" & _nIdxCTRL) = _objNIZ(17) & _objNIZ(10).ToString & ";" & IIf(_arPozOdseka_Text(_nIdxCTRL).nFSizeIZP <> _arPozOdseka_Text(_nIdxCTRL).nFSizeDIC, _arPozOdseka_Text(_nIdxCTRL).nFSizeIZP, _objFont.Size) & ";" & _objNIZ(13) & ";" & _objNIZ(14) & ";" & _objNIZ(15) & ";" & _Idx & ";" & System.Drawing.ColorTranslator.ToWin32(_colorFonta) & _objNIZ(18) & ";" & _nSirinaDIC & ";" & _objNIZ(19)
 
 
                     Next  '_nIdxCTRL
@@ -1321,11 +1338,11 @@ Public Class HiBrowseIzpisPoDICu
                                 _sNiz_2 &= _sCRLF
                                 _sNiz = _sNiz_2
 
-                                _arPozOdseka_Text(_nIdxCTRL).nVisinaIZP = _TextHeight(_objGraphics, _sNiz, _objFont)
+                                _arPozOdseka_Text(_nIdxCTRL).nVisinaIZP = _TextHeight(_objGraphics, _sNiz, _objFont1)
                                 _arPozOdseka_Text(_nIdxCTRL).cNizIZP = _sNiz
 
                                 _arPozOdseka_Text(_nIdxCTRL).nFSizeIZP = _arPozOdseka_Text(_nIdxCTRL).nFSizeDIC
-                                _arPozOdseka_Text(_nIdxCTRL).nSirinaIZP = _TextWidth(_objGraphics, _sNiz, _objFont)
+                                _arPozOdseka_Text(_nIdxCTRL).nSirinaIZP = _TextWidth(_objGraphics, _sNiz, _objFont1)
 
                                 _objFont1.Dispose()
                                 _objFont1 = Nothing
@@ -1428,6 +1445,7 @@ Public Class HiBrowseIzpisPoDICu
                             If UCase(_sVrstaIzpisa) = "KONEC/PODPIS" Then
                                 If _sPAR1 <> "0." Then
                                     _oFooteLogoImage = _VrniSlikoFromStevilkaPodpis(_sPAR1, False, _bySlikaPodpis)
+                                    If Not _oFooteLogoImage Is Nothing Then _oFooteLogoImage.Dispose()
                                     If Not _bySlikaPodpis Is Nothing Then
 
                                         _objZapWritHB("slika") = _bySlikaPodpis
@@ -1951,7 +1969,7 @@ Public Class HiBrowseIzpisPoDICu
             End If
             ' A date is reformatted only when the HiText control at the index read from character
             ' 10 uses "dd.MM.yy".
-            If IsDate(_sVALUE) Then
+            If IsDate(_sVALUE) And Left(_sNiz, 8) = "</HiText" And IsNumeric(Mid(_sNiz, 10, IIf(Len(_sNiz) = 11, 2, 1))) Then
                 If _Vrni_IndexHItext(CType(Mid(_sNiz, 10, IIf(Len(_sNiz) = 11, 2, 1)), Integer), _objPogForma)._NumberFormat = "dd.MM.yy" Then
                     _sVALUE = _PretvoriVSlovenskiDatum(CDate(_sVALUE), False)
                 End If
