@@ -25,10 +25,10 @@ Module HiBrowseModul
 #Region "Metode za risanje grafike na ekran"
 
     ''' <summary>
-    ''' Draws a line with a black 0.1-wide pen. Coordinates are in the Graphics' current units.
+    ''' Draws a line with a 0.1-wide pen in the given color. Coordinates are in the Graphics' current units.
     ''' </summary>
     Sub _Line(ByRef _objFormGraphics As Graphics, ByVal x1 As Single, ByVal y1 As Single, ByVal x2 As Single, ByVal y2 As Single, ByVal color As Color)
-        Dim _objPen As New Pen(Color.Black, 0.1)
+        Dim _objPen As New Pen(color, 0.1)
         _objFormGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         _objFormGraphics.DrawLine(_objPen, x1, y1, x2, y2)
         _objPen.Dispose() : _objPen = Nothing
@@ -195,9 +195,9 @@ Module HiBrowseModul
     Function _GetImageFromByteArray(ByVal picData As Byte()) As Image
         If picData Is Nothing Then Return Nothing
         ' When the first two bytes are 21 and 28, the first 78 bytes are skipped before decoding;
-        ' any other array is decoded from byte 0. An empty or one-byte array fails on this index
-        ' check, which sits outside the Try below.
-        Dim offset As Integer = IIf(picData(0) = 21 AndAlso picData(1) = 28, 78, 0) 'always needs to be 78 (198) offset.
+        ' any other array is decoded from byte 0. An empty or one-byte array fails to decode in
+        ' the Try below and Nothing is returned.
+        Dim offset As Integer = IIf(picData.Length > 1 AndAlso picData(0) = 21 AndAlso picData(1) = 28, 78, 0) 'always needs to be 78 (198) offset.
         'In VB6, that was the offset of the ilImage portion of a 4.2 compiled form & wasn't something I needed to worry about it.
         Dim newImage As Image = Nothing
         Try
