@@ -30,8 +30,8 @@ Partial Public Class HiBrowsePrint
     Private _nRobZgoraj As Single = 9
     Private _nRobSpodaj As Single = 9
     ''' <summary>
-    ''' Reused across calls, so settings from an earlier call persist; landscape is only ever turned
-    ''' on.
+    ''' Reused across calls, so settings from an earlier call persist; orientation is set on each
+    ''' call.
     ''' </summary>
     Private _objPrintDokument As New PrintDocument
     Public _objVrsticaDT As DataTable
@@ -118,6 +118,8 @@ Partial Public Class HiBrowsePrint
 
         If Me._sOrientation = "LEZECE" Or Me._sOrientation = "LEZECEA5" Then
             Me._objPrintDokument.DefaultPageSettings.Landscape = True
+        ElseIf Not Me._bVprasaj Then
+            Me._objPrintDokument.DefaultPageSettings.Landscape = False
         End If
 
         Me._objPrintDokument.DefaultPageSettings.Margins.Bottom = 0
