@@ -233,7 +233,9 @@ Partial Public Class HiDataGridView
             End If
             If _SteviloVsehVrsticL > 0 Then
                 _objTabelaDT.Clear()
-                SortedColumn = Columns(Me.CurrentCell.ColumnIndex)
+                If Not Me.CurrentCell Is Nothing Then
+                    SortedColumn = Columns(Me.CurrentCell.ColumnIndex)
+                End If
                 Rows.Clear()
                 If AllowUserToAddRows Then
                     RowCount = _SteviloVsehVrsticL + 1
@@ -544,8 +546,8 @@ Partial Public Class HiDataGridView
         If e.KeyCode = Keys.Enter Then
             e.Handled = True
             e.SuppressKeyPress = True
-            e = Nothing
             RaiseEvent _EnterPress(sender, e)
+            e = Nothing
             _KeyDownB = False
 
             Exit Sub
