@@ -8,33 +8,36 @@ Public Class HiDialogButton
     Public _Filter As String
 
     Private Sub _NaloziFolderBrowser()
-        Dim objFolderBrowserDialog As New FolderBrowserDialog
-        objFolderBrowserDialog.SelectedPath = _objHitext._Vsebina
-        ' On cancel the text keeps its old value. The dialog opens at the path already in the
-        ' text.
-        If objFolderBrowserDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-            _objHitext._Vsebina = objFolderBrowserDialog.SelectedPath
-        End If
+        Using objFolderBrowserDialog As New FolderBrowserDialog
+            objFolderBrowserDialog.SelectedPath = _objHitext._Vsebina
+            ' On cancel the text keeps its old value. The dialog opens at the path already in the
+            ' text.
+            If objFolderBrowserDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                _objHitext._Vsebina = objFolderBrowserDialog.SelectedPath
+            End If
+        End Using
     End Sub
 
     Private Sub _NaloziSaveFile()
-        Dim objSaveFileDialog As New SaveFileDialog
+        Using objSaveFileDialog As New SaveFileDialog
 
-        objSaveFileDialog.FileName = _objHitext._Vsebina
-        objSaveFileDialog.Filter = ""
-        If objSaveFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-            _objHitext._Vsebina = objSaveFileDialog.FileName
-        End If
+            objSaveFileDialog.FileName = _objHitext._Vsebina
+            If InStr(_Filter & "", "|") > 0 Then objSaveFileDialog.Filter = _Filter
+            If objSaveFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                _objHitext._Vsebina = objSaveFileDialog.FileName
+            End If
+        End Using
     End Sub
 
     Private Sub _NaloziOpenFile()
-        Dim objOpenFileDialog As New OpenFileDialog
+        Using objOpenFileDialog As New OpenFileDialog
 
-        objOpenFileDialog.FileName = _objHitext._Vsebina
-        objOpenFileDialog.Filter = ""
-        If objOpenFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-            _objHitext._Vsebina = objOpenFileDialog.FileName
-        End If
+            objOpenFileDialog.FileName = _objHitext._Vsebina
+            If InStr(_Filter & "", "|") > 0 Then objOpenFileDialog.Filter = _Filter
+            If objOpenFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                _objHitext._Vsebina = objOpenFileDialog.FileName
+            End If
+        End Using
     End Sub
 
 
