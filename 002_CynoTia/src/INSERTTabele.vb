@@ -209,6 +209,7 @@ Module INSERTTabele
                 REM DOLOČANJE TABELE
                 HDABaza._sSQL = "select * from " & _sImeTabele & " where 1=2"
                 HDABaza._FillDataReader()
+                Dim _iPrejsnji As Integer = -1
 
                 For i = 0 To CType(HDABaza._objDataReader.FieldCount - 1, Integer)
                     _xInfoStruc.Add(New _MojInsStruc(HDABaza._objDataReader.GetName(i), HDABaza._objDataReader.GetFieldType(i)))
@@ -218,9 +219,14 @@ Module INSERTTabele
                         _sPrviDel &= ", "
                     End If
                     REM NAMESTO _Ascan je moje rešitev.
-                    i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, 0)
+                    If _bZaporedjeVBazi = True Then
+                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, _iPrejsnji + 1)
+                    Else
+                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, 0)
+                    End If
                     If i2 <> -1 Then
                         _sPrviDel = _sPrviDel & _aPolje(i2)._sVrednost
+                        _iPrejsnji = i2
                     Else
                         REM ----------------ugotavljanje defaultnih vrednosti
                         _sPrviDel &= mDic._INSERTVrniDefaultVrednost(_moXType.Name)
