@@ -268,13 +268,13 @@ Partial Module Knjigovodstvo
                 If _dTotalSaldo <> 0 Then
                     D._sSQL = "UPDATE PmtZValutacijo" & _gsUporabnik & " SET Zamuda=" & Round(_dTotalZamude / _dTotalSaldo, 0) & ", MaxZamuda=" & _iMaxZamuda & " WHERE Stranka='" & Replace(_sStranka, "'", "''") & "'"
                     D._ExecuteStoredProcedure()
-
-                    D._sSQL = "DELETE FROM PmtZValutacijo" & _gsUporabnik & " WHERE Zamuda<" & _iZOd & " OR Zamuda>" & _iZDo
-                    D._ExecuteStoredProcedure()
-
-                    D._sSQL = "DELETE FROM PmtZValutacijo" & _gsUporabnik & " WHERE Saldo<" & _dSaldoOd
-                    D._ExecuteStoredProcedure()
                 End If
+
+                D._sSQL = "DELETE FROM PmtZValutacijo" & _gsUporabnik & " WHERE Zamuda<" & _iZOd & " OR Zamuda>" & _iZDo
+                D._ExecuteStoredProcedure()
+
+                D._sSQL = "DELETE FROM PmtZValutacijo" & _gsUporabnik & " WHERE Saldo<" & _dSaldoOd.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                D._ExecuteStoredProcedure()
             End Using
         End If
 
@@ -295,6 +295,8 @@ Partial Module Knjigovodstvo
             For i = 0 To UBound(_sArray)
                 Select Case UCase(_sPolje)
                     Case "ANALITIKA"
+                        _sE = Replace(_sArray(i), "'", "''")
+                    Case Else
                         _sE = Replace(_sArray(i), "'", "''")
 
                 End Select
