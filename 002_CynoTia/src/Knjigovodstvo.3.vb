@@ -21,7 +21,12 @@ Partial Module Knjigovodstvo
             _h._InitializeCommand()
             ' The user may change the suggested year; the procedure closes items from that year
             ' onward.
-            _h._AddParameter("sLeto", "VARCHAR", 4, InputBox("za Leto in naprej", , _TpLeto).ToString)
+            Dim _sLeto As String = InputBox("za Leto in naprej", , _TpLeto)
+            If _sLeto.Trim = "" Then
+                oPoc.Close()
+                Exit Sub
+            End If
+            _h._AddParameter("sLeto", "VARCHAR", 4, _sLeto)
             _h._ExecuteStoredProcedurePARM()
         End Using
 
