@@ -2,6 +2,7 @@ Imports JPackage.Microsoft.VisualBasic
 Imports BarcodeX
 Imports System.Data.OleDb
 Imports System.Runtime.InteropServices
+Imports System.Text.RegularExpressions
 Imports System.Math
 Imports JPackage.STROJI
 
@@ -225,7 +226,7 @@ Partial Module Knjigovodstvo
                         End If
                         ' SUM gives NULL when no posting falls in the range, so the value goes
                         ' through JeNul with default 0.
-                        dr1("Vrednost") = JeNul(dtVsota.Rows(0).Item("Vsota"), 0)
+                        dr1("Vrednost") = If(dtVsota.Rows.Count > 0, JeNul(dtVsota.Rows(0).Item("Vsota"), 0), 0)
                         cVredn = dr1("Vrednost")
                         Using dba As New HDABase("P", 120)
                             With dba
@@ -303,7 +304,7 @@ Partial Module Knjigovodstvo
             For ii = 0 To dtNeobdelani.Rows.Count - 1
                 dr = dtNeobdelani.Rows(ii)
 
-                sFormula = dr.Item("Formula")
+                sFormula = dr.Item("Formula").ToString
                 aopBil = dr.Item("AOP")
                 If sFormula = "" Then
                     _MojMsg("V vrstici z AOP = " & dr.Item("AOP") & " manjka formula ali pa interval za konte.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
@@ -345,7 +346,7 @@ Partial Module Knjigovodstvo
                                     Exit Sub
                                 Else
                                     If dtAOP.Rows(0).Item("Obdelano").ToString = "1" Then
-                                        sFormula = Replace(sFormula, FormArr(ik), dtAOP.Rows(0).Item("Vrednost"))
+                                        sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", CStr(dtAOP.Rows(0).Item("Vrednost")))
 
 
                                     Else
@@ -360,9 +361,9 @@ Partial Module Knjigovodstvo
                                 rowsArr = dtVredn.[Select]("ImeSpr='" & FormArr(ik) & "'")
                                 If rowsArr.Length = 0 Then
                                     ' An unknown variable name counts as 0 and raises no message.
-                                    sFormula = Replace(sFormula, FormArr(ik), "0")
+                                    sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", "0")
                                 Else
-                                    sFormula = Replace(sFormula, FormArr(ik), rowsArr(0).Item("Vrednost"))
+                                    sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", CStr(rowsArr(0).Item("Vrednost")))
 
                                 End If
 
