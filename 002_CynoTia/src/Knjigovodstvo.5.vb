@@ -102,16 +102,17 @@ Partial Module Knjigovodstvo
          DTTEm = New System.Data.DataTable
 
          Using oHDBFjset As New HDABase("P", 120)
-            ' Selects open items keyed by konto, stranka and sklic from year Zleto on. The EXISTS
-            ' keeps only keys whose Tip 'S' rows with Zapiranje=0 have a rounded balance strictly
-            ' between 0 and Znesek. The outer sums then take every row of those keys. durracun is
-            ' the smallest "yyyy-mm-dd racun" string, so the earliest due date comes with its own
+            ' Selects open items keyed by konto, stranka and sklic from year Zleto on, limited to
+            ' the chosen period range (sPogojZaTem). The EXISTS keeps only keys whose Tip 'S' rows
+            ' with Zapiranje=0 in that range have a rounded balance strictly between 0 and Znesek.
+            ' The outer sums then take every row of those keys in the range. durracun is the
+            ' smallest "yyyy-mm-dd racun" string, so the earliest due date comes with its own
             ' invoice.
             oHDBFjset._sSQL = "SELECT a.konto,a.stranka,a.sklic,max(a.analitika) as analitika, max(a.projekt) as projekt, min(CONVERT(NVARCHAR(10),a.dur,126)+' '+a.racun) as durracun, Round(SUM(a.Breme)-SUM(a.Dobro),2) as BMINUSD  FROM " & _
-            "KNJ A WHERE A.LETO>=" & Zleto & " AND  EXISTS( " & _
+            "KNJ A WHERE A.LETO>=" & Zleto & sPogojZaTem & " AND  EXISTS( " & _
             "SELECT b.Konto , b.Stranka , b.Sklic,sum(breme),sum(dobro) " & _
             "FROM KNj b " & _
-            "WHERE B.LETO>=" & Zleto & " AND A.konto+a.stranka+a.sklic=b.konto+b.stranka+b.sklic  AND b.Tip='S'  and Zapiranje=0 " & sPogojKonto & sPogojStranka & " GROUP BY b.Konto, B.Stranka, B.Sklic HAVING (  ABS(Round(SUM(b.Breme)-SUM(b.Dobro),2))<" & Znesek & " and ABS(Round(SUM(b.Breme)-SUM(b.Dobro),2))>0) ) GROUP BY a.konto,a.stranka,a.sklic ORDER BY a.konto,a.stranka,a.sklic"
+            "WHERE B.LETO>=" & Zleto & " AND A.konto+a.stranka+a.sklic=b.konto+b.stranka+b.sklic  AND b.Tip='S'  and Zapiranje=0 " & sPogojKonto & sPogojStranka & sPogojZaTem & " GROUP BY b.Konto, B.Stranka, B.Sklic HAVING (  ABS(Round(SUM(b.Breme)-SUM(b.Dobro),2))<" & Znesek & " and ABS(Round(SUM(b.Breme)-SUM(b.Dobro),2))>0) ) GROUP BY a.konto,a.stranka,a.sklic ORDER BY a.konto,a.stranka,a.sklic"
 
             oHDBFjset._FillDataTable(DTTEm)
 
