@@ -27,21 +27,23 @@ Partial Module Knjigovodstvo
         ' An empty year means no year was chosen, and the method ends without touching the
         ' database.
         Dim Leto As String = _VAR("Leto", Pog, Nothing)
-        If Leto = "" Then Exit Sub
+        If Leto = "" Then Pog.Close() : Pog.Dispose() : Exit Sub
         ' "&" is removed so a Tag taken from a caption with a mnemonic still matches. PREKINI, or
         ' any Tag other than NAPREJ, does nothing.
         If Replace(Pog.Tag.ToString.ToUpper, "&", "") = "PREKINI" Then
         ElseIf Replace(Pog.Tag.ToString.ToUpper, "&", "") = "NAPREJ" Then
             ' Leto is joined straight into SQL text and used in arithmetic, so anything
             ' non-numeric stops here.
-            If Not IsNumeric(Leto) Then Exit Sub
+            If Not IsNumeric(Leto) Then Pog.Close() : Pog.Dispose() : Exit Sub
             Using cSQL As New HDABase("P", 120)
                 ' Any period-0 row of these opening entries in the new year stops the run, so a
                 ' second run cannot duplicate openings.
-                cSQL._sSQL = "SELECT * FROM knj WHERE Leto=" & Leto & " AND OBDOBJE=0 AND (TEMELJNICA='OT_PMTF' OR TEMELJNICA='OT_SAL' OR TEMELJNICA='OT_DSAL')"
+                cSQL._sSQL = "SELECT * FROM knj WHERE Leto=" & Leto & " AND OBDOBJE=0 AND (TEMELJNICA='OT_PMTF' OR TEMELJNICA='OT_PMTA' OR TEMELJNICA='OT_SAL' OR TEMELJNICA='OT_DSAL')"
                 cSQL._FillDataReader()
                 If cSQL._objDataReader.Read Then
                     mDic._MojMsg("OTVORITEV ŽE OBSTAJA!", "", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, "", "")
+                    Pog.Close()
+                    Pog.Dispose()
                     Exit Sub
                 End If
             End Using
@@ -52,6 +54,8 @@ Partial Module Knjigovodstvo
                 cSQL._FillDataReader()
                 If cSQL._objDataReader.Read Then
                     mDic._MojMsg("IMAŠ ODPRTE TEMELJNICE!", "", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, "", "")
+                    Pog.Close()
+                    Pog.Dispose()
                     Exit Sub
                 End If
             End Using
@@ -311,6 +315,8 @@ Partial Module Knjigovodstvo
                 ArrInsObj1 = New INSERTTabele._MojInsObj("racun", OldRow("racun").ToString, INSERTTabele.TipOvejci.Niz)
                 ArrInsObj.Add(ArrInsObj1)
                 ArrInsObj1 = New INSERTTabele._MojInsObj("opis", OldRow("opis").ToString, INSERTTabele.TipOvejci.Niz)
+                ArrInsObj.Add(ArrInsObj1)
+                ArrInsObj1 = New INSERTTabele._MojInsObj("LINK_VHOD", OldRow("LINK_VHOD").ToString, INSERTTabele.TipOvejci.Niz)
                 ArrInsObj.Add(ArrInsObj1)
 
                 INSERTTabele._MojINSERT("KNJ", ArrInsObj, "P", Nothing)
