@@ -14,6 +14,7 @@ Partial Module Knjigovodstvo
     '''''''''''''''''''''''''''''''''''''''''''
 
     Public Sub _mojklik(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        e.Cancel = True
         CType(sender, System.Windows.Forms.Form).Hide()
     End Sub
 
@@ -49,8 +50,10 @@ Partial Module Knjigovodstvo
         Dim PARAM_LETO As String
 
         PARAM_LETO = InputBox("Staro leto:", , Str(Val(AppVars._gsLetoGK) - 1))
+        If Trim(PARAM_LETO) = "" Then Exit Sub
         LAST_LETO = Split(Split(AppVars._gsBaza, ";")(1), "=")(1) + Right(PARAM_LETO, 2)
         LAST_LETO = InputBox(" NOVA BAZA ZA PRETEKLO LETO (baza mora biti predhodno že kreirana):", , LAST_LETO)
+        If Trim(LAST_LETO) = "" Then Exit Sub
 
         'PREBIJEM VSE PODATKE S STAREGA LETA DA URAVNOTEŽIM SALDA ZA TISKANJE IZPISOV
         Using MyDABase As New HDABase("P", 120)
