@@ -205,9 +205,9 @@ posodobi:
                         Using sSQLDatoteka As New HDABase("P", 120)
                             ' SQL Server uses upper(); the other provider uses ucase().
                             If _gsProvider = "SQL" Then
-                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where upper(SPREMENLJIVKA)='" & _SQLNiz(_sIme) & "'"
+                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where upper(SPREMENLJIVKA)='" & _SQLNiz(_sIme.ToUpper) & "'"
                             Else
-                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where ucase(SPREMENLJIVKA)='" & _SQLNiz(_sIme) & "'"
+                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where ucase(SPREMENLJIVKA)='" & _SQLNiz(_sIme.ToUpper) & "'"
                             End If
 
                             sSQLDatoteka._ExecuteStoredProcedure()
@@ -223,9 +223,9 @@ posodobi:
                         vrsticeGN(0)("vrednost") = vVrednost
                         Using sSQLDatoteka As New HDABase("P", 120)
                             If _gsProvider = "SQL" Then
-                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where upper(SPREMENLJIVKA)='" & _SQLNiz(_sIme) & "' and VRSTA='" & _SQLNiz(_sVrsta) & "'"
+                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where upper(SPREMENLJIVKA)='" & _SQLNiz(_sIme.ToUpper) & "' and VRSTA='" & _SQLNiz(_sVrsta) & "'"
                             Else
-                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where ucase(SPREMENLJIVKA)='" & _SQLNiz(_sIme) & "' and VRSTA='" & _SQLNiz(_sVrsta) & "'"
+                                sSQLDatoteka._sSQL = "update  globnast set vrednost='" & _SQLNiz(vVrednost) & "' where ucase(SPREMENLJIVKA)='" & _SQLNiz(_sIme.ToUpper) & "' and VRSTA='" & _SQLNiz(_sVrsta) & "'"
                             End If
                             sSQLDatoteka._ExecuteStoredProcedure()
                         End Using
