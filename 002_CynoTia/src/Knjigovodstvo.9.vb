@@ -23,6 +23,7 @@ Partial Module Knjigovodstvo
                 LetoOzn = CInt(_VAR("LetoStaraT", KsnjAS, Nothing))
                 ObdobjeOzn = CInt(_VAR("ObdobjeStaraTZ", KsnjAS, Nothing))
                 TemeljOzn = _VAR("OznakaStaraT", KsnjAS, Nothing) & "_" & _VAR("StevilkaStaraT", KsnjAS, Nothing)
+                TemeljOzn = Replace(TemeljOzn, "#", " ")
                 If Trim(_VAR("PrvaZapSt", KsnjAS, Nothing)) = "" Then
                     zac = 0
                 Else
@@ -72,7 +73,7 @@ Partial Module Knjigovodstvo
                                 .Visible = True
                                 .Location = New System.Drawing.Point(CInt((KSA.Width - .Width) / 2), 100)
                                 .Items(0).Selected = True
-                                KSA._lvObdobja.Height = KSA.Height - 100
+                                .Height = KSA.Height - 100
                             Else
                                 .Visible = False
                             End If
