@@ -112,7 +112,7 @@ Partial Module Knjigovodstvo
                                     "WHERE (DavcnoObd<" & _nOdDOb & " OR DavcnoObd>" & _nDoDOb & ")"
                     DT._ExecuteStoredProcedure()
                     DT._sSQL = "UPDATE ODBDDVTXT" & _gsUporabnik & " SET ZDDV=0, EUN=0, EUV=0 " & _
-                                    "WHERE (DavcnoObdOB<" & _nOdDOb & " AND DavcnoObdOB>" & _nDoDOb & ")"
+                                    "WHERE (DavcnoObdOB<" & _nOdDOb & " OR DavcnoObdOB>" & _nDoDOb & ")"
                     DT._ExecuteStoredProcedure()
                 End Using
             Case "U"
@@ -168,7 +168,7 @@ Partial Module Knjigovodstvo
                                     "WHERE (DavcnoObd<" & _nOdDOb & " OR DavcnoObd>" & _nDoDOb & ") AND Kaj='E'"
                     DT._ExecuteStoredProcedure()
                     DT._sSQL = "UPDATE ODBDDVTXT" & _gsUporabnik & " SET ZDDV=0, EUN=0, EUV=0 " & _
-                                    "WHERE (DavcnoObdOB<" & _nOdDOb & " AND DavcnoObdOB>" & _nDoDOb & ") AND Kaj='E'"
+                                    "WHERE (DavcnoObdOB<" & _nOdDOb & " OR DavcnoObdOB>" & _nDoDOb & ") AND Kaj='E'"
                     DT._ExecuteStoredProcedure()
                     'Vstavi se uvozno DDV, ce je locena (uvozna) deklaracija
 
