@@ -23,9 +23,11 @@ Partial Module MFunkcijeOS
             Dim _LokOSQL As String
             ' xp_instance_regread resolves the registry key for the current instance, named or
             ' default. The returned folder is a path on the SQL Server host, not on this client,
-            ' and both databases place their .mdf and .ldf files in it. ISNULL returns an empty
-            ' string instead of NULL when the setting is absent.
-            cSQL._sSQL = "declare @SmoDefaultFile nvarchar(512)  exec master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE',  N'Software\Microsoft\MSSQLServer\MSSQLServer', N'DefaultData',@SmoDefaultFile OUTPUT  select ISNULL(@SmoDefaultFile,N'') AS [DefaultFile] "
+            ' and both databases place their .mdf and .ldf files in it. When the setting is absent
+            ' or empty, the folder of the master data file is used instead.
+            cSQL._sSQL = "declare @SmoDefaultFile nvarchar(512)  exec master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE',  N'Software\Microsoft\MSSQLServer\MSSQLServer', N'DefaultData',@SmoDefaultFile OUTPUT " & _
+                         " if ISNULL(@SmoDefaultFile,N'') = N'' select @SmoDefaultFile = LEFT(physical_name, LEN(physical_name) - CHARINDEX(N'\', REVERSE(physical_name))) from master.sys.master_files where database_id = 1 and file_id = 1 " & _
+                         " select ISNULL(@SmoDefaultFile,N'') AS [DefaultFile] "
             _LokOSQL = cSQL._Izvedi_Sql     'izvedemo SQL
             Try
                 ' The shared database is created only once per server and is reused by every
