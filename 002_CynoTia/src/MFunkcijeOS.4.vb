@@ -240,7 +240,7 @@ Partial Module MFunkcijeOS
                                  "				if ABS(@OstVredOs+@popravek+@zpopnabavna+round(isnull(@znabavna * @stopnja/1200 * @Faktor*@Aktivno,0),2)) < ABS(@znabavna)  " & vbCrLf & _
                                  "					set @amort=round(isnull(@znabavna * @stopnja/1200 * @Faktor * @Aktivno,0),2)   " & vbCrLf & _
                                  "				else  " & vbCrLf & _
-                                 "					set @amort=isnull(@nabavna-@popravek-@OstVredOs-@zpopnabavna,0)  " & vbCrLf & _
+                                 "					set @amort=isnull(@znabavna-@popravek-@OstVredOs-@zpopnabavna,0)  " & vbCrLf & _
                                  "					" & vbCrLf & _
                                  "--print 'mesec amort nabavna popravek zpopnabavna znabavna ostvred znabavna-ostvred'					" & vbCrLf & _
                                  "--print @zacetek print @amort print @nabavna print @popravek print @zpopnabavna print @znabavna print @OstVredOs print @znabavna-@OstVredOs" & vbCrLf & _
@@ -442,7 +442,7 @@ Partial Module MFunkcijeOS
         "						                                if ABS(@OstVredOs+@popravek+@zpopnabavna+round(isnull(@znabavna * @stopnja/1200 * @Faktor*@Aktivno,0),2)) < ABS(@znabavna)  " & vbCrLf & _
         "							                                set @amort=round(isnull(@znabavna * @stopnja/1200 * @Faktor*@Aktivno,0),2)   " & vbCrLf & _
         "						                                else  " & vbCrLf & _
-        "							                                set @amort=isnull(@nabavna-@popravek-@OstVredOs-@zpopnabavna,0)  " & vbCrLf & _
+        "							                                set @amort=isnull(@znabavna-@popravek-@OstVredOs-@zpopnabavna,0)  " & vbCrLf & _
         "						" & vbCrLf & _
         "						                                if ABS(@popravekoslab+@zpopnabavnaoslab+round(isnull(@znabavnaoslab * @stopnja/1200 * @Faktor*@Aktivno,0),2)) < ABS(@znabavnaoslab)  " & vbCrLf & _
         "							                                set @amortoslab=round(isnull(@znabavnaoslab * @stopnja/1200 * @Faktor*@Aktivno,0),2)   " & vbCrLf & _
@@ -610,7 +610,7 @@ Partial Module MFunkcijeOS
                     _HDaBase._ExecuteStoredProcedure()
                 End If
 
-                _HDaBase._sSQL = "SELECT count(*) FROM sys.indexes WHERE object_id = OBJECT_ID(N'[dbo].[zgodovinadi]') AND name = N'sifraos'"
+                _HDaBase._sSQL = "SELECT count(*) FROM sys.indexes WHERE object_id = OBJECT_ID(N'[dbo].[zgodovinadi]') AND name = N'sifradi'"
                 iSt = _HDaBase._Izvedi_Sql
                 If iSt > 0 Then
                     _HDaBase._sSQL = "DROP INDEX [sifradi] ON [dbo].[zgodovinadi] WITH ( ONLINE = OFF )"
@@ -739,6 +739,7 @@ Partial Module MFunkcijeOS
 
             Try
                 _HDaBase._sSQL = "CREATE NONCLUSTERED INDEX [sifraos] ON [dbo].[ZgodovinaOS] ([SifraOS] Asc) WITH (PAD_INDEX  = OFF, STATISTICS_NORECOMPUTE  = OFF, SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF, ALLOW_ROW_LOCKS  = ON, ALLOW_PAGE_LOCKS  = ON) ON [PRIMARY]"
+                _HDaBase._ExecuteStoredProcedure()
             Catch ex As Exception
                 MessageBox.Show(ex.Message, _gsUporabnik)
             End Try
@@ -754,6 +755,7 @@ Partial Module MFunkcijeOS
 
             Try
                 _HDaBase._sSQL = "CREATE NONCLUSTERED INDEX [sifradi] ON [dbo].[Zgodovinadi] ([Sifradi] Asc) WITH (PAD_INDEX  = OFF, STATISTICS_NORECOMPUTE  = OFF, SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF, ALLOW_ROW_LOCKS  = ON, ALLOW_PAGE_LOCKS  = ON) ON [PRIMARY]"
+                _HDaBase._ExecuteStoredProcedure()
             Catch ex As Exception
                 MessageBox.Show(ex.Message, _gsUporabnik)
             End Try
