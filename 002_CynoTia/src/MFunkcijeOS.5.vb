@@ -11,6 +11,7 @@ Partial Module MFunkcijeOS
         Dim OID As KnjSplosna
         Dim objPosodobi As New PocakajTekst
         Dim objTabele As New DataTable
+        Dim bBeriOK As Boolean = True
         OID = New KnjSplosna
         OID._sTabelaDic = "UVOZI_IZ_MDB"
         objPosodobi._objTrak.Minimum = 0
@@ -32,6 +33,8 @@ Partial Module MFunkcijeOS
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik)
+                    bBeriOK = False
+                    MDBConnection.Clear()
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -39,8 +42,11 @@ Partial Module MFunkcijeOS
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
-                    objPisi._sSQL = "delete from amskupine"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then
+                        objPisi._sSQL = "delete from amskupine"
+                        objPisi._ExecuteStoredProcedure()
+                    End If
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [amskupine] ([SifraAM], [OpisAM], [Stopnja],[KontoB],[KontoD]) " & _
@@ -65,7 +71,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from grupeos"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -74,7 +80,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from grupeos"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT [grupeos]  ([SifraGR],[OpisGR]) " & _
@@ -95,7 +102,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from grupes1"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -104,7 +111,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from grupes1"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [grupes1]  ([Sifra],[Naziv]) " & _
@@ -126,7 +134,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from kjedi"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -135,7 +143,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from kjedi"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [kjedi] ([SifraDI],[SifraSM],[SifraNH],[Tip],[Datum],[Kosi]) " & _
@@ -182,7 +191,7 @@ Partial Module MFunkcijeOS
                                 objCom._sSQL = "select * from " & objVrstica("TABLE_NAME").ToString
                                 objCom._FillDataTable(MDBConnection)
                             Catch ex As Exception
-                                MessageBox.Show(ex.Message, _gsUporabnik)
+                                MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                             End Try
                         End Using
                         Using objPisi As HDABase = New HDABase("P", 120)
@@ -217,7 +226,8 @@ Partial Module MFunkcijeOS
                         Using objPisi As HDABase = New HDABase("P", 120)
                             Try
                                 objPisi._sSQL = "delete from [" & objVrstica("TABLE_NAME").ToString & "] "
-                                objPisi._ExecuteStoredProcedure()
+                                If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                                bBeriOK = True
                                 For Each objVrstica2 As DataRow In MDBConnection.Rows
                                     objPisi._sSQL = "INSERT INTO [" & objVrstica("TABLE_NAME").ToString & "] ([Konto],[Naziv],[Tip],[Nacin],[Prenos],[DDV],[Deviza]) " & _
                                     " VALUES(" & _
@@ -247,7 +257,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from kontoamort"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -256,7 +266,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from kontoamort"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [KontoAmort]  ([konto],[kontoAM],[KontoPopNab]) " & _
@@ -279,7 +290,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from nacinkonta"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -288,7 +299,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from nacinkonta"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [nacinkonta] ([Nacin],[Opis])  " & _
@@ -310,7 +322,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from nahajalisca"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -319,7 +331,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from nahajalisca"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [nahajalisca] ([SifraNH],[OpisNH],[StrMes]) " & _
@@ -342,7 +355,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from obrdi"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -351,7 +364,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from obrdi"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [obrdi]  ([Leto],[SifraDI],[Amort1],[Amort2],[Amort3],[Amort4],[Amort5],[Amort6],[Amort7],[Amort8]," & _
@@ -399,7 +413,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from obros"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -408,7 +422,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from obros"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [obros]  ([Leto],[SifraOS],[Amort1],[Amort2],[Amort3],[Amort4],[Amort5],[Amort6]," & _
@@ -444,7 +459,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from proginf"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -453,7 +468,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from proginf"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [proginf] ([Sifra],[Naziv1],[Naziv2],[Naslov],[Posta],[Kraj],[DUR],[Davcna]," & _
@@ -496,7 +512,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from registerdi"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -505,7 +521,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from registerdi"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [RegisterDI] ([SifraDI],[NazivDI1],[NazivDI2],[DatPridob],[DatAktiv],[Proizvajalec]" & _
@@ -543,7 +560,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from registeros"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -553,7 +570,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from registeros"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
@@ -603,7 +621,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from sektor"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -612,7 +630,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from sektor"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [SEKTOR]([Sifra],[Naziv]) VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Sifra.ToString) & "'," & _
@@ -639,7 +658,7 @@ Partial Module MFunkcijeOS
                         objCom._sSQL = "select * from stranke"
                         objCom._FillDataTable(MDBConnection)
                     Catch ex As Exception
-                        MessageBox.Show(ex.Message, _gsUporabnik)
+                        MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                     End Try
                 End Using
                 objPosodobi._objTrak.Value = 0
@@ -648,7 +667,8 @@ Partial Module MFunkcijeOS
                     Try
                         'ziherknet vse iz poprec. tabel
                         objPisi._sSQL = "delete from stranke"
-                        objPisi._ExecuteStoredProcedure()
+                        If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                        bBeriOK = True
                         For Each objVrstica As DataRow In MDBConnection.Rows
                             objPisi._sSQL = "INSERT INTO [Stranke] ([SIFRA],[PLACNIK],[NAZIV1],[naziv2],[Naslov],[POSTA],[KRAJ]," & _
                            "[RACUN],[Sklic],[Valuta],[Telefon],[Fax],[ProcRabata],[Dejavnost],[Skupina],[Opombe]," & _
@@ -657,9 +677,9 @@ Partial Module MFunkcijeOS
                            "[DZapPog],[Banka],[Aktivna],[Tipodpr],[NacinPlaci],[Rabat2],[TipStrank],[SifBan]," & _
                             "[VrstaPosla],[Sektor],[Opombe1],[Opombe2],[SaldoOdp]) " & _
                             "VALUES('" & _VrniSQLNiz(objVrstica!SIFRA.ToString) & "','" & _VrniSQLNiz(objVrstica!PLACNIK.ToString) & "','" & _
-                               objVrstica!NAZIV1.ToString.Replace("""", " ").Replace("'", " ") & "','" & objVrstica!naziv2.ToString.Replace("""", " ").Replace("'", " ") & "','" & _
-                               objVrstica!Naslov.ToString.Replace("""", " ").Replace("'", " ") & "','" & _VrniSQLNiz(objVrstica!POSTA.ToString) & "','" & _
-                               objVrstica!KRAJ.ToString.Replace("""", " ").Replace("'", " ") & "','" & _VrniSQLNiz(objVrstica!RACUN.ToString) & "','" & _
+                               _VrniSQLNiz(objVrstica!NAZIV1.ToString) & "','" & _VrniSQLNiz(objVrstica!naziv2.ToString) & "','" & _
+                               _VrniSQLNiz(objVrstica!Naslov.ToString) & "','" & _VrniSQLNiz(objVrstica!POSTA.ToString) & "','" & _
+                               _VrniSQLNiz(objVrstica!KRAJ.ToString) & "','" & _VrniSQLNiz(objVrstica!RACUN.ToString) & "','" & _
                                _VrniSQLNiz(objVrstica!Sklic.ToString) & "'," & JeNul(objVrstica!Valuta, 0) & "," & _
                                 "'" & _VrniSQLNiz(objVrstica!Telefon.ToString) & "'," & _
                                 "'" & _VrniSQLNiz(objVrstica!Fax.ToString) & "'," & _
@@ -713,7 +733,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from stroskovnamesta"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -722,7 +742,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from stroskovnamesta"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [StroskovnaMesta] ([SifraSM],[OpisSM]) " & _
@@ -744,7 +765,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from tip"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -753,7 +774,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from tip"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [Tip] ([Tip],[Naziv],[Nacin]) " & _
@@ -776,7 +798,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from tipcene"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -785,7 +807,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from tipcene"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [TIPCENE] ([TipCene],[Opis],[Tip]) " & _
                         "VALUES(" & _
@@ -807,7 +830,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from tipkonta"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -816,7 +839,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from tipkonta"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [TIPKONTA] ([Tip],[Opis])  " & _
@@ -839,7 +863,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from tipstrank"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -848,7 +872,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from tipstrank"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [TIPSTRANK] ([Sifra],[Naziv])  " & _
@@ -878,7 +903,7 @@ Partial Module MFunkcijeOS
                         objCom._sSQL = "select * from uporabnik"
                         objCom._FillDataTable(MDBConnection)
                     Catch ex As Exception
-                        MessageBox.Show(ex.Message, _gsUporabnik)
+                        MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                     End Try
                 End Using
                 objPosodobi._objTrak.Value = 0
@@ -887,7 +912,8 @@ Partial Module MFunkcijeOS
                     Try
                         'ziherknet vse iz poprec. tabel
                         objPisi._sSQL = "delete from uporabnik"
-                        objPisi._ExecuteStoredProcedure()
+                        If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                        bBeriOK = True
 
                         For Each objVrstica As DataRow In MDBConnection.Rows
                             objPisi._sSQL = "INSERT INTO [Uporabnik] ([Uporabnik],[User],[Password],[Naziv],[Prijavljen],[Skupina]) " & _
@@ -914,7 +940,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from VRSTADAVKA"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -923,7 +949,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from VRSTADAVKA"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [VRSTADAVKA] ([Vrsta],[Opis])  " & _
@@ -946,7 +973,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from zgodovinadi"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -955,7 +982,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from zgodovinadi"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [ZgodovinaDI] ([SifraDI],[DatSpremembe],[Opis],[Tip],[Kosi],[Nabavna],[PopNabavna]," & _
@@ -984,7 +1012,7 @@ Partial Module MFunkcijeOS
                     objCom._sSQL = "select * from zgodovinaos"
                     objCom._FillDataTable(MDBConnection)
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, _gsUporabnik)
+                    MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
@@ -993,7 +1021,8 @@ Partial Module MFunkcijeOS
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from zgodovinaos"
-                    objPisi._ExecuteStoredProcedure()
+                    If bBeriOK Then objPisi._ExecuteStoredProcedure()
+                    bBeriOK = True
 
                     For Each objVrstica As DataRow In MDBConnection.Rows
                         objPisi._sSQL = "INSERT INTO [ZgodovinaOS] ([SifraOS],[DatSpremembe],[Opis],[Tip],[Nabavna],[PopNabavna]," & _
