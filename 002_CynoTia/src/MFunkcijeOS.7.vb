@@ -339,6 +339,12 @@ Partial Module MFunkcijeOS
                 _SQL._ExecuteStoredProcedure()
             End Using
 
+            Dim nPopraviti As Decimal
+            Using _SQL As New HDABase("P", 120)
+                _SQL._sSQL = "select count(*) from zgodovinaos z left join registeros r on z.sifraos=r.sifraos where stopnja>=100 and year(datspremembe)=" & _gsLetoGK &
+                " and tip='Z' and year(dataktiv)=" & AppVars._gsLetoGK & " and popnabavna<>0 "
+                nPopraviti = JeNul(_SQL._Izvedi_Sql(), 0)
+            End Using
             Using _SQL As New HDABase("P", 120)
                 ' For assets with a depreciation rate of 100 or more that were activated in the
                 ' current year, this zeroes popnabavna in that year's history rows of tip 'Z'. The
@@ -348,12 +354,7 @@ Partial Module MFunkcijeOS
                 " and tip='Z' and year(dataktiv)=" & AppVars._gsLetoGK & " and popnabavna<>0 "
                 _SQL._ExecuteStoredProcedure()
             End Using
-            Using _SQL As New HDABase("P", 120)
-                _SQL._sSQL = "select count(*) from zgodovinaos z left join registeros r on z.sifraos=r.sifraos where stopnja>=100 and year(datspremembe)=" & _gsLetoGK &
-                " and tip='Z' and year(dataktiv)=" & AppVars._gsLetoGK & " and popnabavna<>0 "
-                nJePolje = JeNul(_SQL._Izvedi_Sql(), 0)
-            End Using
-            If nJePolje > 0 Then
+            If nPopraviti > 0 Then
                 Call _MojMsg("POZOR! Šifram, ki imajo stopjo AM  100% in so bile nabavljene letos bom popravil zapis začetnem stanju in vpisal amortizacijo v mesec nabave.", "POZOR!", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, "", "")
                 Using _SQL As New HDABase("P", 120)
                     _SQL._sSQL = "update zgodovinaos set popnabavna=0 from registeros r where " &
