@@ -72,8 +72,8 @@ Partial Module MFunkcijeOS
                           "select s.sifraos,'" & _gsLetoGK & "1231' as datspremembe,'Končna vrednost' as opis, 'K' as tip," & _
                               "s.nabavna, (isnull(amort,0) +isnull(z.PopNabavna,0)-isnull(D.PopNabavna,0)) as popnabavna, " & _
                                 "'001' as uporabnik,s.strmes," & _
-                                  "z.nabavnaoslab+isnull(l.nabavna,0) as nabavnaoslab,z.popnabavnaoslab+isnull(l.popnabavna,0)+isnull(o.amort_oslab,0) as popnabavnaoslab, " & _
-                                  "z.nabavnaokrep+isnull(p.nabavna,0) as nabavnaokrep,z.popnabavnaokrep+isnull(p.popnabavna,0)+isnull(o.amort_okrep,0) as popnabavnaokrep," & _
+                                  "isnull(z.nabavnaoslab,0)+isnull(l.nabavna,0) as nabavnaoslab,isnull(z.popnabavnaoslab,0)+isnull(l.popnabavna,0)+isnull(o.amort_oslab,0) as popnabavnaoslab, " & _
+                                  "isnull(z.nabavnaokrep,0)+isnull(p.nabavna,0) as nabavnaokrep,isnull(z.popnabavnaokrep,0)+isnull(p.popnabavna,0)+isnull(o.amort_okrep,0) as popnabavnaokrep," & _
                                   "0 as procentprevred, 0 as obdkonecam,0 as letokonecam,s.stopnja,s.konto,s.amskupina,s.grupaos,s.nahajalisce,s.kolicina," & _
                                   "'' as izvajalec, 0 as nadgradnja, '' as racunNadgradnja " & _
                           "from " & _
@@ -101,8 +101,8 @@ Partial Module MFunkcijeOS
                           "select s.sifraos,'" & _gsLetoGK + 1 & "0101' as datspremembe,'Začetna vrednost' as opis, 'Z' as tip," & _
                               "s.nabavna, (isnull(amort,0) +isnull(z.PopNabavna,0)-isnull(D.PopNabavna,0)) as popnabavna, " & _
                                 "'001' as uporabnik,s.strmes," & _
-                                  "z.nabavnaoslab+isnull(l.nabavna,0) as nabavnaoslab,z.popnabavnaoslab+isnull(l.popnabavna,0)+isnull(o.amort_oslab,0) as popnabavnaoslab, " & _
-                                  "z.nabavnaokrep+isnull(p.nabavna,0) as nabavnaokrep,z.popnabavnaokrep+isnull(p.popnabavna,0)+isnull(o.amort_okrep,0) as popnabavnaokrep," & _
+                                  "isnull(z.nabavnaoslab,0)+isnull(l.nabavna,0) as nabavnaoslab,isnull(z.popnabavnaoslab,0)+isnull(l.popnabavna,0)+isnull(o.amort_oslab,0) as popnabavnaoslab, " & _
+                                  "isnull(z.nabavnaokrep,0)+isnull(p.nabavna,0) as nabavnaokrep,isnull(z.popnabavnaokrep,0)+isnull(p.popnabavna,0)+isnull(o.amort_okrep,0) as popnabavnaokrep," & _
                                   "0 as procentprevred, 0 as obdkonecam,0 as letokonecam,s.stopnja,s.konto,s.amskupina,s.grupaos,s.nahajalisce,s.kolicina," & _
                                   "'' as Izvajalec, 0 as Nadgradnja, '' as RacunNadgradnja  " & _
                           "from " & _
