@@ -26,10 +26,10 @@ Public Class MyFormat
                     ' vrni privzeto obliko za to vrsto podatka
                     Str = DirectCast(arg, IFormattable).ToString(Str, provider)
                     Return Str
-                ElseIf InStr(UCase(theformat), "@") >= 0 Then
+                ElseIf InStr(UCase(theformat), "@") > 0 Then
                     ' vrni formatirano vrednost (ki je v vnosnem polju zapolnjena samo z enakim stevilom cifer)
                     Dim sSource As String = theformat
-                    Dim sInsert As String = arg.ToString()
+                    Dim sInsert As String = If(arg Is Nothing, "", arg.ToString())
                     Dim i As Integer
                     Dim lSkokov As Integer = 0
                     ' Each @ takes the next digit of the value, and separators are counted in
@@ -47,6 +47,9 @@ Public Class MyFormat
                     sSource = Replace(sSource, "@", " ")
                     Str = sSource.Trim
                     Return Str
+                Else
+                    ' Other arguments without a template keep their own text.
+                    Return String.Format("{0}", arg)
                 End If
             ElseIf arg Is Nothing Then
                 Str = ""
