@@ -14,6 +14,7 @@ Module Nadgradi
         Dim _sSifraN As String = ""
         Dim _sTimeStamp As String = Format(Now, "HHmmss")
         Dim _sUniqueName As String = ""
+        Dim _OBJPrimerjava As NadgradiPrimerjava = Nothing
 
         Try
             Using _objHDABaseClass As New HDABase("P", 120)
@@ -117,7 +118,7 @@ Module Nadgradi
                                             _ObjHDABaseClass._ExecuteStoredProcedure()
                                         End Using
 
-                                        Dim _OBJPrimerjava As New NadgradiPrimerjava
+                                        _OBJPrimerjava = New NadgradiPrimerjava
                                         _OBJPrimerjava._objTBLogFile2.Text = "Začetek nalaganja: " & _PretvoriVSlovenskiDatum(Now, True) & vbNewLine
                                         _OBJPrimerjava._objTBLogFile2.Select(_OBJPrimerjava._objTBLogFile2.TextLength - 1, 0)
                                         _OBJPrimerjava._objTBLogFile2.ScrollToCaret()
@@ -217,10 +218,12 @@ Module Nadgradi
                 _MojMsg("NAPAKA PRI KONTROLI AVTOMATSKE NADGRADNJE!" & vbNewLine & vbNewLine & "NI INTERNETNE POVEZAVE!!!", "NAPAKA", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, "NI INTERNETNE POVEZAVE", "")
             Else
                 _MojMsg("NAPAKA PRI KONTROLI AVTOMATSKE NADGRADNJE!", "NAPAKA", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, "", "")
-                Using _ObjHDABaseClass As New HDABase("O", "EXCHANGE", 120)
-                    _ObjHDABaseClass._sSQL = "Update NADGRADI SET SPOROCILO_LOG='" & _PADR("NAPAKA KONTROLE AVTOMATSKE NADGRADNJE: " & ex.Message, 254, " "c) & "' WHERE SIFRA='" & _sSifraN & "' AND TIP_BAZE='" & _objDTNadgradi.Rows(0).Item("tip_Baze") & "' AND UPORABNIK='" & _gsUporabnik & "'"
-                    _ObjHDABaseClass._ExecuteStoredProcedure()
-                End Using
+                If _objDTNadgradi.Rows.Count > 0 Then
+                    Using _ObjHDABaseClass As New HDABase("O", "EXCHANGE", 120)
+                        _ObjHDABaseClass._sSQL = "Update NADGRADI SET SPOROCILO_LOG='" & _VrniSQLNiz(_PADR("NAPAKA KONTROLE AVTOMATSKE NADGRADNJE: " & ex.Message, 254, " "c)) & "' WHERE SIFRA='" & _sSifraN & "' AND TIP_BAZE='" & _objDTNadgradi.Rows(0).Item("tip_Baze") & "' AND UPORABNIK='" & _gsUporabnik & "'"
+                        _ObjHDABaseClass._ExecuteStoredProcedure()
+                    End Using
+                End If
             End If
         Finally
             _objDTNadgradiLoc.Dispose()
@@ -229,6 +232,11 @@ Module Nadgradi
             _objDTAplikacije = Nothing
             _objDTNadgradi.Dispose()
             _objDTNadgradi = Nothing
+            If _OBJPrimerjava IsNot Nothing Then
+                _OBJPrimerjava.Close()
+                _OBJPrimerjava.Dispose()
+                _OBJPrimerjava = Nothing
+            End If
         End Try
 
     End Sub
@@ -324,7 +332,7 @@ Module Nadgradi
                                 End If
                             End If
                             Dim _Data As Byte() = _ObjHDABaseClass._objDataReader(0)
-                            My.Computer.FileSystem.WriteAllBytes(Application.StartupPath & "\" & _ObjHDABaseClass._objDataReader(2).ToString, _Data, True)
+                            My.Computer.FileSystem.WriteAllBytes(Application.StartupPath & "\" & _ObjHDABaseClass._objDataReader(2).ToString, _Data, False)
                             File.SetLastWriteTime(Application.StartupPath & "\" & _ObjHDABaseClass._objDataReader(2).ToString, _ObjHDABaseClass._objDataReader(1))
                         End If
                     Loop
