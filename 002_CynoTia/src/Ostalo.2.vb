@@ -20,7 +20,6 @@ Partial Module Ostalo
     ''' </summary>
     Public Function _VrniSQLKartic(ByVal _objFrm As Object, ByVal sWhere As String, Optional ByVal _sSifraBlaga As String = "", Optional ByVal _sImeDica As String = "", Optional ByVal _sStaraBaza As String = "", Optional ByVal _bMaterialne As Boolean = False, Optional ByVal _bVse As Boolean = False) As String
         Dim sSqlPogoj As String = ""
-        Dim _objSpl As New Splosna
         Dim _bHlp As Boolean
         Dim _sSQLunionOStale As String
         Dim _sSQLhelp As String
@@ -258,7 +257,7 @@ Partial Module Ostalo
                         & " INNER JOIN glracprej" & AppVars._gsUporabnik & " ON a.stevilka=glracprej" & AppVars._gsUporabnik & ".stevilka) ON blago.sifrablaga=a.sifrablaga" _
                         & " WHERE A.SIFRABLAGA='" & Replace(mDic._VAR("sifrablaga", _objFrm, Nothing) & "", "'", "''") & "'" _
                         & " GROUP BY blago.SIFRABLAGA,a.DATUM,a.tipakcije, " _
-                        & " a.STEVILKA,a.zap_st,a.SKLAD1,a.NABCENA, a.PRODCENA, a.VREDNOST,glracprej" & AppVars._gsUporabnik & ".naziv1,blago.NAZIV,glracprej" & AppVars._gsUporabnik & ".stranka , a.kolicina, a.popust, rabat1, rabat2, grupA, DOKUMENT"
+                        & " a.STEVILKA,a.zap_st,a.SKLAD1,a.NABCENA, a.PRODCENA, a.VREDNOST,glracprej" & AppVars._gsUporabnik & ".naziv1,blago.NAZIV,glracprej" & AppVars._gsUporabnik & ".stranka , a.kolicina, a.popust, rabat1, rabat2, grupA, DOKUMENT, oznakadok"
 
             End If
 
