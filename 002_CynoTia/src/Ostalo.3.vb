@@ -16,7 +16,7 @@ Partial Module Ostalo
         Dim _sBazaBU As String = ""
         ' Every query below puts the code between single quotes. Doubling each quote keeps a code
         ' that contains an apostrophe from ending the SQL literal early. Without this, such a code
-        ' would make the query fail, and the Catch would then return True.
+        ' would make the query fail, and the Catch would then return False.
         Dim _sSifraSql As String = Replace(_sSifra, "'", "''")
         Try
 
@@ -419,7 +419,7 @@ Partial Module Ostalo
                 If _sBazaBU <> "" And _bVrni = True Then
                     ' The ledger target is _sBazaBU followed by the third and fourth ';'-separated
                     ' parts of _gsBaza. _gsBaza must have at least four parts. With fewer,
-                    ' Split(...)(3) throws, the Catch below logs it, and the function returns True
+                    ' Split(...)(3) throws, the Catch below logs it, and the function returns False
                     ' without the ledger check.
                     _gsCilj = _sBazaBU + ";" + Split(_gsBaza, ";")(2) + ";" + Split(_gsBaza, ";")(3)
                     ' Order kept here: _gsCilj is set, then _ZapriConnectionBaza runs, and only
@@ -451,15 +451,15 @@ Partial Module Ostalo
                 _MojMsg(_Prevedi("Šifre ") & _sSifra & _Prevedi(" ne smeš brisati, ker ima promet!"), "Opozorilo!", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1, _sSifra, "")
             End If
         Catch ex As Exception
-            ' Exceptions are logged and never rethrown. The caller gets whatever _bVrni held when
-            ' the failure happened, and no warning is shown. A failure before any table reports
-            ' rows therefore returns True, the same as "no use found".
+            ' Exceptions are logged and never rethrown. The caller gets False, and no warning is
+            ' shown. A failure therefore returns False, the same as "use found", because the
+            ' checks could not be completed.
             _HisLog(ex.Message + "/" + ex.ToString, False)
+            _bVrni = False
         Finally
 
         End Try
-        ' True means no use was found in the tables checked, or an exception occurred before any
-        ' table reported rows.
+        ' True means no use was found in the tables checked and no exception occurred.
         Return _bVrni
     End Function
 
