@@ -302,8 +302,7 @@ INSERT INTO DRZAVE (SIFRA, NAZIV) VALUES
     ('HR', 'Hrvaška'),
     ('IT', 'Italija')
 GO
--- SIF_OVOJNIC: envelope and label sheets (Ostalo._Tiskanje_Ovojnica); the code goes unquoted into
--- GLOBNAST, so it is numeric.
+-- SIF_OVOJNIC: envelope and label sheets (Ostalo._Tiskanje_Ovojnica).
 IF OBJECT_ID('SIF_OVOJNIC') IS NULL
 CREATE TABLE SIF_OVOJNIC (SIFRA nvarchar(3) NOT NULL PRIMARY KEY, NAZIV nvarchar(60), JEETIKETA bit, SIRINA_ETIKETE decimal(9,1), VISINA_ETIKETE decimal(9,1),
     ZGORNJIROB_ETIKETE decimal(9,1), SPODNJIROB_ETIKETE decimal(9,1), LEVIROB_ETIKETE decimal(9,1), DESNIROB_ETIKETE decimal(9,1),

@@ -226,8 +226,8 @@ INSERT INTO KARTICE (TIP, ZAPST, DATAFIELD, OPIS, WIDTH, ALIGNMENT, NUMBERFORMAT
     ('F3_KarticaBlago', 14, 'POPUST', 'Popust', 60, 1, '###,##0.00')
 GO
 -- TISK_OVOJNICA: the envelope and label form (Ostalo._Tiskanje_Ovojnica). Offsets in millimetres go
--- unquoted into GLOBNAST, so they are whole numbers without grouping. So does the envelope code, so
--- SIF_OVOJNIC's codes are plain numbers and its field has no length, which HiText would pad them to.
+-- unquoted into GLOBNAST, so they are whole numbers without grouping. The envelope code field has no
+-- length, which HiText would pad SIF_OVOJNIC's plain codes to.
 EXEC _NovaTabelaSlovarja 'TISK_OVOJNICA'
 GO
 IF NOT EXISTS (SELECT * FROM TISK_OVOJNICA WHERE TIP = 'P_Forma')

@@ -122,13 +122,13 @@ Partial Module Ostalo
                 _objForm.ShowDialog()
 
                 If _objForm.Tag = "Tiskaj" Then
-                    ' All five values are validated while this batch is built. If one fails, the
+                    ' The numeric values are validated while this batch is built. If one fails, the
                     ' exception reaches the Catch before any update runs, so nothing is saved and
                     ' nothing is printed.
                     _sSqlVar = "update globnast set vrednost=" & _Ovojnica_SqlStevilo(mDic._VAR("TISK_OVOJ_LEFTX", _objForm, Nothing)) & _
                     "  where upper(spremenljivka)='TISK_OVOJ_LEFTX';update globnast set vrednost=" & _Ovojnica_SqlStevilo(mDic._VAR("TISK_OVOJ_TOPY", _objForm, Nothing)) & _
                     "  where upper(spremenljivka)='TISK_OVOJ_TOPY';update globnast set vrednost=" & _Ovojnica_SqlStevilo(mDic._VAR("TISK_OVOJ_FONTH", _objForm, Nothing)) & _
-                    "  where upper(spremenljivka)='TISK_OVOJ_FONTH';update globnast set vrednost=" & _Ovojnica_SqlStevilo(mDic._VAR("TISK_OVOJ_SIFRA", _objForm, Nothing)) & _
+                    "  where upper(spremenljivka)='TISK_OVOJ_FONTH';update globnast set vrednost='" & Replace(Convert.ToString(mDic._VAR("TISK_OVOJ_SIFRA", _objForm, Nothing)), "'", "''") & "'" & _
                     "  where upper(spremenljivka)='TISK_OVOJ_SIFRA';update globnast set vrednost=" & _
                     IIf(mDic._VrniVred_ChekBox(0, "P_CheckBox1", _objForm), 1, 0) & "  where upper(spremenljivka)='TISK_OVOJ_LANDSCAPE';"
                     Using _oDB As New HDABase("P")
@@ -206,6 +206,9 @@ Partial Module Ostalo
         Finally
             _objText = Nothing
             _objCheck = Nothing
+            If _objForm IsNot Nothing Then
+                _objForm.Dispose()
+            End If
         End Try
     End Sub
 
