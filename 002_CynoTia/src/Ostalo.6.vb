@@ -185,7 +185,7 @@ Optional ByVal _sTerminPar As String = "", Optional ByVal _sNarociloMPar As Stri
                     End If
                 Else
                     If Mid(sStevTmp, 5, 1) = "K" Then
-                        _sOpis = "Auftragsbestaetigung: " & sStevTmp & " von der Bestellung: " & sNarocilo & "."
+                        _sOpis = "Auftragsbestaetigung:"
                     ElseIf Mid(sStevTmp, 5, 1) = "A" Then
                         _sOpis = "Lieferschein "
                     ElseIf Mid(sStevTmp, 5, 1) = "N" Then
@@ -244,8 +244,8 @@ Optional ByVal _sTerminPar As String = "", Optional ByVal _sNarociloMPar As Stri
                     End If
                 End If
 
-                ' With an empty document number, the placeholders in the closing text are not
-                ' replaced and stay in the mail.
+                ' With an empty document number no lookup is made, and the placeholders are
+                ' filled from the caller's parameters below.
                 If sStevTmp <> "" Then
                     Dim sTerminTmp As String = ""
                     Dim sNarocilo2 As String = ""
@@ -334,15 +334,16 @@ Optional ByVal _sTerminPar As String = "", Optional ByVal _sNarociloMPar As Stri
                         sTKoncnica = Replace(sTKoncnica, "<<STEVILKA>>", sStevTmp2)
                         sTKoncnica = Replace(sTKoncnica, "<<TERMIN>>", sTerminTmp)
                     End If
-                Else
-                    ' Without LIPAR or MIT no lookup is made, and the placeholders are filled only
-                    ' from the caller's parameters.
-                    sTKoncnica = Replace(sTKoncnica, "<<NAROCILOM>>", _sNarociloMPar)
-                    sTKoncnica = Replace(sTKoncnica, "<<NAROCILO1>>", _sNarocilo1Par)
-                    sTKoncnica = Replace(sTKoncnica, "<<NAROCILO2>>", _sNarocilo2Par)
-                    sTKoncnica = Replace(sTKoncnica, "<<STEVILKA>>", _sStevTmpPar)
-                    sTKoncnica = Replace(sTKoncnica, "<<TERMIN>>", _sTerminPar)
                 End If
+            End If
+            ' Placeholders the lookup above did not fill (no LIPAR or MIT, or an empty document
+            ' number) are filled from the caller's parameters. Replace gives Nothing for "".
+            If sTKoncnica <> "" Then
+                sTKoncnica = Replace(sTKoncnica, "<<NAROCILOM>>", _sNarociloMPar)
+                sTKoncnica = Replace(sTKoncnica, "<<NAROCILO1>>", _sNarocilo1Par)
+                sTKoncnica = Replace(sTKoncnica, "<<NAROCILO2>>", _sNarocilo2Par)
+                sTKoncnica = Replace(sTKoncnica, "<<STEVILKA>>", _sStevTmpPar)
+                sTKoncnica = Replace(sTKoncnica, "<<TERMIN>>", _sTerminPar)
             End If
             ' bOffice chooses Office Outlook automation; otherwise the OutlookExpress routine is
             ' called with the same arguments.
