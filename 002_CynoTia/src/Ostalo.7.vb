@@ -126,10 +126,10 @@ Partial Module Ostalo
             If InStr(_sDatoteka, ";") <> 0 Then
                 Dim s As String
                 While InStr(_sDatoteka, ";") <> 0
-                    ' Takes the text before the first ";". After the first pass _sDatoteka is
-                    ' already trimmed, so both InStr positions agree. "a.pdf; ;b.pdf" attaches
+                    ' Takes the text before the first ";". Both lines take the position from the
+                    ' same untrimmed _sDatoteka. "a.pdf; ;b.pdf" attaches
                     ' a.pdf and b.pdf, and the empty middle entry is skipped.
-                    s = Trim(_Left(_sDatoteka, InStr(Trim(_sDatoteka), ";") - 1))
+                    s = Trim(_Left(_sDatoteka, InStr(_sDatoteka, ";") - 1))
                     _sDatoteka = Trim(Microsoft.VisualBasic.Right(_sDatoteka, Len(_sDatoteka) - InStr(_sDatoteka, ";")))
                     If Not s = "" Then
                         Msg.Attachments.Add(s)
@@ -297,7 +297,7 @@ Partial Module Ostalo
             Dim priloga As String = ""
             If InStr(_sDatoteka, ";") <> 0 Then
                 While InStr(_sDatoteka, ";") <> 0
-                    priloga = Trim(_Left(_sDatoteka, InStr(Trim(_sDatoteka), ";") - 1))
+                    priloga = Trim(_Left(_sDatoteka, InStr(_sDatoteka, ";") - 1))
                     _sDatoteka = Trim(Microsoft.VisualBasic.Right(_sDatoteka, Len(_sDatoteka) - InStr(_sDatoteka, ";")))
                     If Not priloga = "" Then
                         mMapi.AddAttachment(priloga)
