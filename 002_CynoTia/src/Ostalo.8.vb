@@ -187,38 +187,41 @@ Partial Module Ostalo
             If objBaza._objDataReader.HasRows Then
                objBaza._objDataReader.Read()
 
-               HiBrowseModul._Print(objGraf, CStr(objBaza._objDataReader("naziv1")), New Font(objFontKrepko, FontStyle.Bold), Color.Black, nLevo, nZgoraj)
-               sBesedilo = CStr(objBaza._objDataReader("naziv1"))
+               HiBrowseModul._Print(objGraf, objBaza._objDataReader("naziv1").ToString(), objFontKrepko, Color.Black, nLevo, nZgoraj)
+               sBesedilo = objBaza._objDataReader("naziv1").ToString()
                ' The height of the first line starts the running offset for the lines below it.
                nVisina = HiBrowseModul._TextHeight(objGraf, sBesedilo, objFontKrepko)
 
                ' The second and third names are joined with no separator and share one line. That
                ' line is skipped when both are blank.
                If Trim(objBaza._objDataReader("naziv2").ToString() & objBaza._objDataReader("naziv3").ToString()) <> "" Then
-                  HiBrowseModul._Print(objGraf, CStr(objBaza._objDataReader("naziv2") & objBaza._objDataReader("naziv3")), New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+                  HiBrowseModul._Print(objGraf, CStr(objBaza._objDataReader("naziv2") & objBaza._objDataReader("naziv3")), objFont, Color.Black, nLevo, nZgoraj + nVisina)
                   sBesedilo = CStr(objBaza._objDataReader("naziv2") & objBaza._objDataReader("naziv3"))
                   nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont)
                End If
 
-               HiBrowseModul._Print(objGraf, CStr(objBaza._objDataReader("naslov")), New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
-               sBesedilo = CStr(objBaza._objDataReader("naslov"))
+               HiBrowseModul._Print(objGraf, objBaza._objDataReader("naslov").ToString(), objFont, Color.Black, nLevo, nZgoraj + nVisina)
+               sBesedilo = objBaza._objDataReader("naslov").ToString()
                ' The address height is added twice, so one empty line is left before the postcode
                ' and town. Example: with a 6 mm first line and 5 mm lines, the postcode line
                ' starts at top plus 6 plus 5 plus 10.
                nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont) * 2
 
-               HiBrowseModul._Print(objGraf, CStr(Trim(CStr(objBaza._objDataReader("posta"))) & " " & objBaza._objDataReader("kraj")), New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+               HiBrowseModul._Print(objGraf, Trim(objBaza._objDataReader("posta").ToString()) & " " & objBaza._objDataReader("kraj").ToString(), objFont, Color.Black, nLevo, nZgoraj + nVisina)
                ' Only the postcode is measured; it uses the same font as the full line, so the
                ' line height is the same.
-               sBesedilo = CStr(objBaza._objDataReader("posta"))
+               sBesedilo = objBaza._objDataReader("posta").ToString()
                nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont)
 
                ' A client with no matching country gives DBNull, whose ToString is empty, so the
                ' country line is left out.
-               If objBaza._objDataReader("nazivdr").ToString() <> "" Then HiBrowseModul._Print(objGraf, objBaza._objDataReader("nazivdr").ToString(), New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+               If objBaza._objDataReader("nazivdr").ToString() <> "" Then HiBrowseModul._Print(objGraf, objBaza._objDataReader("nazivdr").ToString(), objFont, Color.Black, nLevo, nZgoraj + nVisina)
             End If
 
          End Using
+
+         objFontKrepko.Dispose()
+         objFont.Dispose()
 
       End Sub
 
@@ -289,34 +292,37 @@ Partial Module Ostalo
             nLevo = CDbl(AppVars._VARGLOB("TISK_OVOJ_LEFTX", "N", Nothing, False))
             nZgoraj = CDbl(AppVars._VARGLOB("TISK_OVOJ_TOPY", "N", Nothing, False))
          End If
-         ' This fallback also runs in label mode, so a computed position of exactly zero becomes
-         ' 195 or 105.
-         If nLevo = 0 Then nLevo = 195
-         If nZgoraj = 0 Then nZgoraj = 105
+         ' This fallback runs only for envelopes; in label mode a computed position of zero is
+         ' kept.
+         If Not _bJeEtiketa AndAlso nLevo = 0 Then nLevo = 195
+         If Not _bJeEtiketa AndAlso nZgoraj = 0 Then nZgoraj = 105
 
          objGraf = ev.Graphics
          objGraf.PageUnit = GraphicsUnit.Millimeter
 
-         HiBrowseModul._Print(objGraf, _sNaziv, New Font(objFontKrepko, FontStyle.Bold), Color.Black, nLevo, nZgoraj)
+         HiBrowseModul._Print(objGraf, _sNaziv, objFontKrepko, Color.Black, nLevo, nZgoraj)
          sBesedilo = _sNaziv
          nVisina = HiBrowseModul._TextHeight(objGraf, sBesedilo, objFontKrepko)
 
          If _sNaziv2 <> "" Then
             sBesedilo = _sNaziv2
-            HiBrowseModul._Print(objGraf, _sNaziv2, New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+            HiBrowseModul._Print(objGraf, _sNaziv2, objFont, Color.Black, nLevo, nZgoraj + nVisina)
             nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont)
          End If
 
-         HiBrowseModul._Print(objGraf, _sNaslov, New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+         HiBrowseModul._Print(objGraf, _sNaslov, objFont, Color.Black, nLevo, nZgoraj + nVisina)
          sBesedilo = _sNaslov
          nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont) * 2
 
-         HiBrowseModul._Print(objGraf, _sPostaKraj, New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+         HiBrowseModul._Print(objGraf, _sPostaKraj, objFont, Color.Black, nLevo, nZgoraj + nVisina)
          sBesedilo = _sPostaKraj
          nVisina += HiBrowseModul._TextHeight(objGraf, sBesedilo, objFont)
 
-         HiBrowseModul._Print(objGraf, _sDrzava, New Font(objFont, FontStyle.Regular), Color.Black, nLevo, nZgoraj + nVisina)
+         HiBrowseModul._Print(objGraf, _sDrzava, objFont, Color.Black, nLevo, nZgoraj + nVisina)
          sBesedilo = _sDrzava
+
+         objFontKrepko.Dispose()
+         objFont.Dispose()
 
       End Sub
 
