@@ -220,6 +220,7 @@ Partial Module Ostalo
             End If
 
         Finally
+            _objConnBazaSQLTest.Dispose()
             _objConnBazaSQLTest = Nothing
         End Try
         Return _bConnectionBaza
@@ -463,6 +464,9 @@ Partial Module Ostalo
             _objFrmGrid.Dispose()
             _objFrmGrid.Close()
             _objFrmGrid = Nothing
+            If Not _objFrmPogoji Is Nothing Then
+                _objFrmPogoji.Dispose()
+            End If
         End Try
 
     End Sub
