@@ -51,8 +51,9 @@ Partial Public Class SifrantF3Parcialno
                     ' BY naziv (36 chars, ORDER at 23), 36 - 23 + 1 = 14 chars gives ORDER BY
                     ' naziv.
                     If InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) <> 0 Then _sOrderBy = _Right(_objSifrantF3._sSql, Len(_objSifrantF3._sSql) - InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) + 1)
-                    ' Cutting at WHERE also drops any ORDER BY after it; that text is kept only in
-                    ' _sOrderBy.
+                    If InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) <> 0 Then _objSifrantF3._sSql = _Left(_objSifrantF3._sSql, InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) - 1)
+                    ' ORDER BY is cut off first and kept only in _sOrderBy; cutting at WHERE
+                    ' then drops the old condition.
                     If InStr(UCase(_objSifrantF3._sSql), "WHERE", CompareMethod.Binary) <> 0 Then _objSifrantF3._sSql = _Left(_objSifrantF3._sSql, InStr(UCase(_objSifrantF3._sSql), "WHERE", CompareMethod.Binary) - 1)
                     If InStr(UCase(_objSifrantF3._sSql), "where", CompareMethod.Binary) <> 0 Then _objSifrantF3._sSql = _Left(_objSifrantF3._sSql, InStr(UCase(_objSifrantF3._sSql), "where", CompareMethod.Binary) - 1)
                     ' The subquery refers to b.sifrablaga, so the base query must name the goods
@@ -71,7 +72,7 @@ Partial Public Class SifrantF3Parcialno
                 If UCase(_objSifrantF3._sSifrant) = "BLAGO" And _sOpisTag.ToUpper = "DOKUMENTACIJA" Then
 
 
-                    If _objSifrantF3._objDataGridView.CurrentRow.State <> DataGridViewElementStates.None Then
+                    If _objSifrantF3._objDataGridView.CurrentRow IsNot Nothing AndAlso _objSifrantF3._objDataGridView.CurrentRow.State <> DataGridViewElementStates.None Then
                         _Sifget("DOKUMENTACIJA", "SIFRA", _objSifrantF3, _objSifrantF3._objDataGridView._CurrentRowDR("DOKUMENTACIJA").ToString)
                     Else
                         Call _MojMsg(_Prevedi("Nepravilen zapis!"), "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -195,6 +196,7 @@ Partial Public Class SifrantF3Parcialno
                                                 ' place.
                                                 If Sql.Contains("WHERE") Then Sql = _Left(Sql, InStr(Sql, "WHERE", CompareMethod.Text) - 1)
                                                 If _sDelniPogojDokGlave <> "" Then
+                                                    If InStr(UCase(Sql), "ORDER", CompareMethod.Binary) <> 0 Then Sql = _Left(Sql, InStr(UCase(Sql), "ORDER", CompareMethod.Binary) - 1)
                                                     Sql = Sql & " WHERE  " & _sDelniPogojDokGlave
                                                 End If
 
@@ -215,6 +217,8 @@ Partial Public Class SifrantF3Parcialno
                                             t_Forma.Dispose()
                                             t_Forma = Nothing
                                         Catch ex As Exception
+                                            Call _MojMsg(ex.Message, "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                            If t_Forma IsNot Nothing Then t_Forma.Dispose()
                                         End Try
                                     Else
                                         _objDataGridView.SuspendLayout()
