@@ -265,8 +265,12 @@ Partial Public Class SifrantF3Parcialno
                     Else
                         _sWhere = " WHERE "
                     End If
-                    ' This check always uses charindex, whatever the provider.
-                    _sWhere = _sWhere & "  charindex(tipBLAGA,'" & AppVars._VARGLOB("F3TIPBLAGA", "S").Replace("'", "''") & "')<>0"
+                    ' This check uses charindex on SQL Server and instr on other providers.
+                    If AppVars._gsProvider = "SQL" Then
+                        _sWhere = _sWhere & "  charindex(tipBLAGA,'" & AppVars._VARGLOB("F3TIPBLAGA", "S").Replace("'", "''") & "')<>0"
+                    Else
+                        _sWhere = _sWhere & "  instr('" & AppVars._VARGLOB("F3TIPBLAGA", "S").Replace("'", "''") & "',TIPBLAGA)<>0"
+                    End If
                 End If
                 If CBool(AppVars._VARGLOB("FARMEX", "L")) Then
                     If _sImeDokument = "NALOG" Then
@@ -275,7 +279,7 @@ Partial Public Class SifrantF3Parcialno
                         Else
                             _sWhere = " WHERE "
                         End If
-                        _sWhere &= "  charindex(tipBLAGA,'I')<>0"
+                        _sWhere &= IIf(AppVars._gsProvider = "SQL", "  charindex(tipBLAGA,'I')<>0", "  instr('I',TIPBLAGA)<>0")
                     End If
                 End If
                 If _sImeDokument <> "" Then
@@ -289,7 +293,7 @@ Partial Public Class SifrantF3Parcialno
                             Else
                                 _sWhere = " WHERE "
                             End If
-                            _sWhere &= "  charindex(tipBLAGA,'" & sTipUkrepi & "')<>0"
+                            _sWhere &= IIf(AppVars._gsProvider = "SQL", "  charindex(tipBLAGA,'" & sTipUkrepi & "')<>0", "  instr('" & sTipUkrepi & "',TIPBLAGA)<>0")
                         End If
                     Else
                         ' max() always returns one row. When the document has no entry it returns
@@ -310,7 +314,7 @@ Partial Public Class SifrantF3Parcialno
                             Else
                                 _sWhere = " WHERE "
                             End If
-                            _sWhere &= "  charindex(tipBLAGA,'" & sTipUkrepi.Replace("'", "''") & "')=0"
+                            _sWhere &= IIf(AppVars._gsProvider = "SQL", "  charindex(tipBLAGA,'" & sTipUkrepi.Replace("'", "''") & "')=0", "  instr('" & sTipUkrepi.Replace("'", "''") & "',TIPBLAGA)=0")
                         End If
                     End If
                 End If
