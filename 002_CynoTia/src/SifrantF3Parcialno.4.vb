@@ -97,7 +97,7 @@ Partial Public Class SifrantF3Parcialno
                             End If
                         Next
                         Do While (dr.Read())
-                            Dim _objRichTextBox As New RichTextBox
+                            Using _objRichTextBox As New RichTextBox
                             Dim _sVsebina As String = ""
                             ' Zero means no NAZIV column was found. A NAZIV in the first column
                             ' also takes the unsplit branch below.
@@ -142,12 +142,14 @@ Partial Public Class SifrantF3Parcialno
                                 Next
                                 _objListView.Items.Add(_drLVItem)
                             End If
+                            End Using
                         Loop
                     End If
                     _objListView.Visible = True
                     dr = Nothing
                 End If
             Catch ex As Exception
+                _objListView.Visible = True
                 MessageBox.Show(ex.Message, Application.ProductName)
             End Try
         End Using
