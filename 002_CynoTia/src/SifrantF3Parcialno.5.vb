@@ -96,7 +96,7 @@ Partial Public Class SifrantF3Parcialno
 
 
                     Case 7 'Pogled dokumentacije 
-                        If _objDataGridView.CurrentRow.State <> DataGridViewElementStates.None Then
+                        If _objDataGridView.CurrentRow IsNot Nothing AndAlso _objDataGridView.CurrentRow.State <> DataGridViewElementStates.None Then
                             ' Passes this form rather than the menu item, together with the row's
                             ' DOKUMENTACIJA value.
                             Call _Sifget("DOKUMENTACIJA", "SIFRA", Me, _objDataGridView._CurrentRowDR("DOKUMENTACIJA").ToString(), _
@@ -165,7 +165,7 @@ Partial Public Class SifrantF3Parcialno
                                 ' Keeps the first five characters of the row's value in the sorted
                                 ' column, e.g. "AB1234567" gives "AB123". The value from the last
                                 ' deleted row is written to the search box after the reload.
-                                stxtSifra = _Left(_objDataGridView._GetDataTableRow(dgvR.Index)(_objDataGridView.SortedColumn.DataPropertyName).ToString, 5)
+                                If _objDataGridView.SortedColumn IsNot Nothing Then stxtSifra = _Left(_objDataGridView._GetDataTableRow(dgvR.Index)(_objDataGridView.SortedColumn.DataPropertyName).ToString, 5)
                                 Using cn As New HDABase("P", 120)
                                     ' The article is removed from five tables, each through its
                                     ' own HDABase, one after another. If one statement throws, the
@@ -253,12 +253,16 @@ Partial Public Class SifrantF3Parcialno
 
                         ' Process.Start with only FileName goes through the shell on .NET
                         ' Framework, so the path opens in the program associated with its
-                        ' extension. A path that does not exist throws.
+                        ' extension. A path that does not exist shows the error as a message.
                         If strSliko <> "" Then
 
                             Dim objProces As Process = New Process()
                             objProces.StartInfo.FileName = strSliko
-                            objProces.Start()
+                            Try
+                                objProces.Start()
+                            Catch ex As System.ComponentModel.Win32Exception
+                                Call _MojMsg(ex.Message, "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, "", "")
+                            End Try
 
                             ' Dispose releases only this Process object; the started program keeps
                             ' running.
@@ -368,7 +372,11 @@ Partial Public Class SifrantF3Parcialno
                                         If _sSql.Contains("WHERE") = True Then
                                             da._sSQL = _Left(_sSql, InStr(_sSql, "WHERE", CompareMethod.Text) - 1)
                                         Else
-                                            da._sSQL = _sSql
+                                            If InStr(UCase(_sSql), "ORDER") <> 0 Then
+                                                da._sSQL = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
+                                            Else
+                                                da._sSQL = _sSql
+                                            End If
                                         End If
                                     Else
                                         da._sSQL = "SELECT * FROM " + _sSifrant.ToUpper
@@ -439,7 +447,7 @@ Partial Public Class SifrantF3Parcialno
                                     _objDataGridView.SuspendLayout()
 
                                     Dim SqlPolja As String = ""
-                                    Dim sSQL As String = ""
+                                    Dim sSQL As String = _sSql
                                     SqlPolja = _VrniSqlSelectFormatDataGrid("F3_Stolpec", _sSifrant, Nothing)
 
                                     _sOrderBy = ""
@@ -489,6 +497,8 @@ Partial Public Class SifrantF3Parcialno
                                             Call _VARGLOB("F3TIPBLAGA", "S", str1, False)
                                         End If
                                     End If
+
+                                    _objBindingNavigator.CountItem.Text = " od " & _objDataGridView._SteviloVsehVrstic
 
                                     _objDataGridView.ResumeLayout()
 
