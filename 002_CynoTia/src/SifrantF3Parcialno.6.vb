@@ -377,9 +377,13 @@ Partial Public Class SifrantF3Parcialno
             objContextMenu.Items.Add(objMenuItem)
             AddHandler objMenuItem.Click, AddressOf _DataGridViewCMenuClick
 
-            ' A new menu is attached on each right-click; nothing here removes the handlers of the
-            ' previous one.
+            ' A new menu is attached on each right-click; the previous one is disposed together
+            ' with its items.
+            Dim objPrejsnjiMenu As System.Windows.Forms.ContextMenuStrip = _objDataGridView.ContextMenuStrip
             _objDataGridView.ContextMenuStrip = objContextMenu
+            If objPrejsnjiMenu IsNot Nothing AndAlso objPrejsnjiMenu IsNot objContextMenu Then
+                objPrejsnjiMenu.Dispose()
+            End If
         End If
     End Sub
     Private Sub _objDataGridView_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs)
@@ -500,7 +504,7 @@ Partial Public Class SifrantF3Parcialno
                                 If (_sSql.Contains("WHERE")) Then
                                     _objPodatki._sSQL = SplosneFinP._Left(_sSql, InStr(_sSql, "WHERE", vbTextCompare) - 1)
                                 Else
-                                    _objPodatki._sSQL = _sSql
+                                    _objPodatki._sSQL = If(InStr(UCase(_sSql), "ORDER") <> 0, SplosneFinP._Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1), _sSql)
                                 End If
                             Else
                                 _objPodatki._sSQL = "SELECT * FROM " & _sSifrant.ToUpper
