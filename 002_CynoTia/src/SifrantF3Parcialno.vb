@@ -145,11 +145,11 @@ Partial Public Class SifrantF3Parcialno
             End If
 
         End If
-        ' InStr also matches STRANKE_GP, so for that table a set GPSTRANKEIP replaces the target
-        ' built above with the bare setting value.
+        ' InStr also matches STRANKE_GP, so for that table a target already built above is kept
+        ' and only an empty target takes the bare setting value.
         If InStr(_sSifrantDIC, "STRANKE") > 0 Then
             If _VARGLOB("GPSTRANKEIP", "S", Nothing, False) <> "" Then
-                _gsCilj = _VARGLOB("GPSTRANKEIP", "S", Nothing, False)
+                If _gsCilj = "" Then _gsCilj = _VARGLOB("GPSTRANKEIP", "S", Nothing, False)
                 _objDataGridView._StipBazePod = "C"
             End If
         End If
