@@ -477,6 +477,7 @@ Partial Public Class SifrantF4
                             Else
                                 _NapolniPoljeDR(drBrez, "Y_NAZIV", objRich.Rtf)
                             End If
+                            Continue For
                         End If
 
                     End If
@@ -489,6 +490,7 @@ Partial Public Class SifrantF4
                             sSQL = sSQL & "'" & mDic._VrniSQLNiz(objRich.Rtf) & "'"
 
                             _NapolniPoljeDR(drBrez, "KONEC_MAIL", objRich.Rtf)
+                            Continue For
                         End If
 
                     End If
@@ -1579,6 +1581,11 @@ Partial Public Class SifrantF4
             End If
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message + "/" + ex.ToString, False)
+            If i <> 0 Then
+                mDic._MojMsg(Prevodi._Prevedi("Napaka pri shranjevanju: ") & ex.Message, "Pozor", _
+                          MessageBoxButtons.OK, MessageBoxIcon.Error, _
+                          MessageBoxDefaultButton.Button1, "", "")
+            End If
         Finally
             If i = 0 Then
                 mDic._MojMsg(Prevodi._Prevedi("Zapisa ni ažuriralo!"), "Pozor", _
