@@ -58,6 +58,7 @@ Partial Public Class SifrantF4
             objContextRacuniDGVStrip.Items.Add(objContextPredogledRacunaMenuItem)
             AddHandler objContextPredogledRacunaMenuItem.Click, AddressOf _objRacuniDGVMouseClick
 
+            If _objRacuniDGV.ContextMenuStrip IsNot Nothing Then _objRacuniDGV.ContextMenuStrip.Dispose()
             _objRacuniDGV.ContextMenuStrip = objContextRacuniDGVStrip
         End If
     End Sub
@@ -82,6 +83,7 @@ Partial Public Class SifrantF4
             objContextPredracunDGVStrip.Items.Add(objContextPredogledPreRacunaMenuItem)
             AddHandler objContextPredogledPreRacunaMenuItem.Click, AddressOf _objPredracuniDGVMouseClick
 
+            If _objPredRacuniDGV.ContextMenuStrip IsNot Nothing Then _objPredRacuniDGV.ContextMenuStrip.Dispose()
             _objPredRacuniDGV.ContextMenuStrip = objContextPredracunDGVStrip
         End If
     End Sub
@@ -105,6 +107,7 @@ Partial Public Class SifrantF4
             objContextDobavniceDGVStrip.Items.Add(objContextPredogledDobavniceMenuItem)
             AddHandler objContextPredogledDobavniceMenuItem.Click, AddressOf _objdOBAVNICEDGVMouseClick
 
+            If _objDobavniceDGV.ContextMenuStrip IsNot Nothing Then _objDobavniceDGV.ContextMenuStrip.Dispose()
             _objDobavniceDGV.ContextMenuStrip = objContextDobavniceDGVStrip
         End If
     End Sub
@@ -128,6 +131,7 @@ Partial Public Class SifrantF4
             objContextPonudbeDGVStrip.Items.Add(objContextPredogledPonudbeMenuItem)
             AddHandler objContextPredogledPonudbeMenuItem.Click, AddressOf _objPonudbeDGVMouseClick
 
+            If _objPonudbeDGV.ContextMenuStrip IsNot Nothing Then _objPonudbeDGV.ContextMenuStrip.Dispose()
             _objPonudbeDGV.ContextMenuStrip = objContextPonudbeDGVStrip
         End If
     End Sub
@@ -166,12 +170,13 @@ Partial Public Class SifrantF4
     End Sub
 
     Private Sub _objKontaktiDGV_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _objKontaktiDGV.MouseDown
-        Dim objContextKontaktiDGVStrip As ContextMenuStrip = New ContextMenuStrip()
+        Dim objContextKontaktiDGVStrip As ContextMenuStrip
         Dim objContextModifyKontaktMenuItem As ToolStripMenuItem
 
         ' Tag 1 is a new contact and Tag 2 edits the current one. _objKontaktiDGVMouseClick relies
         ' on these values.
         If (e.Button = System.Windows.Forms.MouseButtons.Right) Then
+            objContextKontaktiDGVStrip = New ContextMenuStrip()
             objContextModifyKontaktMenuItem = New ToolStripMenuItem()
 
             objContextModifyKontaktMenuItem.Name = "Vnos novega kontakta"
@@ -196,7 +201,9 @@ Partial Public Class SifrantF4
             objContextKontaktiDGVStrip.Items.Add(objContextModifyKontaktMenuItem)
             AddHandler objContextModifyKontaktMenuItem.Click, AddressOf _objKontaktiDGVMouseClick
 
+            Dim objStariKontaktiDGVStrip As ContextMenuStrip = _objKontaktiDGV.ContextMenuStrip
             _objKontaktiDGV.ContextMenuStrip = objContextKontaktiDGVStrip
+            If objStariKontaktiDGVStrip IsNot Nothing Then objStariKontaktiDGVStrip.Dispose()
         End If
     End Sub
 
@@ -304,6 +311,7 @@ Partial Public Class SifrantF4
             objContextNormativDGVStrip.Items.Add(objContextModifyNormativiMenuItem)
             AddHandler objContextModifyNormativiMenuItem.Click, AddressOf _objNormativiDGVMouseClick
 
+            If _objNormativiDGV.ContextMenuStrip IsNot Nothing Then _objNormativiDGV.ContextMenuStrip.Dispose()
             _objNormativiDGV.ContextMenuStrip = objContextNormativDGVStrip
         End If
     End Sub
