@@ -37,6 +37,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objNalogDGVMouseClick
 
+            If _objNalogDGV.ContextMenuStrip IsNot Nothing Then _objNalogDGV.ContextMenuStrip.Dispose()
             _objNalogDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -64,6 +65,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objIzdajaMDGVMouseClick
 
+            If _objIzdajaMDGV.ContextMenuStrip IsNot Nothing Then _objIzdajaMDGV.ContextMenuStrip.Dispose()
             _objIzdajaMDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -91,6 +93,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objIzdajaPDGVMouseClick
 
+            If _objIzdajaPDGV.ContextMenuStrip IsNot Nothing Then _objIzdajaPDGV.ContextMenuStrip.Dispose()
             _objIzdajaPDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -118,6 +121,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objPrejemBDGVMouseClick
 
+            If _objPrejemBDGV.ContextMenuStrip IsNot Nothing Then _objPrejemBDGV.ContextMenuStrip.Dispose()
             _objPrejemBDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -145,6 +149,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objPrejemPDGVMouseClick
 
+            If _objPrejemPDGV.ContextMenuStrip IsNot Nothing Then _objPrejemPDGV.ContextMenuStrip.Dispose()
             _objPrejemPDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -172,6 +177,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objPrejemMDGVMouseClick
 
+            If _objPrejemMDGV.ContextMenuStrip IsNot Nothing Then _objPrejemMDGV.ContextMenuStrip.Dispose()
             _objPrejemMDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -191,6 +197,7 @@ Partial Public Class SifrantF4
             ' asked to select text first and the font is left as it is.
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 ' Toggles bold: the style starts from Regular and gets Bold only when the
                 ' selection is not bold now, and italic and underline are copied across. Example:
@@ -227,6 +234,7 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then
@@ -256,6 +264,7 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then _FontStyle = _FontStyle Or Drawing.FontStyle.Italic
@@ -321,6 +330,7 @@ Partial Public Class SifrantF4
         Dim objRTB As RichTextBox
         Dim _FontStyle As FontStyle
         _FontStyle = Drawing.FontStyle.Regular
+        If _objTSCBVelikostFonta.SelectedItem Is Nothing Then Exit Sub
 
         _TInst = Me.Controls.Find("RichTextBox", True)
         If _TInst.Length > 0 Then
@@ -389,6 +399,7 @@ Partial Public Class SifrantF4
         ' being listed twice.
         Dim _InstalledFonts As Drawing.Text.InstalledFontCollection = New Drawing.Text.InstalledFontCollection
         Dim _FontFamilys() As FontFamily = _InstalledFonts.Families
+        _InstalledFonts.Dispose()
 
         _objTSCBImeFonta.Items.Clear()
         For Each OneFont As Drawing.FontFamily In _FontFamilys
@@ -448,6 +459,7 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 If objRTB.SelectionFont.Bold Then
 
@@ -477,6 +489,7 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then
@@ -505,6 +518,7 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then Exit Sub
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then _FontStyle = _FontStyle Or Drawing.FontStyle.Italic
@@ -562,11 +576,16 @@ Partial Public Class SifrantF4
         Dim objRTB As RichTextBox
         Dim _FontStyle As FontStyle
         _FontStyle = Drawing.FontStyle.Regular
+        If _objTSCBVelikostFonta_2.SelectedItem Is Nothing Then Exit Sub
 
         _TInst = Me.Controls.Find("RichTextBox2", True)
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then
+                    objRTB.SelectionFont = New Font("Arial", _objTSCBVelikostFonta_2.SelectedItem, _FontStyle)
+                    Exit Sub
+                End If
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then _FontStyle = _FontStyle Or Drawing.FontStyle.Italic
@@ -589,6 +608,10 @@ Partial Public Class SifrantF4
         If _TInst.Length > 0 Then
             If (CType(_TInst(0), RichTextBox).SelectedText.Length > 0) Then
                 objRTB = _TInst(0)
+                If objRTB.SelectionFont Is Nothing Then
+                    objRTB.SelectionFont = New Font(CStr(_objTSCBImeFonta_2.SelectedItem), 10, _FontStyle)
+                    Exit Sub
+                End If
 
                 If objRTB.SelectionFont.Bold Then _FontStyle = _FontStyle Or Drawing.FontStyle.Bold
                 If objRTB.SelectionFont.Italic Then _FontStyle = _FontStyle Or Drawing.FontStyle.Italic
@@ -604,6 +627,7 @@ Partial Public Class SifrantF4
     Private Sub _objTSCBImeFonta_2_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles _objTSCBImeFonta_2.GotFocus
         Dim _InstalledFonts As Drawing.Text.InstalledFontCollection = New Drawing.Text.InstalledFontCollection
         Dim _FontFamilys() As FontFamily = _InstalledFonts.Families
+        _InstalledFonts.Dispose()
         _objTSCBImeFonta_2.Items.Clear()
         For Each OneFont As Drawing.FontFamily In _FontFamilys
             _objTSCBImeFonta_2.Items.Add(OneFont.Name)
@@ -719,6 +743,7 @@ Partial Public Class SifrantF4
             End With
             AddHandler _PopUpItem.Click, AddressOf Me._objSuper_rabatiDGVMouseClick
 
+            If _objSuper_rabatiDGV.ContextMenuStrip IsNot Nothing Then _objSuper_rabatiDGV.ContextMenuStrip.Dispose()
             _objSuper_rabatiDGV.ContextMenuStrip = _PopUp
         End If
 
@@ -743,6 +768,7 @@ Partial Public Class SifrantF4
         'če stisnejo OK
         If _Datoteka.ShowDialog(Me) = DialogResult.OK Then
             _MojFile = New IO.StreamReader(_Datoteka.FileName)
+            Try
             ' The Rtf setter needs RTF markup, so a non-RTF file picked through the all-files
             ' filter makes it throw. The file is read with StreamReader's default UTF-8 decoding
             ' with byte-order-mark detection.
@@ -750,9 +776,11 @@ Partial Public Class SifrantF4
             If _TInst.Length > 0 Then
                 CType(_TInst(0), RichTextBox).Rtf = _MojFile.ReadToEnd
             End If
-            _MojFile.Close()
-            _MojFile.Dispose()
-            _MojFile = Nothing
+            Finally
+                _MojFile.Close()
+                _MojFile.Dispose()
+                _MojFile = Nothing
+            End Try
         End If
     End Sub
 
