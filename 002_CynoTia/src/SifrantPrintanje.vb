@@ -242,7 +242,7 @@ Module SifrantPrintanje
 
             _nFontStyle = FontStyle.Regular
             _objFont = Nothing
-            _nFontStyle = New FontStyle = FontStyle.Regular
+            _nFontStyle = FontStyle.Regular
             _sOblikaArray(0) = "Arial"
             _sOblikaArray(1) = 8
             _sOblikaArray(2) = ""
@@ -367,6 +367,16 @@ Module SifrantPrintanje
 
                _objHiBrowseDR("maxcol") = _objSifPosDT.Rows.Count
                _objHiBrowseDR("maxHeight") = _nMaxHeight
+
+               ' kontrola višine pred dodajanjem vrstice
+               If _nCurrentYsir + _nMaxHeight > _nDolStrani Then
+                  _nCurrentYsir = _nRobSpodnji
+                  _nPage += 1
+
+                  'Glava SQL(Header)
+                  _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobVrh, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
+
+               End If
                _objHiBrowseDR("CurrentX2") = 0
                _objHiBrowseDR("CurrentY2") = 0
                _objHiBrowseDR("CurrentY") = _nCurrentYsir
@@ -411,9 +421,8 @@ Module SifrantPrintanje
 
 
                   _nFontStyle = FontStyle.Regular
-                  _objFont = Nothing
-                  _nFontStyle = New FontStyle = FontStyle.Regular
-                  _nFontStyle = _nFontStyle Or FontStyle.Bold
+                  _objFont.Dispose()
+                  _nFontStyle = FontStyle.Regular
                   _objFont = New Font("Arial", 8, _nFontStyle)
                   _objHiBrowseDR = _objHiBrowseDT.NewRow
 
@@ -469,6 +478,9 @@ Module SifrantPrintanje
          _HisLog(ex.Message & "/" & ex.ToString, False)
       Finally
 
+         If _objFont IsNot Nothing Then _objFont.Dispose()
+         If _objGraphics IsNot Nothing Then _objGraphics.Dispose()
+         _objForm.Dispose()
          _objSplosna.Dispose()
          _objSplosna.Close()
          _objSplosna = Nothing
@@ -487,7 +499,7 @@ Module SifrantPrintanje
       Dim _nMax, _nSirinaTeksta As Double
       Dim _objHiBrowseDR As DataRow
       Try
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _nFontStyle = FontStyle.Regular
          _nFontStyle = _nFontStyle Or FontStyle.Bold
          _objFont = New Font("Arial", 12, _nFontStyle)
 
@@ -514,8 +526,8 @@ Module SifrantPrintanje
          _nCurrentY = _nCurrentY + _objHiBrowseDR("maxHeight")
 
          _nFontStyle = FontStyle.Regular
-         _objFont = Nothing
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _objFont.Dispose()
+         _nFontStyle = FontStyle.Regular
          _nFontStyle = _nFontStyle Or FontStyle.Bold
          _objFont = New Font("Arial", 8, _nFontStyle)
 
@@ -550,8 +562,8 @@ Module SifrantPrintanje
          _nCurrentY = _nCurrentY + _objHiBrowseDR("maxHeight")
 
          _nFontStyle = FontStyle.Regular
-         _objFont = Nothing
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _objFont.Dispose()
+         _nFontStyle = FontStyle.Regular
          _objFont = New Font("Arial", 8, _nFontStyle)
 
          'naslov iz šifranta prog_info - header
@@ -585,8 +597,8 @@ Module SifrantPrintanje
          _nCurrentY = _nCurrentY + _objHiBrowseDR("maxHeight")
 
          _nFontStyle = FontStyle.Regular
-         _objFont = Nothing
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _objFont.Dispose()
+         _nFontStyle = FontStyle.Regular
          _nFontStyle = _nFontStyle Or FontStyle.Bold
          _objFont = New Font("Arial", 12, _nFontStyle)
 
@@ -634,8 +646,8 @@ Module SifrantPrintanje
          _nCurrentY = _nCurrentY + _objHiBrowseDR("maxHeight")
 
          _nFontStyle = FontStyle.Regular
-         _objFont = Nothing
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _objFont.Dispose()
+         _nFontStyle = FontStyle.Regular
          _nFontStyle = _nFontStyle Or FontStyle.Bold
          _objFont = New Font("Arial", 8, _nFontStyle)
 
@@ -698,8 +710,8 @@ Module SifrantPrintanje
          'END vrstice v female horizontalno, ko gledamo v HBT...
 
          _nFontStyle = FontStyle.Regular
-         _objFont = Nothing
-         _nFontStyle = New FontStyle = FontStyle.Regular
+         _objFont.Dispose()
+         _nFontStyle = FontStyle.Regular
          _nFontStyle = _nFontStyle Or FontStyle.Bold
          _objFont = New Font("Arial", 8, _nFontStyle)
 
@@ -722,7 +734,7 @@ Module SifrantPrintanje
       Catch ex As Exception
          _HisLog(ex.Message & "/" & ex.ToString, False)
       Finally
-
+         If _objFont IsNot Nothing Then _objFont.Dispose()
       End Try
    End Sub
 
