@@ -26,6 +26,7 @@ Partial Public Class SplosnaRTF
 
                 With CType(c(0), RichTextBox)
 
+                    If .SelectionFont Is Nothing Then Exit Sub
                     ' An already bold selection leaves Bold out, so the click removes it. For
                     ' example, Bold+Italic becomes Italic only.
                     Select Case .SelectionFont.Bold
@@ -67,6 +68,7 @@ Partial Public Class SplosnaRTF
 
                 With CType(c(0), RichTextBox)
 
+                    If .SelectionFont Is Nothing Then Exit Sub
                     If .SelectionFont.Bold = True Then _obn = _obn Or FontStyle.Bold
 
                     Select Case .SelectionFont.Italic
@@ -105,6 +107,7 @@ Partial Public Class SplosnaRTF
 
                 With CType(c(0), RichTextBox)
 
+                    If _objTSCBImeFonta.SelectedItem Is Nothing Then Exit Sub
                     ' SelectionFont is Nothing when the selection mixes fonts. In that case size
                     ' 10 and Regular style are applied instead.
                     If .SelectionFont IsNot Nothing Then
@@ -146,6 +149,7 @@ Partial Public Class SplosnaRTF
 
                 With CType(c(0), RichTextBox)
 
+                    If _objTSCBVelikostFonta.SelectedItem Is Nothing Then Exit Sub
                     ' When the selection mixes fonts, Arial in Regular style is used with the
                     ' chosen size.
                     If .SelectionFont IsNot Nothing Then
@@ -185,12 +189,16 @@ Partial Public Class SplosnaRTF
             Case System.Windows.Forms.DialogResult.OK
                 ' The whole file is read as text and given to the box as RTF markup.
                 Dim x As New System.IO.StreamReader(openFileDialog1.FileName)
-                c = Me.Controls.Find("RichTextBox", True)
-                If c.Length > 0 Then
-                    CType(c(0), RichTextBox).Rtf = x.ReadToEnd()
-                End If
-                x.Close() : x.Dispose() : x = Nothing
+                Try
+                    c = Me.Controls.Find("RichTextBox", True)
+                    If c.Length > 0 Then
+                        CType(c(0), RichTextBox).Rtf = x.ReadToEnd()
+                    End If
+                Finally
+                    x.Close() : x.Dispose() : x = Nothing
+                End Try
         End Select
+        openFileDialog1.Dispose() : openFileDialog1 = Nothing
 
     End Sub
 
