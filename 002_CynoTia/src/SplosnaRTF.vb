@@ -26,7 +26,7 @@ Partial Public Class SplosnaRTF
         ElseIf _sTabelaDic = "GLAVA" And uMojHiText._sDataField = "STAVANSA" And uMojHiText._Vsebina <> "" Then
             Dim dZnesekPredpl As Decimal
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "' and racun='" & _sStevilkaDok & "'"
+                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "' and racun='" & _sStevilkaDok & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -40,7 +40,7 @@ Partial Public Class SplosnaRTF
                 _VrniHitext("ZNESEKPREDPL", Me, "HiText")._Vsebina = dZnesekPredpl
             Else
                 Using Glava As New HDABase("P", 120)
-                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "'"
+                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                     Glava._FillDataReader()
                     If Glava._objDataReader.HasRows = True Then
                         Glava._objDataReader.Read()
@@ -59,7 +59,7 @@ Partial Public Class SplosnaRTF
         ElseIf _sTabelaDic = "GLAVA" And uMojHiText._sDataField = "STAVANSA2" And uMojHiText._Vsebina <> "" Then
             Dim dZnesekPredpl As Decimal
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "' and racun='" & _sStevilkaDok & "'"
+                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "' and racun='" & _sStevilkaDok & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -73,7 +73,7 @@ Partial Public Class SplosnaRTF
                 _VrniHitext("ZNESEKPREDPL2", Me, "HiText")._Vsebina = dZnesekPredpl
             Else
                 Using Glava As New HDABase("P", 120)
-                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "'"
+                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                     Glava._FillDataReader()
                     If Glava._objDataReader.HasRows = True Then
                         Glava._objDataReader.Read()
@@ -92,7 +92,7 @@ Partial Public Class SplosnaRTF
         ElseIf _sTabelaDic = "GLAVA" And uMojHiText._sDataField = "STAVANSA3" And uMojHiText._Vsebina <> "" Then
             Dim dZnesekPredpl As Decimal
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "' and racun='" & _sStevilkaDok & "'"
+                Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "' and racun='" & _sStevilkaDok & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -106,7 +106,7 @@ Partial Public Class SplosnaRTF
                 _VrniHitext("ZNESEKPREDPL3", Me, "HiText")._Vsebina = dZnesekPredpl
             Else
                 Using Glava As New HDABase("P", 120)
-                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & uMojHiText._Vsebina & "'"
+                    Glava._sSQL = "select sum(znespredp) from avanrac where stevilka='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                     Glava._FillDataReader()
                     If Glava._objDataReader.HasRows = True Then
                         Glava._objDataReader.Read()
@@ -370,7 +370,7 @@ Partial Public Class SplosnaRTF
             Dim dTbl As New DataTable
 
             Using hdb As New HDABase("P", 120)
-                hdb._sSQL = "select * from obrokiplac where stevilka='" & _VAR("STEVILKA", Me) & "' and zaporedje='" & uMojHiText._Vsebina & "' order by zaporedje desc"
+                hdb._sSQL = "select * from obrokiplac where stevilka='" & _VAR("STEVILKA", Me) & "' and zaporedje='" & Replace(uMojHiText._Vsebina, "'", "''") & "' order by zaporedje desc"
                 hdb._FillDataTable(dTbl)
             End Using
             If dTbl.Rows.Count > 0 Then
@@ -384,7 +384,7 @@ Partial Public Class SplosnaRTF
                 dTbl.Dispose()
                 dTbl = Nothing
             End If
-        ElseIf uMojHiText._sDataField.ToUpper = "ZAPOREDJE" And uMojHiText._StaraVred <> uMojHiText._Vsebina Then
+        ElseIf uMojHiText._sDataField.ToUpper = "ZAPOREDJE" And uMojHiText._StaraVred <> uMojHiText._Vsebina And UCase(_sTabelaDic) <> "OBROKIPLAC" And UCase(_sTabelaDic) <> "OBROKIPLAC_PR" Then
             Exit Sub
         ElseIf (uMojHiText._sDataField.ToUpper = "DEVIZA" Or uMojHiText._sDataField.ToUpper = "DATUM") And _sTabelaDic = "TECAJ" Then
             Using hdb As New HDABase("P", 120)
@@ -439,7 +439,7 @@ Partial Public Class SplosnaRTF
             End Using
         ElseIf (uMojHiText._sDataField.ToUpper = "IMEVAL" Or uMojHiText._sDataField.ToUpper = "LETO" Or uMojHiText._sDataField.ToUpper = "MESEC") And _sTabelaDic = "CS_TECAJCARINSKI" Then
             Using hdb As New HDABase("P", 120)
-                hdb._sSQL = "SELECT * FROM CS_TECAJCARINSKI WHERE MESEC=" & _VAR("MESEC", Me) & " AND LETO=" & _VAR("LETO", Me) & " and IMEVAL='" & _VAR("IMEVAL", Me) & "'"
+                hdb._sSQL = "SELECT * FROM CS_TECAJCARINSKI WHERE MESEC=" & Val(_VAR("MESEC", Me)) & " AND LETO=" & Val(_VAR("LETO", Me)) & " and IMEVAL='" & Replace(_VAR("IMEVAL", Me), "'", "''") & "'"
                 hdb._FillDataReader()
                 If hdb._objDataReader.HasRows = True Then
                     hdb._objDataReader.Read()
@@ -552,7 +552,7 @@ Partial Public Class SplosnaRTF
 
         ElseIf UCase(_sTabelaDic) = "OBROKIPLAC" And uMojHiText._sDataField.ToUpper = "ZAPOREDJE" And uMojHiText._StaraVred <> uMojHiText._Vsebina Then
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select * FROM OBROKIPLAC  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & uMojHiText._Vsebina & "'"
+                Glava._sSQL = "select * FROM OBROKIPLAC  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -620,7 +620,7 @@ Partial Public Class SplosnaRTF
 
         ElseIf UCase(_sTabelaDic) = "OBROKIPLAC_PRE" And uMojHiText._sDataField.ToUpper = "ZAPOREDJE" And uMojHiText._StaraVred <> uMojHiText._Vsebina Then
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select * FROM OBROKIPLAC  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & uMojHiText._Vsebina & "'"
+                Glava._sSQL = "select * FROM OBROKIPLAC  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -722,7 +722,7 @@ Partial Public Class SplosnaRTF
 
         ElseIf UCase(_sTabelaDic) = "OBROKIPLAC_PR" And uMojHiText._sDataField.ToUpper = "ZAPOREDJE" And uMojHiText._StaraVred <> uMojHiText._Vsebina Then
             Using Glava As New HDABase("P", 120)
-                Glava._sSQL = "select * FROM OBROKIPLAC_PR  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & uMojHiText._Vsebina & "'"
+                Glava._sSQL = "select * FROM OBROKIPLAC_PR  where stevilka='" & _VAR("STEVILKA", Me) & "' AND ZAPOREDJE='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 Glava._FillDataReader()
                 If Glava._objDataReader.HasRows = True Then
                     Glava._objDataReader.Read()
@@ -796,7 +796,7 @@ Partial Public Class SplosnaRTF
                         End If
                     End Using
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & _VAR("SIFRABLAGA", Me) & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
+                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
                                                                         IIf(_VARGLOB("NERAZRAC", "L", Nothing, False) = False, 0, 1) & ",'" & _VAR("SKLAD1", Me) & "','" & _VAR("SKLAD1", Me) & "')"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
@@ -809,7 +809,7 @@ Partial Public Class SplosnaRTF
                     _VAR("RAZLIKA", Me, _VAR("ZALOGA", Me) - _VAR("ZAHKOLICINA", Me))
 
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & _VAR("SIFRABLAGA", Me) & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
+                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
                                                                     IIf(_VARGLOB("NERAZRAC", "L", Nothing, False) = False, 0, 1) & ",'','')"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
@@ -828,7 +828,7 @@ Partial Public Class SplosnaRTF
                     End If
                     Dim sENOTA As String = ""
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "SELECT me, skladisce FROM blago WHERE SIFRABLAGA='" & _VAR("SIFRABLAGA", Me) & "'"
+                        Hdb._sSQL = "SELECT me, skladisce FROM blago WHERE SIFRABLAGA='" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "'"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
                             Hdb._objDataReader.Read()
@@ -849,7 +849,7 @@ Partial Public Class SplosnaRTF
                         End If
                     End Using
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & _VAR("SIFRABLAGA", Me) & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
+                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
                                                                  IIf(_VARGLOB("NERAZRAC", "L", Nothing, False) = False, 0, 1) & ",'" & _VAR("SKLAD1", Me) & "','" & _VAR("SKLAD1", Me) & "')"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
@@ -861,7 +861,7 @@ Partial Public Class SplosnaRTF
                     End Using
                     _VAR("RAZLIKA", Me, _VAR("ZALOGA", Me) - _VAR("ZAHKOLICINA", Me))
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & _VAR("SIFRABLAGA", Me) & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
+                        Hdb._sSQL = "select dbo._fnVrniZalogoSifre('" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "','" & sTip & "'," & _PretvoriV_SQLDatum(_VAR("datum", Me), False) & "," & _
                                                                         IIf(_VARGLOB("NERAZRAC", "L", Nothing, False) = False, 0, 1) & ",'','')"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
@@ -873,13 +873,13 @@ Partial Public Class SplosnaRTF
                     End Using
 
                     Using Hdb As New HDABase("P", 120)
-                        Hdb._sSQL = "SELECT SUM(ZALOGACELA) FROM BLAGOloc WHERE SIFRABLAGAL='" & _VAR("SIFRABLAGA", Me) & "'"
+                        Hdb._sSQL = "SELECT SUM(ZALOGACELA) FROM BLAGOloc WHERE SIFRABLAGAL='" & Replace(_VAR("SIFRABLAGA", Me), "'", "''") & "'"
                         Hdb._FillDataReader()
                         If Hdb._objDataReader.HasRows = True Then
                             Hdb._objDataReader.Read()
                             _VAR("ZALOGAt", Me, JeNul(Hdb._objDataReader(0), 0))
                         Else
-                            _VAR("ZALOGAt", 0)
+                            _VAR("ZALOGAt", Me, 0)
                         End If
                     End Using
 
@@ -894,7 +894,7 @@ Partial Public Class SplosnaRTF
             _VrniHitext("a.zapobre>=<<stevilka>>", Me, "HiText")._sRTZamenjava1 = uMojHiText._Vsebina.ToString
             _VrniHitext("a.zapobre<=<<stevilka>>", Me, "HiText")._sRTZamenjava1 = uMojHiText._Vsebina.ToString
         ElseIf UCase(_sTabelaDic) = "IZRACUN_CENE" Then
-            If uMojHiText._sDataField.ToUpper = "SIFRABLAGA" Or uMojHiText._sDataField.ToUpper = "KODA" And uMojHiText._Vsebina <> uMojHiText._StaraVred Then
+            If (uMojHiText._sDataField.ToUpper = "SIFRABLAGA" Or uMojHiText._sDataField.ToUpper = "KODA") And uMojHiText._Vsebina <> uMojHiText._StaraVred Then
                 Dim dt As New DataTable
                 Using hdb As New HDABase("P", 120)
                     If Not uMojHiText._objSifDT Is Nothing Then
@@ -903,16 +903,16 @@ Partial Public Class SplosnaRTF
                             hdb._sSQL = "select cenik1,koda,sifrablaga, znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & uMojHiText._objSifDT.Rows(0).Item("sifrablaga") & "'"
                         Else
                             If uMojHiText._sDataField.ToUpper = "SIFRABLAGA" Then
-                                hdb._sSQL = "select cenik1, koda,sifrablaga,znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & uMojHiText._Vsebina & "'"
+                                hdb._sSQL = "select cenik1, koda,sifrablaga,znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                             Else
-                                hdb._sSQL = "select cenik1,koda,sifrablaga, znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where koda='" & uMojHiText._Vsebina & "'"
+                                hdb._sSQL = "select cenik1,koda,sifrablaga, znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where koda='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                             End If
                         End If
                     Else
                         If uMojHiText._sDataField.ToUpper = "SIFRABLAGA" Then
-                            hdb._sSQL = "select cenik1,koda,sifrablaga, znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & uMojHiText._Vsebina & "'"
+                            hdb._sSQL = "select cenik1,koda,sifrablaga, znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                         Else
-                            hdb._sSQL = "select cenik1,koda,sifrablaga,  znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where koda='" & uMojHiText._Vsebina & "'"
+                            hdb._sSQL = "select cenik1,koda,sifrablaga,  znabcena, dobavitelj  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where koda='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                         End If
                     End If
                     hdb._FillDataTable(dt)
@@ -973,7 +973,7 @@ Partial Public Class SplosnaRTF
         ElseIf uMojHiText._sDataField.ToUpper = "SERIJSKA" Then
             Dim dt As New DataTable
             Using hdb As New HDABase("P", 120)
-                hdb._sSQL = "SELECT * FROM SERIJA WHERE SERIJSKA='" & uMojHiText._Vsebina & "'"
+                hdb._sSQL = "SELECT * FROM SERIJA WHERE SERIJSKA='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 hdb._FillDataTable(dt)
             End Using
             If dt.Rows.Count > 0 Then
@@ -1013,7 +1013,7 @@ Partial Public Class SplosnaRTF
         ElseIf uMojHiText._sDataField.ToUpper = "SIFRA" And _sTabelaDic = "NALEPKE" Then
             Dim dtNal As New DataTable
             Using Nalepka As New HDABase("P", 120)
-                Nalepka._sSQL = "select cenik1,koda,sifrablaga, znabcena, NAZIV, ZALOGACELA  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & uMojHiText._Vsebina & "'"
+                Nalepka._sSQL = "select cenik1,koda,sifrablaga, znabcena, NAZIV, ZALOGACELA  from blago a left join blagoloc b on a.sifrablaga=b.sifrablagal  where sifrablaga='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 Nalepka._FillDataTable(dtNal)
             End Using
             If dtNal.Rows.Count > 0 Then
@@ -1039,7 +1039,7 @@ Partial Public Class SplosnaRTF
         ElseIf uMojHiText._sDataField.ToUpper = "PODSIFRA" And _sTabelaDic = "NORMATIV" Then
             Dim dtNor As New DataTable
             Using Normativ As New HDABase("P", 120)
-                Normativ._sSQL = "select ME  from blago a where sifrablaga='" & uMojHiText._Vsebina & "'"
+                Normativ._sSQL = "select ME  from blago a where sifrablaga='" & Replace(uMojHiText._Vsebina, "'", "''") & "'"
                 Normativ._FillDataReader()
                 If Normativ._objDataReader.HasRows = True Then
                     Normativ._objDataReader.Read()
