@@ -4,7 +4,7 @@ Module SplosneFinP
         Dim nUra As Integer = 0
         nUra = _VARGLOB("ZAKLJUCEKPOSLOVNEGADNE", "N", "7", False)
         If Now.Hour < nUra Then
-            Return Now.AddDays(-1)
+            Return Now.Date.AddDays(-1)
         Else
             Return Now.Date
         End If
@@ -26,7 +26,7 @@ Module SplosneFinP
     Function _PADC(_sNiz As String, _nDolzina As Integer, Optional _sPaddingChar As Char = " ") As String
         'VRne vse v sredino levo, vmes izgubi nekaj - niso sodi razlogi pri liha stcifri 
         If _sNiz.Length > _nDolzina Then Return Left(_sNiz, _nDolzina)
-        _sNiz = _sNiz.PadLeft(_nDolzina / 2, _sPaddingChar)
+        _sNiz = _sNiz.PadLeft(_sNiz.Length + (_nDolzina - _sNiz.Length) \ 2, _sPaddingChar)
         _sNiz = _sNiz & StrDup(_nDolzina, _sPaddingChar)
         Return Left(_sNiz, _nDolzina)
     End Function
