@@ -10,8 +10,10 @@ Module ZipIxdero
     Public Function Uncompress(ByVal strZipFileName As String, ByVal strLocation As String) As Boolean
         ' Only the message is kept; callers receive a plain Exception without the original type or
         ' stack trace.
+        Dim fileThatContainsZipFile As FileInputStream = Nothing
+        Dim fileOutStream As FileOutputStream = Nothing
         Try
-            Dim fileThatContainsZipFile As New FileInputStream(strZipFileName)
+            fileThatContainsZipFile = New FileInputStream(strZipFileName)
             Dim theZippedFile As New ZipInputStream(fileThatContainsZipFile)
             Dim bIsValidStream As Boolean = True
             Dim abyteFileContents As SByte() = New SByte(1024) {}
@@ -32,7 +34,9 @@ Module ZipIxdero
                         My.Computer.FileSystem.CreateDirectory(strLocation & ze.getName())
                     End If
                 Else
-                    Dim fileOutStream As New FileOutputStream(strLocation.Replace("\", "/") & ze.getName())
+                    Dim objParentDir As java.io.File = New java.io.File(strLocation.Replace("\", "/") & ze.getName()).getParentFile()
+                    If objParentDir IsNot Nothing Then objParentDir.mkdirs()
+                    fileOutStream = New FileOutputStream(strLocation.Replace("\", "/") & ze.getName())
                     Dim intNumberOfBytesRead As Integer
                     Do
                         ' read returns -1 at the end of the current entry, not of the archive, so
@@ -52,8 +56,12 @@ Module ZipIxdero
             'Close IO files
             theZippedFile.close()
             fileThatContainsZipFile.close()
+            Uncompress = True
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If fileOutStream IsNot Nothing Then fileOutStream.close()
+            If fileThatContainsZipFile IsNot Nothing Then fileThatContainsZipFile.close()
         End Try
     End Function
 
@@ -86,16 +94,18 @@ Module ZipIxdero
     ''' <param name="strZipFileName">The filename of the Final Zipped file</param>
     ''' <remarks>The given collection of files will not be compressed in several Zip files but will all be compressed into ONE Zip file.</remarks>
     Public Function Compress(ByVal strFileNames As String(), ByVal strZipFileName As String) As Boolean
+        Dim fileSteamOutput As FileOutputStream = Nothing
+        Dim fileSteamInput As FileInputStream = Nothing
         Try
             Compress = False
             'Create a new IO File stream
-            Dim fileSteamOutput As New FileOutputStream(strZipFileName, True)
+            fileSteamOutput = New FileOutputStream(strZipFileName)
             'Specific File stream output to be Zipped
             Dim zippedStreamOutput As New ZipOutputStream(fileSteamOutput)
             'Loop through multiple files
             For Each strFileName As String In strFileNames
                 'new IO file input stream
-                Dim fileSteamInput As New FileInputStream(strFileName)
+                fileSteamInput = New FileInputStream(strFileName)
                 'new zip output stream
                 Dim zipStreamOutput As New ZipEntry(strFileName.Substring(strFileName.LastIndexOf("\") + 1))
                 'Gets the next file in the Zipped stream
@@ -123,6 +133,9 @@ Module ZipIxdero
             Compress = True
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If fileSteamInput IsNot Nothing Then fileSteamInput.close()
+            If fileSteamOutput IsNot Nothing Then fileSteamOutput.close()
         End Try
     End Function
 
@@ -137,6 +150,7 @@ Module ZipIxdero
         Dim zipistream As java.util.zip.ZipInputStream = Nothing
         Dim zostream As java.util.zip.ZipOutputStream = Nothing
         Dim entry As java.util.zip.ZipEntry = Nothing
+        Dim filestream As java.io.InputStream = Nothing
 
         ' The temp file is deleted right away so only its unique name is used as the rename
         ' target.
@@ -145,17 +159,18 @@ Module ZipIxdero
 
         Dim bolRename As Boolean = _objZipFile.renameTo(objTempFile) 'Rename the original zip file to a temp file.
 
-        ' When the rename fails, entry stays Nothing, the copy loop is skipped and the archive
-        ' ends up holding only the given files.
-        If bolRename = False Then 'Rename failed -> no existing entries are copied.
+        Try
+        ' When the rename fails, the archive is copied to the temp file instead; only when there is
+        ' no archive does entry stay Nothing, so the archive ends up holding only the given files.
+        If bolRename = False AndAlso Not _objZipFile.exists() Then 'No archive -> no existing entries are copied.
         Else
+            If bolRename = False Then My.Computer.FileSystem.CopyFile(_objZipFile.getPath(), objTempFile.getPath())
             'Load the temp file - necessary for retrieving the zip entries.
             zipistream = New java.util.zip.ZipInputStream(New java.io.FileInputStream(objTempFile))
             entry = zipistream.getNextEntry()
         End If
 
-        ' Opened only after the rename, so it creates a new file at the original path instead of
-        ' truncating the archive being read.
+        ' Opened only after the rename or copy, so it never truncates the archive being read.
         zostream = New java.util.zip.ZipOutputStream(New java.io.FileOutputStream(_objZipFile))
 
         'Compresses the entries.
@@ -198,7 +213,7 @@ Module ZipIxdero
         For intIndex As Int32 = 0 To _objFiles.Length - 1
             If (_objFiles(intIndex) IsNot Nothing) Then
                 'Retrieve the file content.
-                Dim filestream As java.io.InputStream = New java.io.FileInputStream(_objFiles(intIndex))
+                filestream = New java.io.FileInputStream(_objFiles(intIndex))
 
                 'Compress and write the file content to the entry.
                 zostream.putNextEntry(New java.util.zip.ZipEntry(_objFiles(intIndex).getName))
@@ -214,6 +229,11 @@ Module ZipIxdero
             End If
         Next
         zostream.close()
+        Finally
+            If filestream IsNot Nothing Then filestream.close()
+            If zipistream IsNot Nothing Then zipistream.close()
+            If zostream IsNot Nothing Then zostream.close()
+        End Try
 
         ' The temp file holds the only copy of the old entries until the new archive is closed.
         objTempFile.delete()
