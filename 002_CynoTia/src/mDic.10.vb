@@ -45,12 +45,12 @@ Partial Module mDic
                     ' language. For example, 5 March 2024 gives '20240305'.
                     _PretvoriV_SQLDatum = "'" & CStr(DatePart("yyyy", dDatum)) & CStr(DatePart("m", dDatum)).PadLeft(2, "0") & CStr(DatePart("d", dDatum)).PadLeft(2, "0") & "'"
                 Else
-                    ' The Access literal is month/day/two-digit year inside # signs. For example,
-                    ' 5 March 2024 gives #03/5/24#.
-                    _PretvoriV_SQLDatum = "#" & Replace((CStr(DatePart("m", dDatum)).PadLeft(2, "0") & "/" & CStr(DatePart("d", dDatum))).PadLeft(2, "0") & "/" & CStr(DatePart("yyyy", dDatum)).Substring(2, 2), ".", "/") & "#"
+                    ' The Access literal is month/day/four-digit year inside # signs. For example,
+                    ' 5 March 2024 gives #03/5/2024#.
+                    _PretvoriV_SQLDatum = "#" & Replace((CStr(DatePart("m", dDatum)).PadLeft(2, "0") & "/" & CStr(DatePart("d", dDatum))).PadLeft(2, "0") & "/" & CStr(DatePart("yyyy", dDatum)), ".", "/") & "#"
                 End If
             Else
-                _PretvoriV_SQLDatum = "#" & Replace((CStr(DatePart("m", dDatum)).PadLeft(2, "0") & "/" & CStr(DatePart("d", dDatum))).PadLeft(2, "0") & "/" & CStr(DatePart("yyyy", dDatum)).Substring(2, 2), ".", "/") & "#"
+                _PretvoriV_SQLDatum = "#" & Replace((CStr(DatePart("m", dDatum)).PadLeft(2, "0") & "/" & CStr(DatePart("d", dDatum))).PadLeft(2, "0") & "/" & CStr(DatePart("yyyy", dDatum)), ".", "/") & "#"
             End If
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
@@ -97,9 +97,9 @@ Partial Module mDic
                 Exit Function
             End If
             dDatum = CDate(_dDatumPar)
-            ' Jet always gets the #month/day/yy# form, whatever the provider setting.
+            ' Jet always gets the #month/day/yyyy# form, whatever the provider setting.
             _PretvoriV_Jet4Datum = "#" & Replace((CStr(DatePart("m", dDatum)).PadLeft(2, "0") & "/" & CStr(DatePart("d", dDatum))).PadLeft(2, "0") & "/" _
-            & CStr(DatePart("yyyy", dDatum)).Substring(2, 2), ".", "/") & "#"
+            & CStr(DatePart("yyyy", dDatum)), ".", "/") & "#"
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
         End Try
@@ -144,7 +144,7 @@ Partial Module mDic
         Try
             ' The Using block releases the data access object even when the fill throws. The
             ' caller then gets False after the error is logged.
-            Using oDba As New HDABase(_sTip, 120)
+            Using oDba As New HDABase(_sTip, _nTimeOut)
                 oDba._sSQL = _sSql
                 oDba._FillDataTable(_objDT)
             End Using
@@ -181,8 +181,8 @@ Partial Module mDic
     End Function
 
     Public Function _MyYear(ByVal _dDatum As Date) As Integer
-        ' If reading fails, for example because the stored value is not a number, the result stays
-        ' 0.
+        ' If reading fails, for example because the stored value is not a number, the result is
+        ' the year of the given date.
         _MyYear = Nothing
         Try
             Using objDba As New HDABase("P", 120)
@@ -204,6 +204,7 @@ Partial Module mDic
             End Using
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
+            _MyYear = _dDatum.Year
         End Try
     End Function
 
@@ -414,8 +415,10 @@ Partial Module mDic
             End If
             If _sOpisPoudari <> "" Then
                 ' This position assumes _sText has no line breaks before the highlighted text.
-                objInBox.RichTextBox1.SelectionStart = InStr(_sText, _sOpisPoudari) - 1
-                objInBox.RichTextBox1.SelectionLength = _sOpisPoudari.Length
+                If InStr(_sText, _sOpisPoudari) > 0 Then
+                    objInBox.RichTextBox1.SelectionStart = InStr(_sText, _sOpisPoudari) - 1
+                    objInBox.RichTextBox1.SelectionLength = _sOpisPoudari.Length
+                End If
                 objInBox.RichTextBox1.SelectionColor = Color.Red
             End If
             If _sOpisGumbov <> "" Then
