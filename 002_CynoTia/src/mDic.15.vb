@@ -38,8 +38,8 @@ Partial Module mDic
                             ' A form still at Top 0 is centered vertically. With a parent height
                             ' of 800 and a form height of 600, Top becomes 100.
                             _objF3.Top = (_MDIParent.Height - _objF3.Height) / 2
-                        ElseIf _objF3.Top + _objF3.Height + _MDIParent.Height Then
-                            _objF3.Top = IIf(_objF3.Top - _objF3.Height < 0, (_objF3.Height - _objF3.Height) / 2, _objF3.Top - _objF3.Height)
+                        ElseIf _objF3.Top + _objF3.Height > _MDIParent.Height Then
+                            _objF3.Top = IIf(_objF3.Top - _objF3.Height < 0, (_MDIParent.Height - _objF3.Height) / 2, _objF3.Top - _objF3.Height)
                         Else
                         End If
 
@@ -149,7 +149,9 @@ Partial Module mDic
 
                         ElseIf _objF3.Tag = "Izberi" And Not _VrniHitext("TECAJ", _objDok, "HiText") Is Nothing _
                         And _objDok.GetType.Name = "PregledF6F8" Then
-                            _VAR("TECAJ", _objDok, _objF3._objDataGridView.CurrentRow.DataBoundItem("SREDNJI"))
+                            If _objF3._objDataGridView.CurrentRow IsNot Nothing Then
+                                _VAR("TECAJ", _objDok, _objF3._objDataGridView.CurrentRow.DataBoundItem("SREDNJI"))
+                            End If
                         ElseIf _objF3.Tag = "Izberi" And Not _VrniHitext("TECAJ", _objDok, "HiText") Is Nothing _
                         And _objDok.GetType.Name <> "DokumentVrstica" Then
                             ' This branch catches every other caller that has a TECAJ field. It
@@ -166,8 +168,10 @@ Partial Module mDic
                         ElseIf _objF3.Tag = "Izberi" And Not _VrniHitext("FAKTOR", _objDok, "HiText") Is Nothing Then
                             ' The factor goes through _myRound with 4 before it is written, and
                             ' focus moves to the FAKTOR field.
-                            _VAR("FAKTOR", _objDok, _myRound(_objF3._objDataGridView.CurrentRow.DataBoundItem("SREDNJI"), 4))
-                            _VrniHitext("FAKTOR", _objDok, "HiText").Focus()
+                            If _objF3._objDataGridView.CurrentRow IsNot Nothing Then
+                                _VAR("FAKTOR", _objDok, _myRound(_objF3._objDataGridView.CurrentRow.DataBoundItem("SREDNJI"), 4))
+                                _VrniHitext("FAKTOR", _objDok, "HiText").Focus()
+                            End If
 
                         End If
 
@@ -197,8 +201,8 @@ Partial Module mDic
 
                         If _objF3.Top = 0 Then
                             _objF3.Top = (_MDIParent.Height - _objF3.Height) / 2
-                        ElseIf _objF3.Top + _objF3.Height + _MDIParent.Height Then
-                            _objF3.Top = IIf(_objF3.Top - _objF3.Height < 0, (_objF3.Height - _objF3.Height) / 2, _objF3.Top - _objF3.Height)
+                        ElseIf _objF3.Top + _objF3.Height > _MDIParent.Height Then
+                            _objF3.Top = IIf(_objF3.Top - _objF3.Height < 0, (_MDIParent.Height - _objF3.Height) / 2, _objF3.Top - _objF3.Height)
                         Else
                         End If
 
@@ -254,8 +258,8 @@ Partial Module mDic
 
                         If _objF4.Top = 0 Then
                             _objF4.Top = (_MDIParent.Height - _objF4.Height) / 2
-                        ElseIf _objF4.Top + _objF4.Height + _MDIParent.Height Then
-                            _objF4.Top = IIf(_objF4.Top - _objF4.Height < 0, (_objF4.Height - _objF4.Height) / 2, _objF4.Top - _objF4.Height)
+                        ElseIf _objF4.Top + _objF4.Height > _MDIParent.Height Then
+                            _objF4.Top = IIf(_objF4.Top - _objF4.Height < 0, (_MDIParent.Height - _objF4.Height) / 2, _objF4.Top - _objF4.Height)
                         Else
                         End If
 
