@@ -197,6 +197,22 @@ Partial Module mDic
                         lo = li
                     End If
                 Case "Boolean"
+                    If (CBool(o1).CompareTo(CBool(o2)) > 0) Then
+                        If (cSortUredu = "ASCENDING") Then
+                            lo = CInt(bs.Position)
+                        Else
+                            li = CInt(bs.Position)
+                        End If
+                    ElseIf (CBool(o1).CompareTo(CBool(o2)) < 0) Then
+                        If (cSortUredu = "ASCENDING") Then
+                            li = CInt(bs.Position)
+                        Else
+                            lo = CInt(bs.Position)
+                        End If
+                    Else
+                        li = CInt(bs.Position)
+                        lo = li
+                    End If
                 Case "DateTime"
                     If (CDate(o1) > CDate(o2)) Then
                         If (cSortUredu = "ASCENDING") Then
@@ -266,6 +282,7 @@ Partial Module mDic
 
         Pocakaj.Text = "Odpiram povezavo z Banko Slovenije..."
         Pocakaj.Show()
+        Try
         Application.DoEvents()
         ' Each "tecajnica" element has a datum attribute and one child per currency, with an
         ' "oznaka" attribute and the rate as its text.
@@ -310,9 +327,11 @@ Partial Module mDic
         End Using
         oDic = Nothing
 
+        Finally
         Pocakaj.Close()
         Pocakaj.Dispose()
         Pocakaj = Nothing
+        End Try
 
     End Sub
 
