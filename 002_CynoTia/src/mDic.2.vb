@@ -19,9 +19,10 @@ Partial Module mDic
         ' captions of the menu items this handler is attached to.
         If DirectCast(sender, MenuItem).Text = "Kopiraj-SAMO TEXT" Then
             Clipboard.Clear()
-            ' Clipboard.SetText rejects an empty string, so the copy and cut branches need a
-            ' non-empty selection.
-            Clipboard.SetText(DirectCast(DirectCast(DirectCast(sender, MenuItem).Parent, ContextMenu).SourceControl, RichTextBox).SelectedText, TextDataFormat.UnicodeText)
+            ' Clipboard.SetText rejects an empty string, so an empty selection copies nothing.
+            If DirectCast(DirectCast(DirectCast(sender, MenuItem).Parent, ContextMenu).SourceControl, RichTextBox).SelectedText <> "" Then
+                Clipboard.SetText(DirectCast(DirectCast(DirectCast(sender, MenuItem).Parent, ContextMenu).SourceControl, RichTextBox).SelectedText, TextDataFormat.UnicodeText)
+            End If
         ElseIf DirectCast(sender, MenuItem).Text = "Kopiraj-OBLIKOVANO" Then
             Clipboard.Clear()
             Clipboard.SetText(DirectCast(DirectCast(DirectCast(sender, MenuItem).Parent, ContextMenu).SourceControl, RichTextBox).SelectedRtf, TextDataFormat.Rtf)
@@ -361,7 +362,7 @@ Partial Module mDic
                         _opt.Checked = False
                     End If
                     'doloci x
-                    If (_Dr_H(i)("top").ToString = "" Or _Dr_H(i)("top") = 0) Then
+                    If (_Dr_H(i)("top").ToString = "" OrElse _Dr_H(i)("top") = 0) Then
                         ' Rows without a top are stacked 20 pixels apart. The third option
                         ' (_Velopt = 2) lands at 55. Only these rows add to the group height, 25
                         ' each.
@@ -372,7 +373,7 @@ Partial Module mDic
                         ' An explicit top is a 1-based row number: top 1 gives 15 and top 3 gives
                         ' 55, the same as the stacked slots.
                         _iy = ((_Dr_H(i)("top") - 1) * 20) + 15
-                        If _Dr_H(i)("left").ToString <> "" And _Dr_H(i)("left") <> 0 Then
+                        If _Dr_H(i)("left").ToString <> "" AndAlso _Dr_H(i)("left") <> 0 Then
                             _ix = _Dr_H(i)("left")
                         Else
                             _ix = 22
