@@ -85,13 +85,13 @@ Partial Module mDic
                     ' With top empty or 0, boxes stack by their index: I = 2 gives 20 * 2 + 15 =
                     ' 55. Each such box adds 25 to the frame height. An explicit top of 3 also
                     ' gives (3 - 1) * 20 + 15 = 55. Boxes placed this way add no height.
-                    If _drChk(_i).Item("top").ToString = "" Or _drChk(_i).Item("top") = 0 Then
+                    If _drChk(_i).Item("top").ToString = "" OrElse _drChk(_i).Item("top") = 0 Then
                         top = 20 * I + 15
                         _LEFT = 22
                         _objHorizontal = _objHorizontal + 25
                     Else
                         top = ((_drChk(_i).Item("top") - 1) * 20) + 15
-                        If _drChk(_i).Item("left").ToString <> "" And _drChk(_i).Item("left") <> 0 Then
+                        If _drChk(_i).Item("left").ToString <> "" AndAlso _drChk(_i).Item("left") <> 0 Then
                             _LEFT = _drChk(_i).Item("left")
                         Else
                             _LEFT = 22
@@ -238,7 +238,7 @@ Partial Module mDic
                 End If
 
                 ' Explicit rows are 24 apart: top 3 gives 22 * 2 + 2 * 3 = 50.
-                If _drCmb("top").ToString = "" Or _drCmb("top") = 0 Then
+                If _drCmb("top").ToString = "" OrElse _drCmb("top") = 0 Then
                     top = 20 * I + 15
                     LEFT = _drCmb("left")
                     _iHorizontal = _iHorizontal + 25
