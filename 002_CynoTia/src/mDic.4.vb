@@ -292,13 +292,19 @@ Partial Module mDic
                 frm = Nothing
             ElseIf sender.name.ToString.ToUpper = "KHRANEGP" Then
                 ' Forms shown with Show() are still open and must not be disposed here.
-                frm.Dispose()
-                frm = Nothing
+                If _sKateri = "BLAGO_HRANASUROVINEKUHINJE_GP" Then
+                    frm.Dispose()
+                    frm = Nothing
+                End If
 
             ElseIf sender.name.ToString.ToUpper = "SPLOSNAGRID" Then
                 If frm._bVrni Then
-                    sender._sVsebinaVrniF4 = _sVrednost
+                    sender._sVsebinaVrniF4 = frm._sVrednost
                 End If
+                frm.Dispose()
+                frm = Nothing
+            ElseIf Not frm.Visible Then
+                ' A dialog closed after ShowDialog() is hidden; a form shown with Show() stays open.
                 frm.Dispose()
                 frm = Nothing
             End If
