@@ -104,7 +104,7 @@ Partial Module mDic
                 End Using
             End If
             ' _sVrednost is ByRef and changes only on a choice, so without one the field gets its
-            ' original value back. The dialog is disposed only for a HiText sender.
+            ' original value back. The dialog is always disposed.
             If sender.name.ToString() = "HiText" Then
                 sender._Vsebina = _sVrednost
                 SifrantF4.Dispose()
@@ -113,6 +113,8 @@ Partial Module mDic
         Catch ex As Exception
             ' Errors are only logged. The caller gets no message and no change.
             _HisLog(ex.ToString, False)
+        Finally
+            If SifrantF4 IsNot Nothing Then SifrantF4.Dispose()
         End Try
     End Sub
 
@@ -190,10 +192,12 @@ Partial Module mDic
             End Using
             For Each _vrstica As DataRow In dtstolpci.Rows
                 _objTextBox = _VrniHitext(CStr(_vrstica("column_name")), KnjSplosna, "HiText")
-                ' Only DECIMAL and SMALLINT columns are written as numbers, with 0 for an empty or
+                ' DECIMAL, SMALLINT, INT, NUMERIC, MONEY and FLOAT columns are written as numbers, with 0 for an empty or
                 ' missing field. All other types without their own branch go to the quoted-string
                 ' branch.
-                If _vrstica("DATA_TYPE").ToString.ToUpper = "DECIMAL" Or _vrstica("DATA_TYPE").ToString.ToUpper = "SMALLINT" Then
+                If _vrstica("DATA_TYPE").ToString.ToUpper = "DECIMAL" Or _vrstica("DATA_TYPE").ToString.ToUpper = "SMALLINT" Or _
+                        _vrstica("DATA_TYPE").ToString.ToUpper = "INT" Or _vrstica("DATA_TYPE").ToString.ToUpper = "NUMERIC" Or _
+                        _vrstica("DATA_TYPE").ToString.ToUpper = "MONEY" Or _vrstica("DATA_TYPE").ToString.ToUpper = "FLOAT" Then
                     If ss2 <> "" Then ss2 = ss2 & ","
                     If sp1 <> "" Then sp1 = sp1 & ","
                     ss2 += _vrstica("column_name")
@@ -266,9 +270,9 @@ Partial Module mDic
                     ' in the form, then the edited row is inserted. A changed key therefore
                     ' replaces any record with the new key, and an unchanged key rewrites the
                     ' record in place.
-                    hda._sSQL = "delete from " & _sKateri & " where " & _sImeSifreKey & "='" & Replace(_sVrednost, "'", "''") & "';delete from " & _sKateri _
+                    hda._sSQL = "SET XACT_ABORT ON;BEGIN TRAN;delete from " & _sKateri & " where " & _sImeSifreKey & "='" & Replace(_sVrednost, "'", "''") & "';delete from " & _sKateri _
                         & " where " & _sImeSifreKey & "='" & Replace(_VrniHitext(_sImeSifreKey, KnjSplosna, "HiText")._Vsebina, "'", "''") & "';insert into " & _sKateri _
-                        & "(" & ss2 & ") values(" & sp1 & ")"
+                        & "(" & ss2 & ") values(" & sp1 & ");COMMIT TRAN;"
                     hda._ExecuteStoredProcedure()
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik)
