@@ -51,8 +51,11 @@ Partial Module mDic
                         _sSelect = Replace(_sSelect, "<<pogoj>>", _sWhere)
                         'v primeru ko obstaja _sWhere(pogoj) le ta zasenči in ponadomesti <<pogoj>>
                         If InStr(1, _sSelect, "<<Wpogoj>>") <> 0 Then
-                            If InStr(1, Trim(_sWhere), "where", vbTextCompare) = 1 Then _sWhere = Replace(_sWhere, "where", "")
-                            If InStr(1, Trim(_sWhere), "WHERE", vbTextCompare) = 1 Then _sWhere = Replace(_sWhere, "WHERE", "")
+                            If InStr(1, Trim(_sWhere), "where", vbTextCompare) = 1 Then
+                                _sWhere = Mid(Trim(_sWhere), 6)
+                            ElseIf InStr(1, Trim(_sWhere), "WHERE", vbTextCompare) = 1 Then
+                                _sWhere = Mid(Trim(_sWhere), 6)
+                            End If
                             _sSelect = Replace(_sSelect, "<<Wpogoj>>", _sWhere)
                         End If
                         If Trim(_sOrder) <> "" And _HDA_SC._objDataReader("C_ORDER_GROUP").ToString.Trim.ToUpper <> "<<BREZORDER>>" Then
@@ -65,16 +68,16 @@ Partial Module mDic
                         _sSelect = Replace(_sSelect, "<<Wpogoj>>", _sWhere)
                         If Trim(_sOrder) <> "" And UCase(Trim(JeNul(_HDA_SC._objDataReader("C_ORDER_GROUP"), ""))) <> "<<BREZORDER>>" Then
                             If InStr(UCase(_sOrder), "ORDER") = 0 And InStr(UCase(_sSelect), "ORDER") = 0 Then
-                                _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & " ORDER BY" & _sOrder
+                                _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & " ORDER BY " & _sOrder
                             Else
                                 _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & " " & _sOrder
                             End If
                         ElseIf InStr(UCase(Trim(_sSelect)), "<<BREZORDER>>") <> 0 And InStr(UCase(Trim(_sSelect)), "<<BREZHAVING>>") <> 0 Then
                             _sSQL_Zadnji = _sSelect
-                        ElseIf InStr(UCase(Trim(_sSelect)), "<<BREZORDER>>") = 0 And InStr(UCase(Trim(_sSelect)), "<<BREZHAVING>>") <> 0 Then
+                        ElseIf InStr(UCase(Trim(_sSelect)), "<<BREZORDER>>") <> 0 And InStr(UCase(Trim(_sSelect)), "<<BREZHAVING>>") = 0 Then
                             _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup)
                         ElseIf InStr(UCase(Trim(_sSelect)), "<<BREZORDER>>") = 0 And InStr(UCase(Trim(_sSelect)), "<<BREZHAVING>>") <> 0 Then
-                            _sSQL_Zadnji = _sSelect & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP"))
+                            _sSQL_Zadnji = _sSelect & " " & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP"))
                         Else
                             _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & " " & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP").ToString)
                         End If
@@ -135,7 +138,7 @@ Partial Module mDic
                                         _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & "  " & _sOrder
                                     End If
                                 Else
-                                    _sSQL_Zadnji = _sSelect & " " & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP").ToString) & " " & Trim(_sGroup)
+                                    _sSQL_Zadnji = _sSelect & " " & Trim(_sGroup) & " " & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP").ToString)
                                 End If
                             ElseIf _objFrm IsNot Nothing And InStr(1, UCase(_sSelect), "GROUP") = 0 And InStr(1, UCase(_sSelect), "ORDER") = 0 And (InStr(1, UCase(_sSelect), "<<BREZHAVING>>") <> 0 Or InStr(1, UCase(_sWhere), "<<BREZHAVING>>") <> 0) Then
                                 If Trim(_sOrder) <> "" And UCase(Trim(_HDA_SC._objDataReader("C_ORDER_GROUP").ToString)) <> "<<BREZORDER>>" Then
@@ -144,8 +147,8 @@ Partial Module mDic
                                     _sSQL_Zadnji = _sSelect & " " & Trim(_HDA_SC._objDataReader("C_ORDER_GROUP").ToString)
                                 End If
                             ElseIf _objFrm IsNot Nothing And InStr(1, UCase(_sSelect), "GROUP") <> 0 And (InStr(1, UCase(_sSelect), "<<BREZHAVING>>") = 0 And InStr(1, UCase(_sWhere), "<<BREZHAVING>>") = 0) And _sGroup <> "" Then
-                                If InStr(1, UCase(_sSelect), "HAVING") = 0 Then _sSelect = _sSelect & _sGroup
-                                If InStr(1, UCase(_sSelect), "ORDER") = 0 Then _sSelect = _sSelect & _sGroup
+                                If InStr(1, UCase(_sSelect), "HAVING") = 0 Then _sSelect = _sSelect & " " & Trim(_sGroup)
+                                If InStr(1, UCase(_sSelect), "ORDER") = 0 And Trim(_sOrder) <> "" Then _sSelect = _sSelect & IIf(InStr(UCase(_sOrder), "ORDER") = 0, " ORDER BY ", " ") & _sOrder
                                 _sSQL_Zadnji = _sSelect
                             Else
                                 _sSQL_Zadnji = _sSelect
@@ -163,6 +166,7 @@ Partial Module mDic
                     End If
                     If InStr(UCase(_sSQL_Zadnji), "<<_GSLETODK>>") <> 0 Then
                         _sSQL_Zadnji = Replace(Trim(_sSQL_Zadnji), "<<_gsLetoDK>>", Right(AppVars._gsLetoDK, 2))
+                        _sSQL_Zadnji = Replace(Trim(_sSQL_Zadnji), "<<_GSLETODK>>", Right(AppVars._gsLetoDK, 2))
                     End If
                     If InStr(UCase(_sSQL_Zadnji), "<<UPORABNIK>>") <> 0 Then
                         _sSQL_Zadnji = Replace(Trim(_sSQL_Zadnji), "<<UPORABNIK>>", AppVars._gsUporabnik)
