@@ -281,7 +281,7 @@ Partial Module Exporti_KNJ
                                     ' day comes back as the day, and "dd/mm/yy" shows 05/03/24.
                                     s1 = Mid(objExcelWorksheet.Cells(nRow + 1, nColRep).Value, 4, 2) _
                                          & "." & Mid(objExcelWorksheet.Cells(nRow + 1, nColRep).Value, 1, 2) _
-                                         & "." & Mid(objExcelWorksheet.Cells(nRow + 1, nColRep).Value, 7, 2)
+                                         & "." & Mid(objExcelWorksheet.Cells(nRow + 1, nColRep).Value, 7)
 
                                     objExcelWorksheet.Cells(nRow + 1, nColRep).Value = s1
                                     objExcelWorksheet.Cells(nRow + 1, nColRep).NumberFormat = "dd/mm/yy;@"
@@ -393,7 +393,7 @@ A1:
                 objExcelWorkbook.SaveAs(_sOutputFileName & ".xlsx")
             Else
                 If bOffice97 Then
-                    objExcelApp.ActiveWorkbook.SaveAs(_sOutputFileName & ".xls")
+                    objExcelApp.ActiveWorkbook.SaveAs(_sOutputFileName & ".xls", Microsoft.Office.Interop.Excel.XlFileFormat.xlExcel8)
                 Else
                     objExcelWorkbook.Close(True)
                 End If
@@ -456,6 +456,12 @@ A1:
         Finally
             ' Restores the user's culture even when the export fails part way.
             Thread.CurrentThread.CurrentCulture = ciEN
+            If objExcelApp IsNot Nothing Then
+                Try
+                    objExcelApp.Quit()
+                Catch
+                End Try
+            End If
             objExcelApp = Nothing
             objExcelWorkbook = Nothing
             objExcelRange = Nothing
