@@ -19,6 +19,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property Workbooks As New Workbooks(Me)
         Public Property ActiveWorkbook As Workbook
 
+        ''' <summary>The stand-in has no window.</summary>
+        Public ReadOnly Property Hwnd As Integer = 0
+
+        Public Sub Quit()
+            ActiveWorkbook = Nothing
+        End Sub
+
         Public Function InchesToPoints(ByVal Inches As Double) As Double
             Return Inches * 72
         End Function
@@ -423,6 +430,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Deleted = True
         End Sub
     End Class
+
+    Public Enum XlFileFormat
+        xlExcel8 = 56
+    End Enum
 
     Public Enum XlPageOrientation
         xlPortrait = 1

@@ -11,8 +11,17 @@ Imports System.Text.RegularExpressions
 
 Namespace Global.Microsoft.Office.Interop.Word
 
+    Public Interface _Application
+        Sub Quit(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal OriginalFormat As Object = Nothing, Optional ByVal RouteDocument As Object = Nothing)
+    End Interface
+
+    Public Interface _Document
+        Sub Close(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal OriginalFormat As Object = Nothing, Optional ByVal RouteDocument As Object = Nothing)
+    End Interface
+
     <ProgId("Word.Application")>
     Public Class Application
+        Implements _Application
         Public Property Visible As Boolean
         Public Property ScreenUpdating As Boolean = True
         Public ReadOnly Property Documents As New Documents(Me)
@@ -23,6 +32,10 @@ Namespace Global.Microsoft.Office.Interop.Word
                 Return New Selection(ActiveDocument)
             End Get
         End Property
+
+        Public Sub Quit(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal OriginalFormat As Object = Nothing, Optional ByVal RouteDocument As Object = Nothing) Implements _Application.Quit
+            ActiveDocument = Nothing
+        End Sub
     End Class
 
     Public Class Documents
@@ -44,6 +57,7 @@ Namespace Global.Microsoft.Office.Interop.Word
     End Class
 
     Public Class Document
+        Implements _Document
         Friend ReadOnly _sbBesedilo As New StringBuilder
         ''' <summary>UTF-8 for a new document; a file's own bytes, unchanged, for one made from a file.</summary>
         Friend _objKodiranje As Encoding = New UTF8Encoding(False)
@@ -63,6 +77,10 @@ Namespace Global.Microsoft.Office.Interop.Word
                 sb.Insert(Math.Min(objTabela._nMesto, sb.Length), objTabela._VBesedilo())
             Next
             File.WriteAllText(CStr(FileName), Regex.Replace(sb.ToString(), "\r(?!\n)", vbCrLf), _objKodiranje)
+        End Sub
+
+        ''' <summary>The stand-in holds no file open.</summary>
+        Public Sub Close(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal OriginalFormat As Object = Nothing, Optional ByVal RouteDocument As Object = Nothing) Implements _Document.Close
         End Sub
     End Class
 

@@ -18,6 +18,26 @@ Namespace Global.java.io
             Return _sPot.Substring(_sPot.LastIndexOfAny(New Char() {"/"c, "\"c}) + 1)
         End Function
 
+        Public Function getPath() As String
+            Return _sPot
+        End Function
+
+        Public Function exists() As Boolean
+            Return System.IO.File.Exists(_sPot) OrElse Directory.Exists(_sPot)
+        End Function
+
+        ''' <summary>The folder part of the path; Nothing when the path has none.</summary>
+        Public Function getParentFile() As File
+            Dim n As Integer = _sPot.LastIndexOfAny(New Char() {"/"c, "\"c})
+            Return If(n <= 0, Nothing, New File(_sPot.Substring(0, n)))
+        End Function
+
+        Public Function mkdirs() As Boolean
+            If Directory.Exists(_sPot) Then Return False
+            Directory.CreateDirectory(_sPot)
+            Return True
+        End Function
+
         Public Function delete() As Boolean
             If System.IO.File.Exists(_sPot) Then
                 System.IO.File.Delete(_sPot)
