@@ -133,7 +133,7 @@ Partial Public Class HiBrowsePrint
         ' Text goes in device pixels (k to the millimetre), which GDI+ and libgdiplus place alike.
         Dim kf As Single = IIf(k = 0, _nMerilo, 0.75F)
         If k = 0 Then k = g.DpiX / 25.4F * IIf(_eEnota = GraphicsUnit.Millimeter, _nMerilo, 1)
-        Dim fz As Font = IIf(kf <> 1, New Font(f.FontFamily, f.Size * kf, f.Style), f)
+        Dim fz As Font = If(kf <> 1, New Font(f.FontFamily, f.Size * kf, f.Style), f)
         Dim m As Drawing2D.Matrix = g.Transform
         g.ResetTransform()
         g.PageUnit = GraphicsUnit.Pixel
@@ -149,6 +149,7 @@ Partial Public Class HiBrowsePrint
             g.DrawString(v(z), fz, b, tx * k, (y0 + z * _nH0) * k, sf)
         Next
         b.Dispose()
+        If fz IsNot f Then fz.Dispose()
         g.PageUnit = _eEnota
         g.PageScale = _nMerilo
         g.Transform = m
