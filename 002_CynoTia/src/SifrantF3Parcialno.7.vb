@@ -23,6 +23,7 @@ Partial Public Class SifrantF3Parcialno
             _sOrderBy = ""
             ' The ORDER BY tail is saved in _sOrderBy before the statement is cut at WHERE.
             If InStr(UCase(_sSql), "ORDER") <> 0 Then _sOrderBy = _Right(_sSql, Len(_sSql) - InStr(UCase(_sSql), "ORDER") + 1)
+            If InStr(UCase(_sSql), "ORDER") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
             ' InStrRev cuts at the last WHERE. In a statement this search built before, that is
             ' the subquery's, so the cut repeats to reach the outer WHERE as well; any WHERE in
             ' the base statement is dropped too.
@@ -201,6 +202,7 @@ Partial Public Class SifrantF3Parcialno
 
             _sOrderBy = ""
             If InStr(UCase(_sSql), "ORDER") <> 0 Then _sOrderBy = _Right(_sSql, Len(_sSql) - InStr(UCase(_sSql), "ORDER") + 1)
+            If InStr(UCase(_sSql), "ORDER") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
             ' InStr finds the first WHERE, so one cut removes the outer condition together with
             ' its subquery.
             If InStr(UCase(_sSql), "WHERE") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "WHERE") - 1)
