@@ -220,6 +220,7 @@ Partial Public Class SifrantF4
                 AddHandler objItem.Click, AddressOf _objDatotekeDGVMouseClick
                 objStrip.Items.Add(objItem)
             Next
+            If _objDatotekeDGV.ContextMenuStrip IsNot Nothing Then _objDatotekeDGV.ContextMenuStrip.Dispose()
             _objDatotekeDGV.ContextMenuStrip = objStrip
         End If
     End Sub
