@@ -53,6 +53,11 @@ Public Class KnjigovodstvoTests
         _Predogled()
         Assert.Equal(0.12D, CDec(_Sql("SELECT Saldo FROM PMTZVALUTACIJO001 WHERE Stranka=@p0", "       1")))
         Assert.Equal(300D, CDec(_Sql("SELECT Saldo FROM PMTZVALUTACIJO001 WHERE Stranka=@p0", "       2")))
+        ' A smallest balance with decimals, typed as the user's culture writes it.
+        _Meni("P_PMTZVALUTACIJO", "Saldo|0,50", "Naprej")
+        _Predogled()
+        Assert.Equal(0, CInt(_Sql("SELECT COUNT(*) FROM PMTZVALUTACIJO001 WHERE Stranka=@p0", "       1")))
+        Assert.Equal(300D, CDec(_Sql("SELECT Saldo FROM PMTZVALUTACIJO001 WHERE Stranka=@p0", "       2")))
     End Sub
 
     <Fact>

@@ -160,6 +160,11 @@ Public Class OstaloTests
             ZipIxdero.Uncompress(sArhiv, Path.Combine(sMapa, "nazaj") & "/")
             Assert.Equal(aPrva, File.ReadAllBytes(Path.Combine(sMapa, "nazaj", "prva.bin")))
             Assert.Equal(aDruga, File.ReadAllBytes(Path.Combine(sMapa, "nazaj", "druga.txt")))
+            ' A new archive under the same name replaces the old one.
+            Assert.True(ZipIxdero.Compress({sMapa & "\druga.txt"}, sArhiv))
+            Assert.True(ZipIxdero.Uncompress(sArhiv, Path.Combine(sMapa, "znova") & "/"))
+            Assert.Equal({"druga.txt"}, Directory.GetFiles(Path.Combine(sMapa, "znova")).Select(Function(s) Path.GetFileName(s)).ToArray)
+            Assert.Equal(aDruga, File.ReadAllBytes(Path.Combine(sMapa, "znova", "druga.txt")))
         Finally
             Directory.Delete(sMapa, True)
         End Try

@@ -152,6 +152,16 @@ Public Class PreglediTests
             Next
             Exporti_KNJ._izvozPDF_ANSI(sDat & "_ANSI.pdf", dt, False)
             Assert.Contains("(Gradnje Kova", File.ReadAllText(sDat & "_ANSI.pdf"))
+            ' A name with a quote, an ampersand, braces and a backslash.
+            For Each r As DataRow In dt.Rows
+                For Each c As DataColumn In dt.Columns
+                    If r(c).ToString = "Gradnje Kovač d.o.o." Then r(c) = "Cev 1/2"" & {M8} 1\2"
+                Next
+            Next
+            Exporti_KNJ._CreateExcelFile(sDat, dt)
+            Assert.Contains("=""Cev 1/2"""" &amp; {M8} 1\2""", File.ReadAllText(sDat & ".xls"))
+            Exporti_KNJ._WordRTF(sDat & ".rtf", dt)
+            Assert.Contains("Cev 1/2"" & \{M8\} 1\\2", File.ReadAllText(Path.Combine(AppVars._gsPotDoIzpisov, "T_HRTF" & AppVars._gsUporabnik & ".rtf"), enc1250))
         Finally
             File.Delete(sRtfTabela)
         End Try

@@ -148,7 +148,13 @@ Public Class SifrantiTests
         nPrej = IO.Directory.GetFiles(sMapa).Length
         frm._objDataGridView.Refresh()
         frm._objDataGridView.SelectAll()
-        frm._objMenu.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(m) m.Tag = "OVOJNICA").PerformClick()
+        ' A customer without an address gets an envelope too.
+        _Sql("UPDATE STRANKE SET NASLOV=NULL, POSTA=NULL WHERE SIFRA='       3'")
+        Try
+            frm._objMenu.DropDownItems.OfType(Of ToolStripMenuItem).First(Function(m) m.Tag = "OVOJNICA").PerformClick()
+        Finally
+            _Sql("UPDATE STRANKE SET NASLOV='Hauptstrasse 7', POSTA='9020' WHERE SIFRA='       3'")
+        End Try
         frm.Close()
         dKonec = Now.AddSeconds(30)
         Do While Now < dKonec AndAlso IO.Directory.GetFiles(sMapa).Length < nPrej + 3
