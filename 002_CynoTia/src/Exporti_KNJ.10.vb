@@ -14,6 +14,16 @@ Partial Module Exporti_KNJ
 
     Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
 
+    ''' <summary>The process id behind Excel's window; 0 where user32 is missing (Mono), so no process matches it.</summary>
+    Private Function _ExcelPid(ByVal objExcelApp As Object) As Integer
+        Dim nPid As Integer = 0
+        Try
+            GetWindowThreadProcessId(New IntPtr(CInt(objExcelApp.Hwnd)), nPid)
+        Catch
+        End Try
+        Return nPid
+    End Function
+
     ''' <summary>
     ''' Writes the table to a new workbook, saves it as "_sOutputFileName.xls" and opens it with its
     ''' associated program. Errors are only logged and never reach the caller.
@@ -83,11 +93,7 @@ Partial Module Exporti_KNJ
             ' form. The user's culture is restored in Finally.
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-us")
             objExcelApp = CreateObject("Excel.Application")
-            Try
-                GetWindowThreadProcessId(New IntPtr(objExcelApp.Hwnd), nExcelPid)
-            Catch
-                nExcelPid = 0
-            End Try
+            nExcelPid = _ExcelPid(objExcelApp)
             objExcelApp.Visible = False
             objExcelApp.ScreenUpdating = False
             objExcelApp.DisplayAlerts = False

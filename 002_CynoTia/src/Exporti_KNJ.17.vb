@@ -27,12 +27,7 @@ Partial Module Exporti_KNJ
             If fix.Exists Then fix.Delete()
 
             appe.Visible = False
-            Dim _nExcelPid As Integer = 0
-            Try
-                GetWindowThreadProcessId(New IntPtr(appe.Hwnd), _nExcelPid)
-            Catch
-                _nExcelPid = 0
-            End Try
+            Dim _nExcelPid As Integer = _ExcelPid(appe)
             ' Excel interop calls can fail when the thread culture differs from the installed
             ' Excel language, so en-US is forced here; the caller's culture is restored after
             ' saving and again in Finally.

@@ -25,7 +25,7 @@ Partial Module Exporti_KNJ
 
         Try
             If Trim(mDic.JeNul(_sRtext, "")) = "" Then Exit Sub
-            _sRtext = Replace(Replace(Replace(_sRtext, "\", "\\"), "{", "\{"), "}", "\}")
+            _sRtext = _RtfTekst(_sRtext)
 
             ' Maps to the f0/f1/f2 entries of the font table written in the document header. Any
             ' other font falls back to f0 (Times New Roman).
@@ -74,6 +74,11 @@ Partial Module Exporti_KNJ
 
         End Try
     End Sub
+
+    ''' <summary>Text for an RTF document: backslashes and braces escaped, so they are not read as control words or groups.</summary>
+    Private Function _RtfTekst(ByVal _sTekst As String) As String
+        Return Replace(Replace(Replace(_sTekst, "\", "\\"), "{", "\{"), "}", "\}")
+    End Function
     '------------------------------------------------------------------------------
     Public Function _MakePropertyValue(ByVal cName, ByVal uValue) As Object
         Dim oServiceManager As Object

@@ -68,7 +68,7 @@ Partial Module Exporti_KNJ
                 End If
 
                 ' [REV12]
-                niz = Split(Replace(Replace(Replace(_sRtext, "\", "\\"), "{", "\{"), "}", "\}"), vbCr)
+                niz = Split(_RtfTekst(_sRtext), vbCr)
                 niz(0) = Replace(niz(0), "ß", " ")
                 ' The first line opens a fresh frame (\pard), placed relative to the page
                 ' (\pvpg\phpg) and not wrapped. Its size and position are rounded to whole units.
