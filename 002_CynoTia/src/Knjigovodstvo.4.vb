@@ -346,7 +346,7 @@ Partial Module Knjigovodstvo
                                     Exit Sub
                                 Else
                                     If dtAOP.Rows(0).Item("Obdelano").ToString = "1" Then
-                                        sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", CStr(dtAOP.Rows(0).Item("Vrednost")))
+                                        sFormula = _ZamenjajOznako(sFormula, FormArr(ik), dtAOP.Rows(0).Item("Vrednost"))
 
 
                                     Else
@@ -361,9 +361,9 @@ Partial Module Knjigovodstvo
                                 rowsArr = dtVredn.[Select]("ImeSpr='" & FormArr(ik) & "'")
                                 If rowsArr.Length = 0 Then
                                     ' An unknown variable name counts as 0 and raises no message.
-                                    sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", "0")
+                                    sFormula = _ZamenjajOznako(sFormula, FormArr(ik), "0")
                                 Else
-                                    sFormula = Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(FormArr(ik))) & "(?![\w.,])", CStr(rowsArr(0).Item("Vrednost")))
+                                    sFormula = _ZamenjajOznako(sFormula, FormArr(ik), rowsArr(0).Item("Vrednost"))
 
                                 End If
 
@@ -477,5 +477,10 @@ NaslednjaVrstica:
 
 
     End Sub
+
+    ''' <summary>The formula with each whole reference (a line or variable name, not part of a longer name or number) replaced by the value.</summary>
+    Private Function _ZamenjajOznako(ByVal sFormula As String, ByVal sOznaka As Object, ByVal vVrednost As Object) As String
+        Return Regex.Replace(sFormula, "(?<![\w.,])" & Regex.Escape(CStr(sOznaka)) & "(?![\w.,])", CStr(vVrednost))
+    End Function
 
 End Module
