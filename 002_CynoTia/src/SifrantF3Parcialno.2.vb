@@ -51,7 +51,7 @@ Partial Public Class SifrantF3Parcialno
                     ' BY naziv (36 chars, ORDER at 23), 36 - 23 + 1 = 14 chars gives ORDER BY
                     ' naziv.
                     If InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) <> 0 Then _sOrderBy = _Right(_objSifrantF3._sSql, Len(_objSifrantF3._sSql) - InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) + 1)
-                    If InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) <> 0 Then _objSifrantF3._sSql = _Left(_objSifrantF3._sSql, InStr(UCase(_objSifrantF3._sSql), "ORDER", CompareMethod.Binary) - 1)
+                    _objSifrantF3._sSql = _BrezOrderBy(_objSifrantF3._sSql)
                     ' ORDER BY is cut off first and kept only in _sOrderBy; cutting at WHERE
                     ' then drops the old condition.
                     If InStr(UCase(_objSifrantF3._sSql), "WHERE", CompareMethod.Binary) <> 0 Then _objSifrantF3._sSql = _Left(_objSifrantF3._sSql, InStr(UCase(_objSifrantF3._sSql), "WHERE", CompareMethod.Binary) - 1)
@@ -196,7 +196,7 @@ Partial Public Class SifrantF3Parcialno
                                                 ' place.
                                                 If Sql.Contains("WHERE") Then Sql = _Left(Sql, InStr(Sql, "WHERE", CompareMethod.Text) - 1)
                                                 If _sDelniPogojDokGlave <> "" Then
-                                                    If InStr(UCase(Sql), "ORDER", CompareMethod.Binary) <> 0 Then Sql = _Left(Sql, InStr(UCase(Sql), "ORDER", CompareMethod.Binary) - 1)
+                                                    Sql = _BrezOrderBy(Sql)
                                                     Sql = Sql & " WHERE  " & _sDelniPogojDokGlave
                                                 End If
 

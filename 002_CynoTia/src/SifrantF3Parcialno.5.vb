@@ -372,11 +372,7 @@ Partial Public Class SifrantF3Parcialno
                                         If _sSql.Contains("WHERE") = True Then
                                             da._sSQL = _Left(_sSql, InStr(_sSql, "WHERE", CompareMethod.Text) - 1)
                                         Else
-                                            If InStr(UCase(_sSql), "ORDER") <> 0 Then
-                                                da._sSQL = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
-                                            Else
-                                                da._sSQL = _sSql
-                                            End If
+                                            da._sSQL = _BrezOrderBy(_sSql)
                                         End If
                                     Else
                                         da._sSQL = "SELECT * FROM " + _sSifrant.ToUpper

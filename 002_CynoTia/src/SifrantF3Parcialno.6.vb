@@ -504,7 +504,7 @@ Partial Public Class SifrantF3Parcialno
                                 If (_sSql.Contains("WHERE")) Then
                                     _objPodatki._sSQL = SplosneFinP._Left(_sSql, InStr(_sSql, "WHERE", vbTextCompare) - 1)
                                 Else
-                                    _objPodatki._sSQL = If(InStr(UCase(_sSql), "ORDER") <> 0, SplosneFinP._Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1), _sSql)
+                                    _objPodatki._sSQL = _BrezOrderBy(_sSql)
                                 End If
                             Else
                                 _objPodatki._sSQL = "SELECT * FROM " & _sSifrant.ToUpper

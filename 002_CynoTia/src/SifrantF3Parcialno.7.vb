@@ -23,7 +23,7 @@ Partial Public Class SifrantF3Parcialno
             _sOrderBy = ""
             ' The ORDER BY tail is saved in _sOrderBy before the statement is cut at WHERE.
             If InStr(UCase(_sSql), "ORDER") <> 0 Then _sOrderBy = _Right(_sSql, Len(_sSql) - InStr(UCase(_sSql), "ORDER") + 1)
-            If InStr(UCase(_sSql), "ORDER") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
+            _sSql = _BrezOrderBy(_sSql)
             ' InStrRev cuts at the last WHERE. In a statement this search built before, that is
             ' the subquery's, so the cut repeats to reach the outer WHERE as well; any WHERE in
             ' the base statement is dropped too.
@@ -202,7 +202,7 @@ Partial Public Class SifrantF3Parcialno
 
             _sOrderBy = ""
             If InStr(UCase(_sSql), "ORDER") <> 0 Then _sOrderBy = _Right(_sSql, Len(_sSql) - InStr(UCase(_sSql), "ORDER") + 1)
-            If InStr(UCase(_sSql), "ORDER") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "ORDER") - 1)
+            _sSql = _BrezOrderBy(_sSql)
             ' InStr finds the first WHERE, so one cut removes the outer condition together with
             ' its subquery.
             If InStr(UCase(_sSql), "WHERE") <> 0 Then _sSql = _Left(_sSql, InStr(UCase(_sSql), "WHERE") - 1)
@@ -285,5 +285,11 @@ Partial Public Class SifrantF3Parcialno
             hc._ExecuteStoredProcedure()
         End Using
     End Sub
+
+    ''' <summary>The statement without its ORDER BY tail, so a condition can follow it.</summary>
+    Private Shared Function _BrezOrderBy(ByVal sSql As String) As String
+        If InStr(UCase(sSql), "ORDER") <> 0 Then Return _Left(sSql, InStr(UCase(sSql), "ORDER") - 1)
+        Return sSql
+    End Function
 
 End Class
