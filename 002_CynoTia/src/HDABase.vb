@@ -350,6 +350,13 @@ Public Class HDABase
         Loop
     End Sub
 
+    ''' <summary>True for text that starts, after any leading white space, with SELECT, INSERT, UPDATE or DELETE and a space, tab or line break.</summary>
+    Friend Shared Function _JeStavekSQL(ByVal _sSQL As String) As Boolean
+        Dim _sZacetek As String = Left(_sSQL.TrimStart(), 7).ToUpper
+        Return _sZacetek.Length = 7 AndAlso (" " & vbCr & vbLf & vbTab).Contains(_sZacetek(6)) AndAlso
+            (_sZacetek.StartsWith("SELECT") Or _sZacetek.StartsWith("INSERT") Or _sZacetek.StartsWith("UPDATE") Or _sZacetek.StartsWith("DELETE"))
+    End Function
+
     ''' <summary>
     ''' Builds a command on this instance's connection only when none exists. "" shares the "P"
     ''' branch. For "A", "B" and "E" the OleDb command is built on every
@@ -382,8 +389,7 @@ Public Class HDABase
                     ' these four words followed by a space, tab or line break is taken as a stored
                     ' procedure name ("exec p", "WITH ..."). Methods that need plain text set
                     ' CommandType again after this call.
-                    Dim _sZacetek As String = _sSQL.TrimStart().Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").ToUpper
-                    If Not _sZacetek.StartsWith("SELECT ") And Not _sZacetek.StartsWith("INSERT ") And Not _sZacetek.StartsWith("UPDATE ") And Not _sZacetek.StartsWith("DELETE ") Then
+                    If Not _JeStavekSQL(_sSQL) Then
                         'Ce vsebuje SELECT ali INSERT ali UPDATE ali DELETE
                         'je potrebno najprej napisat "exec stroredprocedure"
                         If _sTipBaze = "A" Or _sTipBaze = "B" Or _sTipBaze = "E" Then

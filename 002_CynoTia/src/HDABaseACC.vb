@@ -145,8 +145,7 @@ Public Class HDABaseACC
                 ' Text not starting with SELECT, INSERT, UPDATE or DELETE plus a space, tab or line
                 ' break, in any case and after any leading white space, is run as a stored
                 ' procedure name.
-                Dim _sZacetek As String = _sSQL.TrimStart().Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ").ToUpper
-                If Not (_sZacetek.StartsWith("SELECT ") Or _sZacetek.StartsWith("INSERT ") Or _sZacetek.StartsWith("UPDATE ") Or _sZacetek.StartsWith("DELETE ")) Then
+                If Not HDABase._JeStavekSQL(_sSQL) Then
                     _cobjComm.CommandType = CommandType.StoredProcedure
                 End If
 
