@@ -4,6 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Data.SqlClient
 Imports PdfSharp.Pdf
 Imports PdfSharp.Drawing
+Imports System.Text.RegularExpressions
 
 Partial Module mDic
 
@@ -44,9 +45,8 @@ Partial Module mDic
                 i = _HiText._Index
 
                 '****Text za []
+                _sPog = _HiText._sDataField
                 If InStr(1, _sSqlStavek, "<<") Then
-
-                    _sPog = _HiText._sDataField
                     _sVredn = ""
                     If InStr(1, _sPog, "<<") Then
                         If InStr(1, _sPog, "<<vrednost>>") Then
@@ -94,18 +94,18 @@ Partial Module mDic
                 '****Text > datumska polja
                 If InStr(_sPog, "<\HiText;" & _HiText._Index) <> 0 Then
                     If _HiText._JeDatum Then
-                        _sPog = Replace(_sPog, "<\HiText;" & _HiText._Index, _PretvoriV_SQLDatum(_HiText._Vsebina, False), 1, -1)
+                        _sPog = _ZamenjajHiText(_sPog, "<\HiText;" & _HiText._Index, _PretvoriV_SQLDatum(_HiText._Vsebina, False))
                     Else
-                        _sPog = Replace(_sPog, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina), 1, -1)
+                        _sPog = _ZamenjajHiText(_sPog, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina))
                     End If
                 End If
 
                 If InStr(_sSqlStavek, "<\HiText;" & _HiText._Index) <> 0 Then
                     If _HiText._JeDatum Then
                         If _HiText._Vsebina <> "" Then
-                            _sSqlStavek = Replace(_sSqlStavek, "<\HiText;" & _HiText._Index, Replace(_PretvoriV_SQLDatum(_HiText._Vsebina, False), "'", ""), 1, -1)
+                            _sSqlStavek = _ZamenjajHiText(_sSqlStavek, "<\HiText;" & _HiText._Index, Replace(_PretvoriV_SQLDatum(_HiText._Vsebina, False), "'", ""))
                         Else
-                            _sSqlStavek = Replace(_sSqlStavek, "<\HiText;" & _HiText._Index, "", 1, -1)
+                            _sSqlStavek = _ZamenjajHiText(_sSqlStavek, "<\HiText;" & _HiText._Index, "")
                         End If
                     End If
                 End If
@@ -127,7 +127,7 @@ Partial Module mDic
 
                 If _sK <> "" Then
                     For ii = 0 To _like.Length - 1
-                        If i = _like(ii) Then
+                        If IsNumeric(_like(ii)) AndAlso i = _like(ii) Then
                             bBoj = True
                             Exit For
                         End If
@@ -167,11 +167,11 @@ Partial Module mDic
                         End If
 
                         If InStr(_sSqlpogoj, "<\HiText;" & _HiText._Index) <> 0 Then
-                            _sSqlpogoj = Replace(_sSqlpogoj, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina), 1, -1)
+                            _sSqlpogoj = _ZamenjajHiText(_sSqlpogoj, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina))
                         End If
 
                         If InStr(_sSqlStavek, "<\HiText;" & _HiText._Index) <> 0 Then
-                            _sSqlStavek = Replace(_sSqlStavek, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina), 1, -1)
+                            _sSqlStavek = _ZamenjajHiText(_sSqlStavek, "<\HiText;" & _HiText._Index, _SqlNiz(_HiText._Vsebina))
                         End If
 
 
@@ -670,6 +670,14 @@ Partial Module mDic
     Private Function _SqlNiz(ByVal s As String) As String
         If s Is Nothing Then Return s
         Return Replace(s, "'", "''")
+    End Function
+
+    ''' <summary>
+    ''' Replaces a "<\HiText;n" placeholder only where no further digit follows it, so index 1
+    ''' leaves "<\HiText;10" for field 10.
+    ''' </summary>
+    Private Function _ZamenjajHiText(ByVal s As String, ByVal kljuc As String, ByVal v As String) As String
+        Return Regex.Replace(s, Regex.Escape(kljuc) & "(?!\d)", Function(m) v)
     End Function
 
 End Module
