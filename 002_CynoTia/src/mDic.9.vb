@@ -29,6 +29,7 @@ Partial Module mDic
             tabDef = Nothing
         Catch ex As Exception
             _HisLog(ex.Message & "/" & ex.ToString, False)
+            Throw
         End Try
     End Sub
 
@@ -99,10 +100,10 @@ Partial Module mDic
                                 objHiText = objControl
 
                                 If InStr(strSourceOriginal, "<\HiText;" + CStr(objHiText._Index)) Then
-                                    strSourceOriginal = Replace(strSourceOriginal, "<\HiText;" + CStr(objHiText._Index), objHiText._Vsebina)
+                                    strSourceOriginal = _ZamenjajHiText(strSourceOriginal, "<\HiText;" + CStr(objHiText._Index), objHiText._Vsebina)
                                 End If
                                 If InStr(sql, "<\HiText;" + CStr(objHiText._Index)) Then
-                                    sql = Replace(sql, "<\HiText;" + CStr(objHiText._Index), Replace(objHiText._Vsebina, "'", "''"))
+                                    sql = _ZamenjajHiText(sql, "<\HiText;" + CStr(objHiText._Index), Replace(objHiText._Vsebina, "'", "''"))
                                 End If
                             End If
                         Next
@@ -226,7 +227,7 @@ Partial Module mDic
                                 If IsDate(objHiText._Vsebina) Then
                                     sql = Replace(sql, "'<\HiText;" + CStr(objHiText._Index) + "'", _PretvoriV_SQLDatum(objHiText._Vsebina, False))
                                 Else
-                                    sql = Replace(sql, "<\HiText;" + CStr(objHiText._Index), Replace(objHiText._Vsebina, "'", "''"))
+                                    sql = _ZamenjajHiText(sql, "<\HiText;" + CStr(objHiText._Index), Replace(objHiText._Vsebina, "'", "''"))
                                 End If
                             End If
                         Next
@@ -343,7 +344,7 @@ Partial Module mDic
                 sql = Replace(sql, "<<BREZORDER>>", "")
                 sql = Replace(sql, "<<brezorder>>", "")
                 If InStr(UCase(sql), "<<BREZORDER>>") Then
-                    sql = Replace(UCase(sql), "<<BREZORDER>>", "")
+                    sql = Replace(sql, "<<BREZORDER>>", "", 1, -1, CompareMethod.Text)
                 End If
                 sql = Replace(sql, "<<sDomValuta>>", AppVars._gDomValuta)
                 If InStr(sql, "<<GN_PRENOSTUDINEZAVEZANCEV>>") Then
@@ -358,6 +359,7 @@ Partial Module mDic
 
         Catch ex As Exception
             _HisLog(ex.Message & "/" & ex.ToString, False)
+            Throw
         Finally
             objRB = Nothing
             objRB = Nothing
