@@ -115,9 +115,9 @@ Partial Module mDic
                 End If
 
 
-                ' Alignment is read from the first row only when at least two rows exist. With
-                ' none or one, the tabs stay at the top.
-                If UBound(_NAST, 1) > 0 Then
+                ' Alignment is read from the first row when at least one row exists. With
+                ' none, the tabs stay at the top.
+                If UBound(_NAST, 1) >= 0 Then
                     _oTabControl.Location = New System.Drawing.Point(0, 0)
                     _oTabControl.Height = _objForma.Height - 90
                     _oTabControl.Width = _objForma.Width
@@ -157,6 +157,7 @@ Partial Module mDic
                 _oTabControl.TabStop = False
                 _oTabControl.Visible = True
                 _oTabControl.ItemSize = New System.Drawing.Size(300, 30)
+                _oTabControl.ResumeLayout()
             Else
                 If Not _objTabConP Is Nothing Then
                     _oTabControl = _objTabConP
