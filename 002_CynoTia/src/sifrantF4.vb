@@ -44,7 +44,7 @@ Partial Public Class SifrantF4
             If _sTabeladic.ToUpper = "KONTO" Then
                 _sRTZamenjava1 = _Right(AppVars._gsLetoGK, 2)
                 ' ToUpper applies to the whole register name, not only the placeholder.
-                _sSifrant = _sSifrant.ToUpper.Replace("<<_GSLETOGK>>", AppVars._gsLetoGK.Substring(2, 2))
+                If _sSifrant IsNot Nothing Then _sSifrant = _sSifrant.ToUpper.Replace("<<_GSLETOGK>>", AppVars._gsLetoGK.Substring(2, 2))
             End If
 
             ' The register name is derived by stripping known suffixes from the dictionary table
