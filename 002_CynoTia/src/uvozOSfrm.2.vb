@@ -284,7 +284,7 @@ Partial Public Class uvozOSfrm
              "'" & mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("opombe").ToString) & "');" & _
              "INSERT INTO knjigapoek(Knjizeno,Opis,Izstavljeno," & _
              "Konto,Racun,Stranka,Valuta,Placilo,Tarifa,delno,pri_odh,nac_pla," & _
-             "sklic_dob,sif_zvez,Leto,ddvpo,znesekpo) VALUES(" & _
+             "sklic_dob,sif_zvez,Leto,ddvpo,znesekpo,zapstpo) VALUES(" & _
              mDic._PretvoriV_SQLDatum(_hdbcDBFJet._objDataReaderOleDB("d_knj").ToString, False) & "," & _
              "'" & mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("opis").ToString) & "'," & _
              mDic._PretvoriV_SQLDatum(_hdbcDBFJet._objDataReaderOleDB("d_dog").ToString, False) & ",'" & _
@@ -299,9 +299,10 @@ Partial Public Class uvozOSfrm
              mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("nac_pla").ToString) & "','" & _
              mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("sklic_dob").ToString) & "','" & _
              mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("sif_zvez").ToString) & "'," & _
-             (Now.Year - 1) & "," & _
+             Now.Year & "," & _
              mDic._PretvoriV_SQLDbl(CType(mDic.JeNul(_hdbcDBFJet._objDataReaderOleDB("ddv"), 0), Decimal)) & "," & _
-             mDic._PretvoriV_SQLDbl(CType(mDic.JeNul(_hdbcDBFJet._objDataReaderOleDB("znesek"), 0), Decimal)) & ")"
+             mDic._PretvoriV_SQLDbl(CType(mDic.JeNul(_hdbcDBFJet._objDataReaderOleDB("znesek"), 0), Decimal)) & "," & _
+             _hdbcDBFJet._objDataReaderOleDB("zap").ToString & ")"
                             _hdbcSQL._ExecuteStoredProcedure()
                         End While
                     End If
@@ -454,6 +455,7 @@ Partial Public Class uvozOSfrm
                 mDic._MojMsg("Baza je uspešno uvožena", "kreiranje baze", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
             Catch ex As Exception
                 MessageBox.Show(ex.Message, _gsUporabnik)
+                Return
             End Try
         End Using
 
