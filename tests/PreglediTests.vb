@@ -94,6 +94,16 @@ Public Class PreglediTests
         iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
         Assert.Equal({"Kladivo 500 g", "Vijak M8x40 pocinkan"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
         Assert.Contains("Število artiklov:|2|||Skupaj:|145,00|754,50|", _Vrstice(iz._objHiBrowseDT, "KONEC"))
+
+        ' [[C1]] in the rows' condition leaves the second check box out of it; the text field still filters.
+        _Sql("UPDATE CYNOTIADIC.dbo.P_SIFRBLAG SET C_WHERE = @p0 WHERE TIP = 'PTV_ITERACIJA'", "[[C1]]")
+        Try
+            mDic._VAR("b.NAZIV LIKE '%<<vrednost>>%'", pg, "orodja")
+            iz = PreglediProcedure._IzpisiPregled("P_SIFRBLAG", pg)
+            Assert.Equal({"Servis orodja"}, _Vrstice(iz._objHiBrowseDT, "VRSTICA").Select(Function(s) s.Split("|"c)(1)).ToArray)
+        Finally
+            _Sql("UPDATE CYNOTIADIC.dbo.P_SIFRBLAG SET C_WHERE = NULL WHERE TIP = 'PTV_ITERACIJA'")
+        End Try
     End Sub
 
     <Fact>
