@@ -38,8 +38,9 @@ Partial Module Exporti_KNJ
             End Using
 
 
+            Dim _sImeBrezXls As String = _Replace(_sOutputFileName, ".xls", "")
             ' Retry checks the file again. Abort or Ignore leaves without writing anything.
-            Do While _IsFileOpen(_Replace(_sOutputFileName, ".xls", "") & ".xls")
+            Do While _IsFileOpen(_sImeBrezXls & ".xls")
                 dgTIP = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
 
                 If dgTIP = DialogResult.Retry Then
@@ -49,12 +50,12 @@ Partial Module Exporti_KNJ
             Loop
             ' The writer below opens in append mode. Deleting the old file first keeps new markup
             ' from being added after the old content.
-            Dim fFile As New IO.FileInfo(_Replace(_sOutputFileName, ".xls", "") & ".xls")
+            Dim fFile As New IO.FileInfo(_sImeBrezXls & ".xls")
             If fFile.Exists Then
                 fFile.Delete()
             End If
 
-            Do While _IsFileOpen(_Replace(_sOutputFileName, ".xls", "") & ".xlsx")
+            Do While _IsFileOpen(_sImeBrezXls & ".xlsx")
                 dgTIP = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
 
                 If dgTIP = DialogResult.Retry Then
@@ -62,7 +63,7 @@ Partial Module Exporti_KNJ
                     Exit Sub
                 End If
             Loop
-            Dim fFilex As New IO.FileInfo(_Replace(_sOutputFileName, ".xls", "") & ".xlsx")
+            Dim fFilex As New IO.FileInfo(_sImeBrezXls & ".xlsx")
             If fFilex.Exists Then
                 fFilex.Delete()
             End If
@@ -344,16 +345,16 @@ SkipRow1:
             Dim oWrite As IO.StreamWriter
             If bExcel12 Then
                 ' Output is UTF-16 (Encoding.Unicode), so the file starts with a byte-order mark.
-                oWrite = New IO.StreamWriter(_Replace(_sOutputFileName, ".xls", "") & ".xls", True, System.Text.Encoding.Unicode)
+                oWrite = New IO.StreamWriter(_sImeBrezXls & ".xls", True, System.Text.Encoding.Unicode)
             Else
-                oWrite = New IO.StreamWriter(_Replace(_sOutputFileName, ".xls", "") & ".xls", True, System.Text.Encoding.Unicode)
+                oWrite = New IO.StreamWriter(_sImeBrezXls & ".xls", True, System.Text.Encoding.Unicode)
             End If
             oWrite.Write(InputString.ToString)
             oWrite.Close()
 
             ' The OpenOffice path returns before any Excel process is touched.
             If bOffice Then
-                _OdpriOpenOffice(_Replace(_sOutputFileName, ".xls", "") & ".xls")
+                _OdpriOpenOffice(_sImeBrezXls & ".xls")
                 Exit Sub
             End If
 
@@ -374,9 +375,9 @@ SkipRow1:
 
             Dim Proc As New Process
             If bExcel12 Then
-                Proc.StartInfo.FileName = _Replace(_sOutputFileName, ".xls", "") & ".xls"
+                Proc.StartInfo.FileName = _sImeBrezXls & ".xls"
             Else
-                Proc.StartInfo.FileName = _Replace(_sOutputFileName, ".xls", "") & ".xls"
+                Proc.StartInfo.FileName = _sImeBrezXls & ".xls"
             End If
             ' With the .NET Framework default of shell execute, the file opens in whatever program
             ' is registered for .xls.
