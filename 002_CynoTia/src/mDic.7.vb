@@ -51,11 +51,7 @@ Partial Module mDic
                         _sSelect = Replace(_sSelect, "<<pogoj>>", _sWhere)
                         'v primeru ko obstaja _sWhere(pogoj) le ta zasenči in ponadomesti <<pogoj>>
                         If InStr(1, _sSelect, "<<Wpogoj>>") <> 0 Then
-                            If InStr(1, Trim(_sWhere), "where", vbTextCompare) = 1 Then
-                                _sWhere = Mid(Trim(_sWhere), 6)
-                            ElseIf InStr(1, Trim(_sWhere), "WHERE", vbTextCompare) = 1 Then
-                                _sWhere = Mid(Trim(_sWhere), 6)
-                            End If
+                            If InStr(1, Trim(_sWhere), "where", vbTextCompare) = 1 Then _sWhere = Mid(Trim(_sWhere), 6)
                             _sSelect = Replace(_sSelect, "<<Wpogoj>>", _sWhere)
                         End If
                         If Trim(_sOrder) <> "" And _HDA_SC._objDataReader("C_ORDER_GROUP").ToString.Trim.ToUpper <> "<<BREZORDER>>" Then
