@@ -201,9 +201,8 @@ Partial Public Class SifrantF4
             objContextKontaktiDGVStrip.Items.Add(objContextModifyKontaktMenuItem)
             AddHandler objContextModifyKontaktMenuItem.Click, AddressOf _objKontaktiDGVMouseClick
 
-            Dim objStariKontaktiDGVStrip As ContextMenuStrip = _objKontaktiDGV.ContextMenuStrip
+            If _objKontaktiDGV.ContextMenuStrip IsNot Nothing Then _objKontaktiDGV.ContextMenuStrip.Dispose()
             _objKontaktiDGV.ContextMenuStrip = objContextKontaktiDGVStrip
-            If objStariKontaktiDGVStrip IsNot Nothing Then objStariKontaktiDGVStrip.Dispose()
         End If
     End Sub
 
