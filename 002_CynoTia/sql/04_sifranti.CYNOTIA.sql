@@ -1,8 +1,8 @@
 -- Company database ("P"): the code lists BLAGO and STRANKE with their side tables, the stock and
--- movement tables, envelopes, code-list print layouts and the procedures the SQL path calls
--- (jobs 2-7). Columns follow what the program reads and writes; positional INSERTs in the program
--- fix the column order of BLAGO, BLAGOLOC, BLAGNAZ (SifrantF3Parcialno.5.vb, copy to a new code)
--- and STRNAZ (SifrantF4.2.vb). Codes are right-aligned with spaces as the program proposes them:
+-- movement tables, envelopes, code-list print layouts and the procedures the SQL path calls.
+-- Columns follow what the program reads and writes; positional INSERTs in the program
+-- fix the column order of BLAGO, BLAGOLOC, BLAGNAZ (SifrantF3Parcialno.DataGridViewCMenuClick.vb, copy to a new code)
+-- and STRNAZ (SifrantF4.GumbShrani.vb). Codes are right-aligned with spaces as the program proposes them:
 -- items to 13 (DOLZINASIFREB), customers to 8, warehouses to 3.
 IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'PROGINF' AND COLUMN_NAME = 'NAZIV1')
 ALTER TABLE PROGINF ADD NAZIV1 varchar(100) NULL
@@ -75,7 +75,7 @@ GO
 IF NOT EXISTS (SELECT * FROM NASTAVITVE WHERE UPORABNIK = '001' AND SPREMENLJIVKA = 'F3FILTERBLAGA')
 INSERT INTO NASTAVITVE (UPORABNIK, SPREMENLJIVKA, TIP, VREDNOST, OPIS, LABELA, ZAPOREDJE, VRSTA, COLOR) VALUES ('001', 'F3FILTERBLAGA', 'S', '', 'F3FILTERBLAGA', 'H', 14, '', '')
 GO
--- BLAGO: every column of the copy in SifrantF3Parcialno.5.vb (context menu 26), in its order.
+-- BLAGO: every column of the copy in SifrantF3Parcialno.DataGridViewCMenuClick.vb (context menu 26), in its order.
 IF OBJECT_ID('BLAGO') IS NULL
 CREATE TABLE BLAGO (SIFRABLAGA nvarchar(30) NOT NULL PRIMARY KEY, KODA nvarchar(30), NAZIV nvarchar(100), TIPBLAGA nvarchar(1), ME nvarchar(5),
     SIFRADAVKA nvarchar(2), GRUPA nvarchar(7), PODGRUPA nvarchar(7), PODPODGRUPA nvarchar(7), DOBAVITELJ nvarchar(8),
@@ -106,7 +106,7 @@ INSERT INTO BLAGO (SIFRABLAGA, KODA, NAZIV, TIPBLAGA, ME, SIFRADAVKA, GRUPA, DOB
     ('            2', '3830001000028', 'Kladivo 500 g', 'M', 'KOS', '22', 'ORO', '       2', 22, 12.9, 15.74, 8.0, 50, '82052000', 'SI', 0.5, 0.6, '  1', '3830001000028', '', 1, 0, '20260102', 'Skrbnik', 0, 0, 0, 0, 0, 0, 0),
     ('            3', '3830001000035', 'Servis orodja', 'S', 'URA', '22', 'STO', '', 22, 35.0, 42.7, 0, 0, '', 'SI', 0, 0, '  1', '', 'Brez prometa', 1, 0, '20260102', 'Skrbnik', 0, 0, 0, 0, 0, 0, 0)
 GO
--- BLAGOLOC: the column order of the copy in SifrantF3Parcialno.5.vb; keyed on SIFRABLAGAL.
+-- BLAGOLOC: the column order of the copy in SifrantF3Parcialno.DataGridViewCMenuClick.vb; keyed on SIFRABLAGAL.
 IF OBJECT_ID('BLAGOLOC') IS NULL
 CREATE TABLE BLAGOLOC (SIFRABLAGAL nvarchar(30) NOT NULL, CENAVTOCKA decimal(18,2), IMEVALUTE nvarchar(3), DATUMPRVIP datetime, DATUMZNAB datetime,
     ZNABCENA decimal(18,4), ZODVSTROS decimal(18,2), ZALOGACELA decimal(18,4), DOBZALOGA decimal(18,4), ODPBLGSALDO decimal(18,4),
@@ -122,7 +122,7 @@ INSERT INTO BLAGOLOC (SIFRABLAGAL, IMEVALUTE, DATUMPRVIP, DATUMZNAB, ZNABCENA, Z
     ('            2', 'EUR', '20260112', '20260112', 8.0, 55, 0, 0, 0, 5),
     ('            3', 'EUR', NULL, NULL, 0, 0, 0, 0, 0, 0)
 GO
--- BLAGNAZ and STRNAZ: extra descriptions; positional INSERTs in SifrantF4.2.vb/.5.vb fix the order.
+-- BLAGNAZ and STRNAZ: extra descriptions; positional INSERTs in SifrantF4.GumbShrani.vb and SifrantF4.Nalozi_StrankoVOblak.vb fix the order.
 IF OBJECT_ID('BLAGNAZ') IS NULL
 CREATE TABLE BLAGNAZ (SIFRABLAGA nvarchar(30) NOT NULL, TIP nvarchar(3), NAZIV nvarchar(max), MERSKAENOT nvarchar(5), NASLOVNAZ nvarchar(60), VARIANTAS nvarchar(30))
 GO
@@ -131,7 +131,7 @@ INSERT INTO BLAGNAZ (SIFRABLAGA, TIP, NAZIV, MERSKAENOT, NASLOVNAZ, VARIANTAS) V
     ('            1', '1', 'Vijak s šestrobo glavo, DIN 933, trdnost 8.8', 'KOS', 'Tehnični opis', ''),
     ('            2', '1', 'Kovano jeklo, lesen ročaj', 'KOS', 'Opis', '')
 GO
--- STRANKE: the columns of the import in MFunkcijeOS.5.vb, plus those the code lists read (no NAZIV: the
+-- STRANKE: the columns of the import in MFunkcijeOS.UVOZI_IZ_MDB.vb, plus those the code lists read (no NAZIV: the
 -- print joins STRNAZ.NAZIV).
 IF OBJECT_ID('STRANKE') IS NULL
 CREATE TABLE STRANKE (SIFRA nvarchar(8) NOT NULL PRIMARY KEY, PLACNIK nvarchar(8), NAZIV1 nvarchar(100), NAZIV2 nvarchar(100), NASLOV nvarchar(100),
@@ -157,7 +157,7 @@ IF NOT EXISTS (SELECT * FROM STRNAZ)
 INSERT INTO STRNAZ (SIFRA, NAZIV) VALUES
     ('       1', 'Dostava samo ob delavnikih')
 GO
--- STRAN_KONTAKT: the contact search of the customer list (SifrantF3Parcialno.7.vb).
+-- STRAN_KONTAKT: the contact search of the customer list (SifrantF3Parcialno.Iskanje.vb).
 IF OBJECT_ID('STRAN_KONTAKT') IS NULL
 CREATE TABLE STRAN_KONTAKT (SIFRA_KONTAKTA nvarchar(8) NOT NULL, STRANKA nvarchar(8), IMEPRIIMEK nvarchar(60), TELEFONSL nvarchar(40), TELEFONPRIV nvarchar(40), EMAIL nvarchar(100), FAX nvarchar(40))
 GO
@@ -165,7 +165,7 @@ IF NOT EXISTS (SELECT * FROM STRAN_KONTAKT)
 INSERT INTO STRAN_KONTAKT (SIFRA_KONTAKTA, STRANKA, IMEPRIIMEK, TELEFONSL, TELEFONPRIV, EMAIL, FAX) VALUES
     ('       1', '       1', 'Marko Horvat', '01 234 56 79', '041 111 222', 'marko@gradnje.si', '')
 GO
--- NORMATIV: the columns SifrantF4.2.vb writes; an item used here may not be deleted (Ostalo.3.vb).
+-- NORMATIV: the columns SifrantF4.GumbShrani.vb writes; an item used here may not be deleted (Ostalo.Kontrola_prometa.vb).
 IF OBJECT_ID('NORMATIV') IS NULL
 CREATE TABLE NORMATIV (SIFRABLAGA nvarchar(30) NOT NULL, PODSIFRA nvarchar(30), NAZIVN nvarchar(100), OPOMBAN nvarchar(254), ENOTAN nvarchar(5),
     STANDARDN nvarchar(30), ZAPSTN int, KOLICINA decimal(18,6), KALO decimal(5,2), VARIANTAK nvarchar(30), KOLICINA2 decimal(18,6),
@@ -194,8 +194,8 @@ INSERT INTO SBLAGD (SIFRABLAGA, SKLADISCE, SALDOBLAGA, DOBSALDO, ODPBLGSALDO) VA
     ('            1', '  2', 20, 0, 0),
     ('            2', '  1', 50, 0, 0)
 GO
--- SKUPAJ: the movement lines the item card and the turnover check read (Ostalo.2.vb, Ostalo.3.vb,
--- Ostalo.5.vb). TIPAKCIJE D = receipt, P = issue; the fifth character of STEVILKA and OZNAKADOK
+-- SKUPAJ: the movement lines the item card and the turnover check read (Ostalo.Pregled_Saldakontov.vb, Ostalo.Kontrola_prometa.vb,
+-- Ostalo.TDEFifo.vb). TIPAKCIJE D = receipt, P = issue; the fifth character of STEVILKA and OZNAKADOK
 -- give the document type (N = invoice).
 IF OBJECT_ID('SKUPAJ') IS NULL
 CREATE TABLE SKUPAJ (STEVILKA nvarchar(13) NOT NULL, ZAP_ST int NOT NULL, TIPAKCIJE nvarchar(1), OZNAKADOK nvarchar(1), DATUM datetime,
@@ -354,7 +354,7 @@ INSERT INTO I_SIFRANT (SIFRANT, POLJE, IZPIS, PROCENT, PORAVNAVA, OBLIKA, I_ZAP,
     ('STRANKE', 'KRAJ', 1, 22, 'L', 'Arial;8;False;False;False;16777215;0;53,4;', 5, 7, 'Kraj')
 GO
 -- _spDTVrniRecords: runs the SELECT it is given and returns its rows (INSERTTabele._MojINSERT reads a
--- table's columns through it, Ostalo.5.vb its rows).
+-- table's columns through it, Ostalo.TDEFifo.vb its rows).
 IF OBJECT_ID('_spDTVrniRecords') IS NOT NULL DROP PROCEDURE _spDTVrniRecords
 GO
 CREATE PROCEDURE _spDTVrniRecords

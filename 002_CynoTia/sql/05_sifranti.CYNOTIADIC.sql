@@ -1,4 +1,4 @@
--- Dictionary database ("D"): the dictionary tables of jobs 2-7. A dictionary table holds typed rows:
+-- Dictionary database ("D"): the dictionary tables of the code lists. A dictionary table holds typed rows:
 -- F3_Forma (the list's SELECT, c_select), F3_Stolpec (list columns: datafield, opis, width,
 -- alignment 1 = right, numberformat, YES/NO = check box, formula = computed column, maxdolzina),
 -- F3_Pogled (the views menu: opis, c_select = a SELECT or an action tag, "-" = separator), F4_Forma

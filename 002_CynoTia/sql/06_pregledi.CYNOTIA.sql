@@ -1,4 +1,4 @@
--- Company database ("P"): the data the reports and charts of jobs 8-11 read beyond the code lists.
+-- Company database ("P"): the data the reports and charts read beyond the code lists.
 -- SKUPAJDOB: the lines of delivery notes (sales), with the columns the sales chart of Grafi.vb reads
 -- (sklad1, nabcena, prodcena, popust, procdavka, opis) added to the plain table of 04_sifranti.
 IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'SKUPAJDOB' AND COLUMN_NAME = 'SKLAD1')
@@ -20,7 +20,7 @@ IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'SKUP
 ALTER TABLE SKUPAJDOB ADD OPIS nvarchar(100) NULL
 GO
 -- DOBAVNICA: the delivery notes (the fifth character of STEVILKA, A, is the document type), with the
--- header columns Grafi.vb and Ostalo.2.vb read.
+-- header columns Grafi.vb and Ostalo.Pregled_Saldakontov.vb read.
 IF OBJECT_ID('DOBAVNICA') IS NULL
 CREATE TABLE DOBAVNICA (STEVILKA nvarchar(13) NOT NULL PRIMARY KEY, DATUM datetime, STRANKA nvarchar(8), RABAT1 decimal(5,2), RABAT2 decimal(5,2),
     ZAVEZANEC nvarchar(1), ANALITIKA nvarchar(10), IMEVAL nvarchar(3), DOKUMENT nvarchar(20))

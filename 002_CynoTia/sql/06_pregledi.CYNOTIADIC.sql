@@ -1,4 +1,4 @@
--- Dictionary database ("D"): the dictionary reports and charts of jobs 8-10. Each report or chart
+-- Dictionary database ("D"): the dictionary reports and charts. Each report or chart
 -- has its own table with the columns of every dictionary table (05_sifranti.CYNOTIADIC.sql); DATAFIELD
 -- is longer here, as it holds the condition a field adds to the WHERE.
 -- P_Forma: size and title of the conditions form (PreglediPogoji).

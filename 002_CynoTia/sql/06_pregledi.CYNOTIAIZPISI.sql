@@ -1,4 +1,4 @@
--- Print-layout database ("I"): the layouts of the dictionary reports of job 8, as
+-- Print-layout database ("I"): the layouts of the dictionary reports, as
 -- HiBrowseIzpisPoDICu reads them (_Inicializacija, _IzpisiPoDicu, _Vrniobliko, _VrniNiz).
 -- statusi: the text styles a column format names: IMEFONTA, VELIKOST (points), BARVA (RED or GREEN,
 --   else black), OBLIKAT (letters B bold, I italic, U underline).

@@ -1,9 +1,9 @@
--- Company database ("P"): the bookkeeping of jobs 12-20. The column order of KNJ (and KNJX, which
+-- Company database ("P"): the bookkeeping. The column order of KNJ (and KNJX, which
 -- the journal copy fills with INSERT INTO KnjX SELECT * FROM Knj) is the positional INSERT of the
--- carry-over (Knjigovodstvo.6.vb); Vhod follows the positional INSERT into ODBDDVTXT<user>
+-- carry-over (Knjigovodstvo.PrenosNL_NET.vb); Vhod follows the positional INSERT into ODBDDVTXT<user>
 -- (Knjigovodstvo.vb) with the columns the other statements name after it; Izhod follows the INSERT
--- into OBRDDVTXT<user> (Knjigovodstvo.2.vb, empty Kaj); Uvoz, Mreza, Virmani and the chart KONTOyy
--- follow the program's own DDL (uvozOSfrm.vb, MFunkcijeOS.2.vb). Virmani.Vrednost is decimal, not
+-- into OBRDDVTXT<user> (Knjigovodstvo.TabOBRDDVTXT.vb, empty Kaj); Uvoz, Mreza, Virmani and the chart KONTOyy
+-- follow the program's own DDL (uvozOSfrm.vb, MFunkcijeOS.KreirajBazoOS.vb). Virmani.Vrednost is decimal, not
 -- float: the edit dialog (mDic._SifgetNoviF4) writes only DECIMAL/SMALLINT columns as numbers.
 -- Data: 2025 is the closed year (10-000 Breme 1500, Dobro 400 opens 2026 with Breme 1100), 2026
 -- the working year (KONTO26). KNJX starts empty: the carry-over refuses to run over open journals.
@@ -79,7 +79,7 @@ INSERT INTO KNJ (Obdobje, Leto, Temeljnica, Knjizeno, Zap, Opis, Dur, Valuta, Ko
     (3, 2026, 'TE_5', '20260315', 1, 'Prenos med računi', '20260315', '20260315', '10-000', 0, 0, '', '', '', '', 50, 0, 0, 0, 'F', '', '001', '', 0, 1),
     (3, 2026, 'TE_5', '20260315', 2, 'Prenos med računi', '20260315', '20260315', '11-000', 0, 0, '', '', '', '', 0, 50, 0, 0, 'F', '', '001', '', 0, 1)
 GO
--- The chart of accounts of each year (MFunkcijeOS.2.vb). Prenos 'P' is carried into the next year,
+-- The chart of accounts of each year (MFunkcijeOS.KreirajBazoOS.vb). Prenos 'P' is carried into the next year,
 -- Deviza marks foreign-currency open items, Nacin IZR_BRM/IZR_DBR are the write-off accounts.
 IF OBJECT_ID('KONTO25') IS NULL
 CREATE TABLE KONTO25 (Konto nvarchar(8), Naziv nvarchar(40), Tip nvarchar(1), Nacin nvarchar(10), Prenos nvarchar(1), DDV nvarchar(4),
@@ -165,7 +165,7 @@ INSERT INTO UVOZ (Postopek, Info, Sklic, Racun, DatumECL, Knjizeno, Prejeto, Dob
     ('4000', '', 'U26-1', 'ECL-1', '20260218', '20260220', '20260220', '       3', 'Uvoz orodja', 0, 800, 0, 176, 40, 0, 176, 0, 976, 0, 176, 800, 'USD', '001', 2, 0, 2026, 'U', 'UV')
 GO
 -- Period locks and the import-VAT mode are settings of NastNaziva (positional INSERT in
--- Knjigovodstvo.8.vb: ImeSpr, VrednostSpr, Uporabnik); DDVuvoz other than UVOZNA keeps one declaration.
+-- Knjigovodstvo.Nastavitve.vb: ImeSpr, VrednostSpr, Uporabnik); DDVuvoz other than UVOZNA keeps one declaration.
 IF OBJECT_ID('NASTNAZIVA') IS NULL
 CREATE TABLE NASTNAZIVA (ImeSpr nvarchar(40), VrednostSpr nvarchar(max), Uporabnik nvarchar(10))
 GO

@@ -1,4 +1,4 @@
--- Dictionary database ("D"): the forms of the bookkeeping jobs 12-20, in the columns of every
+-- Dictionary database ("D"): the forms of the bookkeeping, in the columns of every
 -- dictionary table (05_sifranti.CYNOTIADIC.sql). Reports (P_*, run by PreglediProcedure._pregled):
 -- P_Forma, P_HiText (a datafield holding <<name>> is a condition: the field's value replaces the
 -- token and the text joins the WHERE), P_Button, P1_Forma/P2_Forma (the FROM/WHERE part the

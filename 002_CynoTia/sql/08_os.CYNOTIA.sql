@@ -1,4 +1,4 @@
--- Company database ("P"): fixed assets (jobs 21-25). The asset module builds its own database:
+-- Company database ("P"): fixed assets. The asset module builds its own database:
 -- _KreirajBazoOS creates the tables it misses (OBROS, KONTO<yy>, GRUPEOS, NASTNAZIVA, ...),
 -- _NadgradnjaBazeOS adds the later columns and OBRACUNOS, and Reindexiraj creates the function
 -- _ObrAmortODDOMesec, the procedures _spObracunAM/_spObracunAMzaSifro and the indexes. Run
@@ -20,7 +20,7 @@ IF NOT EXISTS (SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'PROG
 ALTER TABLE PROGINF ADD NAZIV2 nvarchar(55) NULL
 GO
 -- VALUTA lives in the shared database KNJSKUPNA, and a company database reaches it through a
--- synonym of that name: _KreirajBazoOS (jobs 21 and 24) makes the synonym and stops at a real
+-- synonym of that name: _KreirajBazoOS makes the synonym and stops at a real
 -- table called VALUTA, and uvozOSfrm makes the same synonym for a new company. Made here before
 -- 09_ostalo.CYNOTIA.sql, which fills VALUTA through the synonym.
 IF NOT EXISTS (SELECT * FROM sys.databases WHERE name = 'KNJSKUPNA') CREATE DATABASE KNJSKUPNA

@@ -1,4 +1,4 @@
--- Dictionary database ("D"): the dialogs of the asset jobs (21-29), with the columns every dictionary
+-- Dictionary database ("D"): the dialogs of the asset module, with the columns every dictionary
 -- table has (see 05_sifranti.CYNOTIADIC.sql): P_Forma (size, title), P_HiText (fields; a negative
 -- maxdolzina takes the width from sirinavnosa), Dok_Combo (drop-downs whose datafield names a
 -- table; formula ST1 is the column of their empty list), P_Button (the pressed button's caption

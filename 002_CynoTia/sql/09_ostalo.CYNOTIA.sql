@@ -1,5 +1,5 @@
 -- Company database ("P"): exchange rates, the FIFO functions and rows, translations and the upgrade
--- tables (jobs 31, 35, 37, 33). DATOTEKE_BINARY and _spShraniBinaryFiles (job 30) are in 04.
+-- tables. DATOTEKE_BINARY and _spShraniBinaryFiles are in 04.
 -- TECAJ: daily rates. mDic._Tecaj and mDic._TecajiINTERNET insert without column names, so the
 -- order is DEVIZA, ENOTA, DATUM, SREDNJI.
 IF OBJECT_ID('TECAJ') IS NULL
@@ -20,7 +20,7 @@ INSERT INTO CS_TECAJCARINSKI (IMEVAL, MESEC, LETO, ENOTA, SREDNJI) VALUES
     ('USD', 12, 2026, 1, 1.0475),
     ('CHF', 12, 2026, 1, 0.9402)
 GO
--- VALUTA: the currencies the rate list import takes (the columns MFunkcijeOS.2.vb creates).
+-- VALUTA: the currencies the rate list import takes (the columns MFunkcijeOS.KreirajBazoOS.vb creates).
 IF OBJECT_ID('VALUTA') IS NULL
 CREATE TABLE VALUTA (IMEVAL nvarchar(3), OPIS nvarchar(50), ENOTA decimal(18,9))
 GO
@@ -86,7 +86,7 @@ GO
 -- NADGRADI and APLIKACIJE: the upgrade tables. Nadgradi._Nadgradi reads them through the cloud
 -- connection "O" only after the licence code in PROGINF has passed its check, which stays in force
 -- (no valid code is seeded): these rows show what that check would look up. The five columns after
--- DATUM_AKTIVNA are those SifrantF4.5.vb inserts as null.
+-- DATUM_AKTIVNA are those SifrantF4.Nalozi_StrankoVOblak.vb inserts as null.
 IF OBJECT_ID('NADGRADI') IS NULL
 CREATE TABLE NADGRADI (SIFRA nvarchar(20) NOT NULL, TIP_BAZE nvarchar(20) NOT NULL, UPORABNIK nvarchar(3), SPOROCILO nvarchar(254),
     DATUM_AKTIVNA datetime, DATUM_CEKIRANJA datetime, ZACETEK_NALAGANJA datetime, KONEC_NALAGANJA datetime,

@@ -1,4 +1,4 @@
--- Dictionary database ("D"): the dictionary tables of jobs 30-36 (columns and row types as in 05).
+-- Dictionary database ("D"): the dictionary tables of the other menu items (columns and row types as in 05).
 -- The rate dialog of mDic._Tecaj has no buttons of its own: its F4_Button rows give them (Shrani saves).
 -- TECAJ: the rate list (mDic._Tecaj F3: F3_Forma size and title, F3_Stolpec columns) and the rate
 -- dialog (F4_Forma, F4_Polje, F4_Button).
@@ -117,7 +117,7 @@ INSERT INTO PLACE (TIP, ZAPST, OPIS) VALUES
     ('P_Button', 2, 'Pregled'),
     ('P_Button', 3, 'Zapri')
 GO
--- MENU rows of jobs 31 and 30: the customs rates beside the daily ones, and the file stored on the server.
+-- MENU rows: the customs rates beside the daily ones, and the file stored on the server.
 IF NOT EXISTS (SELECT * FROM MENU WHERE IME = 'CS_TECAJCARINSKI')
 INSERT INTO MENU VALUES ('CS_TECAJCARINSKI', 'Carinski tečaji', 'SIFRANTI', 5, '', 1, 0, 1, 0, 0)
 GO

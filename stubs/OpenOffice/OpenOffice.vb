@@ -1,6 +1,6 @@
 ' Stand-in for the OpenOffice/LibreOffice UNO ServiceManager that the program reaches through
-' CreateObject("com.sun.star.ServiceManager") and late binding (ExportOpenOffice, Exporti_KNJ.4
-' and .6): the members those calls use. As in the office, one desktop serves every ServiceManager
+' CreateObject("com.sun.star.ServiceManager") and late binding (ExportOpenOffice, Exporti_KNJ.xxx_CreateExcelFile
+' and Exporti_KNJ._MakePropertyValue): the members those calls use. As in the office, one desktop serves every ServiceManager
 ' of the process: it keeps the documents loaded into it (their URL and load arguments) and the
 ' pictures put into them, and the last one loaded is its current component.
 Namespace Global.com.sun.star
