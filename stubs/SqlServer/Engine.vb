@@ -427,7 +427,7 @@ Public Class Engine
             Dim db = If(parts.Count >= 3, parts(0), DbName), tb = parts(parts.Count - 1)
             Try
                 Exec("CREATE VIEW `" & nm & "` AS SELECT * FROM `" & db & "`.`" & tb & "`")
-            Catch ex As MySqlException When ex.Number = 1146
+            Catch ex As MySqlException When ex.Number = MySqlErrorCode.NoSuchTable
                 ' like SQL Server, a synonym may name a table that does not exist yet
             End Try
             Exec("REPLACE INTO master.standin_modules VALUES (@__p0, @__p1, 'SN', @__p2, NULL)", DbName, nm, "[" & db & "].[dbo].[" & tb & "]")
@@ -471,13 +471,13 @@ Public Class Engine
         Dim me_ = TryCast(ex, MySqlException)
         If me_ IsNot Nothing Then
             Select Case me_.Number
-                Case 1146 : num = 208 : msg = "Invalid object name '" & Text.RegularExpressions.Regex.Match(msg, "'(?:[^'.]*\.)?([^']*)'").Groups(1).Value & "'. (" & msg & ")"
-                Case 1054 : num = 207
-                Case 1062 : num = 2627 : msg = "Violation of PRIMARY KEY constraint. Cannot insert duplicate key. (" & msg & ")"
-                Case 1050, 1007 : num = 2714 : msg = "There is already an object named in the database. (" & msg & ")"
-                Case 1049 : num = 911
-                Case 1051 : num = 3701
-                Case 1064 : num = 102 : msg = "Incorrect syntax. (" & msg & ")"
+                Case MySqlErrorCode.NoSuchTable : num = 208 : msg = "Invalid object name '" & Text.RegularExpressions.Regex.Match(msg, "'(?:[^'.]*\.)?([^']*)'").Groups(1).Value & "'. (" & msg & ")"
+                Case MySqlErrorCode.BadFieldError : num = 207
+                Case MySqlErrorCode.DuplicateKeyEntry : num = 2627 : msg = "Violation of PRIMARY KEY constraint. Cannot insert duplicate key. (" & msg & ")"
+                Case MySqlErrorCode.TableExists, MySqlErrorCode.DatabaseCreateExists : num = 2714 : msg = "There is already an object named in the database. (" & msg & ")"
+                Case MySqlErrorCode.UnknownDatabase : num = 911
+                Case MySqlErrorCode.BadTable : num = 3701
+                Case MySqlErrorCode.ParseError : num = 102 : msg = "Incorrect syntax. (" & msg & ")"
                 Case Else : num = 50000 + me_.Number
             End Select
         ElseIf TypeOf ex Is TsqlError Then

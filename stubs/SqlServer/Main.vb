@@ -115,7 +115,6 @@ Public Class Session
     End Sub
 
     Private Function Login(p As Byte()) As Boolean
-        Dim rd As New PayloadReader(p, 0)
         Dim pkt = BitConverter.ToInt32(p, 8)
         Dim dbOff = BitConverter.ToUInt16(p, 68), dbLen = BitConverter.ToUInt16(p, 70)
         Dim db = If(dbLen = 0, "master", Encoding.Unicode.GetString(p, dbOff, dbLen * 2))

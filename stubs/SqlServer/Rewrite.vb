@@ -155,10 +155,10 @@ Public Module Rw
             Case "smallint" : Return If(forCast, "SIGNED", "SMALLINT")
             Case "tinyint" : Return If(forCast, "UNSIGNED", "TINYINT UNSIGNED")
             Case "bit" : Return If(forCast, "UNSIGNED", "BIT")
-            Case "datetime", "smalldatetime", "datetime2", "datetimeoffset" : Return If(forCast, "DATETIME(3)", "DATETIME(3)")
+            Case "datetime", "smalldatetime", "datetime2", "datetimeoffset" : Return "DATETIME(3)"
             Case "date" : Return "DATE"
             Case "time" : Return "TIME"
-            Case "uniqueidentifier" : Return If(forCast, "CHAR(36)", "CHAR(36)")
+            Case "uniqueidentifier" : Return "CHAR(36)"
             Case "image" : Return If(forCast, "BINARY", "LONGBLOB")
             Case "varbinary", "binary", "timestamp", "rowversion"
                 If forCast Then Return "BINARY"

@@ -91,8 +91,8 @@ Public Class TdsReader
         End While
         Return b
     End Function
-    ''' <summary>Returns the message type and its payload, or -1 at the end of the stream.</summary>
     Public Reset As Boolean
+    ''' <summary>Returns the message type and its payload, or -1 at the end of the stream.</summary>
     Function ReadMessage(ByRef payload As Byte()) As Integer
         Dim ms As New MemoryStream, type = -1
         Reset = False
@@ -242,7 +242,6 @@ End Class
 
 ''' <summary>A MariaDB result set as COLMETADATA and ROW tokens with SQL Server's types.</summary>
 Public Module Results
-    ' per column: TDS type, max length (-1 = PLP), precision, scale
     Private Function FitsInt(data As List(Of Object()), i As Integer) As Boolean
         Return data.All(Function(r) r(i) Is Nothing OrElse (Convert.ToDecimal(r(i)) <= Integer.MaxValue AndAlso Convert.ToDecimal(r(i)) >= Integer.MinValue))
     End Function
@@ -250,7 +249,8 @@ Public Module Results
     Function Write(w As TdsWriter, rd As MySqlConnector.MySqlDataReader) As Long
         Dim schema = rd.GetColumnSchema()
         Dim n = rd.FieldCount
-        Dim ty(n - 1) As Integer, ln(n - 1) As Integer, pr(n - 1) As Integer, sc(n - 1) As Integer
+        ' per column: TDS type, max length (-1 = PLP), scale
+        Dim ty(n - 1) As Integer, ln(n - 1) As Integer, sc(n - 1) As Integer
         Dim data As New List(Of Object())
         While rd.Read()
             Dim r(n - 1) As Object
@@ -277,7 +277,7 @@ Public Module Results
             ElseIf t Is GetType(Decimal) Then
                 Dim p = If(c.NumericPrecision, 38), s = If(c.NumericScale, 0)
                 s = Math.Min(s, 18) : p = Math.Min(Math.Max(p, s + 1), 38)
-                ty(i) = &H6A : pr(i) = p : sc(i) = s : w.U8(&H6A) : w.U8(17) : w.U8(p) : w.U8(s)
+                ty(i) = &H6A : sc(i) = s : w.U8(&H6A) : w.U8(17) : w.U8(p) : w.U8(s)
             ElseIf t Is GetType(Double) OrElse t Is GetType(Single) Then
                 ty(i) = &H6D : ln(i) = 8 : w.U8(&H6D) : w.U8(8)
             ElseIf t Is GetType(DateTime) OrElse t Is GetType(DateTimeOffset) Then
