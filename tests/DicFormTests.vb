@@ -27,7 +27,7 @@ Public Class DicFormTests
         Dim objGrupa As HiText = mDic._VrniHitext("GRUPA", frm)
         objGrupa._Vsebina = "ORO"
         Assert.True(objGrupa._NapolniOpis())
-        Assert.NotEqual("", objGrupa._OpisSifre.ToString)
+        Assert.NotEqual("", objGrupa._OpisSifre)
         objGrupa._Vsebina = "NI_TAKE"
         Assert.False(objGrupa._NapolniOpis())
         ' A typed numeric code is padded as the list holds it: customer "       2".

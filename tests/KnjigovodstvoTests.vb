@@ -1,6 +1,6 @@
 Imports CynoTia
 
-''' <summary>Bookkeeping (jobs 12-20), started from the menu as the user starts them; every test
+''' <summary>Bookkeeping, started from the menu as the user starts them; every test
 ''' puts back what it changed in the shared database.</summary>
 <Collection("Baza")>
 Public Class KnjigovodstvoTests

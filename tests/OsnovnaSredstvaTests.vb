@@ -1,7 +1,7 @@
 Imports CynoTia
 
 ''' <summary>
-''' Fixed assets and company databases (jobs 21-29), from the menu Osnovna sredstva. The seeded
+''' Fixed assets and company databases, from the menu Osnovna sredstva. The seeded
 ''' assets cost 12000 at 20 % a year: 1 from January, 2 activated in March 2026, 3 with a residual
 ''' value of 1000 and 9000 written off by 2026.
 ''' </summary>
@@ -79,7 +79,7 @@ Public Class OsnovnaSredstvaTests
             Assert.Equal(11000D, _Stevilo("SELECT popnabavna FROM zgodovinaos WHERE sifraos = '3' AND tip = 'Z' AND datspremembe = '20270101'"))
             Assert.Equal(2400D, _Amortizacija("2", 2027).Sum)
             Assert.Equal(0D, _Amortizacija("3", 2027).Sum)
-            Assert.Equal("2027", AppVars._gsLetoGK.ToString)
+            Assert.Equal("2027", AppVars._gsLetoGK)
             Assert.Contains("2027", AppVars._MDIParent.ToolStripLabel1.Text)
         Finally
             _Sql("DELETE FROM zgodovinaos WHERE (tip = 'K' AND datspremembe = '20261231') OR (tip = 'Z' AND datspremembe = '20270101'); " &
@@ -124,7 +124,7 @@ Public Class OsnovnaSredstvaTests
                               End Sub, "SQLSamoProg|DA", "Shrani")
             AppVars._MDIParent._IzvediMeni("NASTAVITVE_PROGRAMA")
             Assert.Contains("CYNOTIADIC", _Sql("SELECT base_object_name FROM sys.synonyms WHERE name = 'KONTO30'").ToString.ToUpper)
-            Assert.Equal("DA", Knjigovodstvo._Izvedi_SQL("SELECT VrednostSpr FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'").ToString)
+            Assert.Equal("DA", Knjigovodstvo._Izvedi_SQL("SELECT VrednostSpr FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'"))
         Finally
             _Sql("IF EXISTS (SELECT * FROM sys.synonyms WHERE name = N'KONTO30') DROP SYNONYM [dbo].[KONTO30]; DELETE FROM NASTNAZIVA WHERE ImeSpr = 'SQLSamoProg'")
             AppVars._gsLetoGK = "2026"
@@ -137,15 +137,15 @@ Public Class OsnovnaSredstvaTests
         Try
             ' Only a four-digit year other than the working one is taken.
             MFunkcijeOS._IzbiraLeta("30")
-            Assert.Equal("2026", AppVars._gsLetoGK.ToString)
+            Assert.Equal("2026", AppVars._gsLetoGK)
             MFunkcijeOS._IzbiraLeta("2030")
-            Assert.Equal("2030", AppVars._gsLetoGK.ToString)
+            Assert.Equal("2030", AppVars._gsLetoGK)
             Assert.Contains("2030", AppVars._MDIParent.ToolStripLabel1.Text)
             Assert.Equal(_Stevilo("SELECT count(*) FROM KONTO26"), _Stevilo("SELECT count(*) FROM KONTO30"))
-            Assert.Equal("2030", Knjigovodstvo._NastNaziva("BERI", "LetoGlavna", AppVars._gsUporabnik, "").ToString)
+            Assert.Equal("2030", Knjigovodstvo._NastNaziva("BERI", "LetoGlavna", AppVars._gsUporabnik, ""))
             ' The next start takes the chosen year.
             CynoTia.My.MyApplication._NaloziNastavitve()
-            Assert.Equal("2030", AppVars._gsLetoGK.ToString)
+            Assert.Equal("2030", AppVars._gsLetoGK)
         Finally
             _Sql("IF EXISTS (SELECT * FROM sys.tables WHERE name = N'KONTO30') DROP TABLE KONTO30")
             Knjigovodstvo._NastNaziva("PISI", "LetoGlavna", AppVars._gsUporabnik, "2026")
@@ -173,13 +173,13 @@ Public Class OsnovnaSredstvaTests
                               dgv.Rows(2).Selected = True
                           End Sub, "Tiskaj označene")
         AppVars._MDIParent._IzvediMeni("IZPISNALEPK")
-        Dim sVir As String = Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'").ToString
+        Dim sVir As String = Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'")
         Assert.Matches("sifraos in \('(1','3|3','1)'\)", sVir)
         Assert.Equal(nPrej + 1, _TiskalniskiPosli())
         ' No row chosen: nothing to print.
         _PritisniVDialogu(Sub(frm As Form) CType(frm.Controls.Find("_objOSDIDGV", True)(0), DataGridView).ClearSelection(), "Tiskaj označene")
         AppVars._MDIParent._IzvediMeni("IZPISNALEPK")
-        Assert.Contains("top(0)", Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'").ToString)
+        Assert.Contains("top(0)", Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'"))
         Assert.Equal(nPrej + 1, _TiskalniskiPosli())
     End Sub
 
@@ -191,7 +191,7 @@ Public Class OsnovnaSredstvaTests
         AppVars._MDIParent._IzvediMeni("UVOZI_IZ_MDB")
         Assert.Equal(nSredstev, _Stevilo("SELECT count(*) FROM registeros"))
         Assert.Equal(0D, _Stevilo("SELECT count(*) FROM NASTNAZIVA WHERE ImeSpr = 'FILEMDB' AND VrednostSpr LIKE '%ni_take%'"))
-        Assert.Equal("2026", AppVars._gsLetoGK.ToString)
+        Assert.Equal("2026", AppVars._gsLetoGK)
     End Sub
 
     <Fact>

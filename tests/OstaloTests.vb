@@ -3,7 +3,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Files kept in the database, exchange rates, help, upgrade, zip, FIFO, payroll form, translation
-''' and a partner's open items (jobs 30-37).
+''' and a partner's open items.
 ''' </summary>
 <Collection("Baza")>
 Public Class OstaloTests
@@ -11,7 +11,7 @@ Public Class OstaloTests
     <Fact>
     Public Sub Datoteka_ShranjenaVBazoSeZapiseNazajEnakaPoBajtih()
         Baza._Zacni()
-        Dim sMapa As String = Path.Combine(Path.GetTempPath, "v16datoteke")
+        Dim sMapa As String = Path.Combine(Path.GetTempPath, "cynotia-datoteke")
         Directory.CreateDirectory(sMapa)
         Dim sDatoteka As String = Path.Combine(sMapa, "racun.bin")
         Dim aBajti() As Byte = Enumerable.Range(0, 600).Select(Function(i) CByte((i * 7) Mod 256)).ToArray
@@ -35,13 +35,13 @@ Public Class OstaloTests
     <Fact>
     Public Sub Datoteka_SamoPovezavaHraniPotBrezVsebine()
         Baza._Zacni()
-        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "v16povezava.txt")
+        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "cynotia-povezava.txt")
         File.WriteAllText(sDatoteka, "samo povezava")
         Try
             ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka, "", "", "", "", "", True)
             Assert.IsType(Of DBNull)(_Sql("SELECT [BINARY] FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka))
             ' A file still at its path is opened there, not read from the database.
-            Assert.Equal(sDatoteka, ExportFileSQL_KNJ._PreberiFileIzSQLServer(Path.Combine(Path.GetTempPath, "v16ni.txt"), sDatoteka, False))
+            Assert.Equal(sDatoteka, ExportFileSQL_KNJ._PreberiFileIzSQLServer(Path.Combine(Path.GetTempPath, "cynotia-ni.txt"), sDatoteka, False))
         Finally
             _Sql("DELETE FROM DATOTEKE_BINARY WHERE [PATH]=@p0", sDatoteka)
             File.Delete(sDatoteka)
@@ -51,7 +51,7 @@ Public Class OstaloTests
     <Fact>
     Public Sub Datoteka_ZeShranjenaOstaneBrezPotrditveInBrisiJoOdstrani()
         Baza._Zacni()
-        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "v16brisi.txt")
+        Dim sDatoteka As String = Path.Combine(Path.GetTempPath, "cynotia-brisi.txt")
         File.WriteAllText(sDatoteka, "prva")
         Try
             ExportFileSQL_KNJ._SaveDocumentToSQLServer(sDatoteka)
@@ -78,7 +78,7 @@ Public Class OstaloTests
         ' A day of this year that the seed has no rates for (the import takes this year and the last).
         Dim dDan As New Date(Now.Year, 1, 2)
         Dim sDatum As String = Format(dDan, "yyyyMMdd")
-        Dim sSeznam As String = Path.Combine(Path.GetTempPath, "v16tecajnica.xml")
+        Dim sSeznam As String = Path.Combine(Path.GetTempPath, "cynotia-tecajnica.xml")
         File.WriteAllText(sSeznam, "<DtecBS xmlns=""http://www.bsi.si""><tecajnica datum=""" & Format(dDan, "yyyy-MM-dd") & """>" &
             "<tecaj oznaka=""USD"" sifra=""840"">1.0512</tecaj><tecaj oznaka=""CHF"" sifra=""756"">0,9378</tecaj>" &
             "<tecaj oznaka=""JPY"" sifra=""392"">161.42</tecaj></tecajnica></DtecBS>")
@@ -146,7 +146,7 @@ Public Class OstaloTests
 
     <Fact>
     Public Sub Zip_ArhivSeRazpakiraVEnakeBajte()
-        Dim sMapa As String = Path.Combine(Path.GetTempPath, "v16zip")
+        Dim sMapa As String = Path.Combine(Path.GetTempPath, "cynotia-zip")
         If Directory.Exists(sMapa) Then Directory.Delete(sMapa, True)
         Directory.CreateDirectory(Path.Combine(sMapa, "nazaj"))
         Dim aPrva() As Byte = Enumerable.Range(0, 5000).Select(Function(i) CByte((i * 31) Mod 256)).ToArray
@@ -203,8 +203,8 @@ Public Class OstaloTests
             AppVars._gsTipPrevoda = "EN"
             Assert.Equal("Exchange rates", Prevodi._Prevedi("Tečajna lista"))
             Assert.Equal("Exchange rates", Prevodi._Prevedi("&Tečajna lista"))
-            Assert.Equal("Tecaj v16", Prevodi._Prevedi("Tecaj v16"))
-            Assert.Equal("", _Sql("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Tecaj v16' AND TIP='EN'"))
+            Assert.Equal("Neznana beseda", Prevodi._Prevedi("Neznana beseda"))
+            Assert.Equal("", _Sql("SELECT PREBESEDA FROM SLOVAR WHERE SLOBESEDA='Neznana beseda' AND TIP='EN'"))
             Assert.Equal("Tečajna lista", Prevodi._Prevedi_VSlo("Exchange rates"))
             ' A translated button hands back its Slovene caption.
             _Sql("INSERT INTO SLOVAR (SLOBESEDA, TIP, PREBESEDA) VALUES ('Naprej', 'EN', 'Next')")

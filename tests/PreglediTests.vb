@@ -2,7 +2,7 @@ Imports CynoTia
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-''' <summary>Dictionary reports, their exports, the charts and mailing a report as PDF (jobs 8-11).</summary>
+''' <summary>Dictionary reports, their exports, the charts and mailing a report as PDF.</summary>
 <Collection("Baza")>
 Public Class PreglediTests
     ''' <summary>The text of each laid-out line of one kind, its cells joined by "|".</summary>

@@ -1,6 +1,6 @@
 Imports CynoTia
 
-''' <summary>Jobs 2-7: the code lists BLAGO and STRANKE, their printing, exports, stock and envelopes.</summary>
+''' <summary>The code lists BLAGO and STRANKE, their printing, exports, stock and envelopes.</summary>
 <Collection("Baza")>
 Public Class SifrantiTests
     Private Function _OdpriSifrant(ByVal sIme As String) As SifrantF3Parcialno
@@ -105,7 +105,7 @@ Public Class SifrantiTests
         Assert.Contains("Kladivo 500 g", sVsebina)
         Assert.Contains("Vijak M8x40 pocinkan", sVsebina)
 
-        sDatoteka = IO.Path.Combine(IO.Path.GetTempPath, "blago_v12.doc")
+        sDatoteka = IO.Path.Combine(IO.Path.GetTempPath, "cynotia-blago.doc")
         Dim objMreza As New DataGridView With {.DataSource = frm._objDataGridView._objTabelaDT}
         frm.Controls.Add(objMreza)
         Exporti_KNJ._IzvozWordDT(sDatoteka, "Šifrant blaga", objMreza)
