@@ -31,7 +31,7 @@ Partial Module Exporti_KNJ
 
         Dim objPocakaj As New Pocakaj
         Dim sngFaktor As Single
-        Dim ciEN As System.Globalization.CultureInfo =
+        Dim oCultureInfo As System.Globalization.CultureInfo =
                 System.Threading.Thread.CurrentThread.CurrentCulture
         Dim nVOPEN As DialogResult = DialogResult.No
         Dim s1 As String
@@ -111,7 +111,7 @@ Partial Module Exporti_KNJ
                              MessageBoxDefaultButton.Button2, "", "")
 
             ' Excel automation runs under en-us. Calls into Excel under another thread culture can
-            ' fail or misread values. ciEN keeps the user's culture so it can be restored.
+            ' fail or misread values. oCultureInfo keeps the user's culture so it can be restored.
             Thread.CurrentThread.CurrentCulture = New CultureInfo("en-us")
 
             objExcelApp = CreateObject("Excel.Application")
@@ -242,7 +242,7 @@ Partial Module Exporti_KNJ
                             ElseIf _objDataTable.Rows(nRow).Item(nCol).ToString <> "/LINE/" And _objDataTable.Rows(nRow).Item(nCol).ToString <> "/DLINE/" Then
 
                                 objExcelWorksheet.Cells(nRow + 1, nColRep).WrapText = False
-                                sBBB = Replace(_objDataTable.Rows(nRow).Item(nCol).ToString, Chr(13) & Chr(10), " ")
+                                sBBB = Replace(_objDataTable.Rows(nRow).Item(nCol).ToString, vbCrLf, " ")
                                 sBBB = Trim(sBBB)
                                 '16/05/2013 file conversion error statistika
                                 sBBB = Replace(sBBB, "ß", "")
@@ -250,7 +250,7 @@ Partial Module Exporti_KNJ
                                 ' Switches briefly to the user's culture so IsDate reads the
                                 ' user's date format. It goes back to en-us before anything is
                                 ' written to Excel.
-                                Thread.CurrentThread.CurrentCulture = ciEN
+                                Thread.CurrentThread.CurrentCulture = oCultureInfo
                                 b1 = False
                                 ' Text counts as a date only if positions 3 and 6 hold "." or "/",
                                 ' as in "05.03.24", and IsDate accepts it under the user's culture
@@ -265,7 +265,7 @@ Partial Module Exporti_KNJ
                                 ' Runs when the thread culture uses "." and the user's culture
                                 ' uses ",", and the text is not a date. "1.234,56" becomes
                                 ' "1,234.56", using "Ł" as a placeholder during the swap.
-                                If Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalSeparator = "." And ciEN.NumberFormat.CurrencyDecimalSeparator = "," And b1 = False Then
+                                If Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalSeparator = "." And oCultureInfo.NumberFormat.CurrencyDecimalSeparator = "," And b1 = False Then
                                     If IsNumeric(Replace(sBBB, ".", "")) Then
                                         sBBB = Replace(sBBB, ",", "Ł")
                                         sBBB = Replace(sBBB, ".", ",")
@@ -405,7 +405,7 @@ A1:
             objExcelWorkbook = Nothing
             objExcelWorksheet = Nothing
             ' The user's culture is restored before the file is handed to another program.
-            Thread.CurrentThread.CurrentCulture = ciEN
+            Thread.CurrentThread.CurrentCulture = oCultureInfo
             objExcelApp = Nothing
             Dim bOpenOffice As Boolean = False
             Using objBase As New HDABase("P", 120)
@@ -427,11 +427,9 @@ A1:
             End If
 
             Dim p As System.Diagnostics.Process
-            Dim proc As System.Diagnostics.Process()
-            proc = System.Diagnostics.Process.GetProcessesByName("EXCEL")
             ' Ends every EXCEL process whose main window title is empty. This includes the hidden
             ' instance created above. Instances with a titled window keep running.
-            For Each p In proc
+            For Each p In System.Diagnostics.Process.GetProcessesByName("EXCEL")
                 If p.MainWindowTitle = "" Then
                     p.Kill()
                 End If
@@ -455,7 +453,7 @@ A1:
             _HisLog(ex.Message & " / " & ex.ToString() & " StackTrace: " & ex.StackTrace.ToString, False)
         Finally
             ' Restores the user's culture even when the export fails part way.
-            Thread.CurrentThread.CurrentCulture = ciEN
+            Thread.CurrentThread.CurrentCulture = oCultureInfo
             If objExcelApp IsNot Nothing Then
                 Try
                     objExcelApp.Quit()

@@ -6,7 +6,7 @@ Partial Module Exporti_KNJ
         Dim appe As Microsoft.Office.Interop.Excel.Application = New Microsoft.Office.Interop.Excel.ApplicationClass()
         Dim _wwe As Microsoft.Office.Interop.Excel.Workbook
         Dim worke As Object
-        Dim txntKultura As System.Diagnostics.Process
+        Dim objProces As System.Diagnostics.Process
         Dim objRow As System.Windows.Forms.DataGridViewRow
         Dim objCol As System.Windows.Forms.DataGridViewColumn
         Dim _nRow As Long, _nCol As Integer, js As Integer
@@ -155,16 +155,15 @@ Shrani:
             If System.Runtime.InteropServices.Marshal.IsComObject(appe) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(appe)
             System.Threading.Thread.CurrentThread.CurrentCulture = culture
             appe = Nothing
-            Dim PRoc() As Process = System.Diagnostics.Process.GetProcessesByName("EXCEL")
-            For Each txntKultura In PRoc
-                If _nExcelPid <> 0 AndAlso txntKultura.Id = _nExcelPid Then txntKultura.Kill()
+            For Each objProces In System.Diagnostics.Process.GetProcessesByName("EXCEL")
+                If _nExcelPid <> 0 AndAlso objProces.Id = _nExcelPid Then objProces.Kill()
             Next
-            Dim _txnNZV As New System.Diagnostics.Process
+            Dim _objProcess As New System.Diagnostics.Process
             ' The file is opened through its registered application.
-            _txnNZV.StartInfo.FileName = _sOutputFileName
-            _txnNZV.Start()
-            _txnNZV.Dispose()
-            _txnNZV = Nothing
+            _objProcess.StartInfo.FileName = _sOutputFileName
+            _objProcess.Start()
+            _objProcess.Dispose()
+            _objProcess = Nothing
         Catch ex As System.IO.IOException
             _MojMsg("Datoteko " & _sOutputFileName & " imaš odprto! Zapri datoteko in ponovno exportiraj podatke v EXCEL!", "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, "", "")
         Catch ex As System.Exception

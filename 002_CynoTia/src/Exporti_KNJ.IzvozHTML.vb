@@ -44,12 +44,11 @@ Partial Module Exporti_KNJ
             Dim _nCurrentX As Decimal
             Dim _nCurrentY As Decimal
             Dim _nPrejsnjiCurrentY As Decimal
-            Dim _nTempCY As Decimal
+            Dim _nCurrentX2 As Decimal
             Dim _nHeight As Decimal
             Dim _sTemp As String
-            Dim _nCurrentXPom As Decimal
             Dim _sTemper As String
-            Dim _nColWidth As Integer
+            Dim _nStolpec As Integer
             Dim _nWidth As Decimal
             Dim _nPomocniMaxHeight As Decimal
             Dim _nRobovi As Decimal
@@ -99,14 +98,14 @@ Partial Module Exporti_KNJ
                         _nCurrentY = (_nPageHeight * (_objDataTable.Rows(_nStevec1)("page") - 1))
                         _nPageStart = _nCurrentY
                         _nHoribreak = _objDataTable.Rows(_nStevec1)("currenty") * 2.835 * _nFaktorHTML
-                        _nTempCY = mDic.JeNul(_objDataTable.Rows(_nStevec1)("currentX2"), 0) * 2.835 * _nFaktorHTML
+                        _nCurrentX2 = mDic.JeNul(_objDataTable.Rows(_nStevec1)("currentX2"), 0) * 2.835 * _nFaktorHTML
                         ' Contains is case-sensitive, so the cxcN, fontcN and PorcN columns never
                         ' count as text cells. Only MaxCol has to be excluded by name.
                         If _objDataTable.Columns(_nStevec2).ColumnName.Contains("Col") And _objDataTable.Columns(_nStevec2).ColumnName <> "MaxCol" And _objDataTable.Rows(_nStevec1)(_nStevec2).ToString <> "" Then
                             ' A picture cell has the form "/SLIKA/;name". The name after the first
                             ' ';' is both the logo key and the file name.
                             If Left(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString.ToUpper, 7) = "/SLIKA/" Then
-                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _nTempCY, _nHeight)
+                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _nCurrentX2, _nHeight)
                             Else
                                 If _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/LINE/" Or _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/DLINE/" Then
                                 Else
@@ -114,21 +113,19 @@ Partial Module Exporti_KNJ
                                     _sTemp = Replace(_sTemp, "Col", "")
                                     ' The column name without "Col" must be an integer, as in
                                     ' "Col7" → 7, or the conversion throws.
-                                    _nColWidth = _sTemp
+                                    _nStolpec = _sTemp
                                     _sTemper = _objDataTable.Rows(_nStevec1)(_nStevec2).ToString
                                     ' Cells whose column number is above this row's MAXCOL are not
                                     ' written.
-                                    If _nColWidth <= CInt(_objDataTable.Rows(_nStevec1)("MAXCOL").ToString) Then
+                                    If _nStolpec <= CInt(_objDataTable.Rows(_nStevec1)("MAXCOL").ToString) Then
                                         Dim _fbstyle As FontStyle
                                         _fbstyle = FontStyle.Regular
-                                        Dim _sZadnapom As String
 
                                         ' The fontcN value must hold at least five ';' parts:
                                         ' family, size, bold, italic and underline. With fewer
                                         ' parts the index fails and the whole export ends in the
                                         ' Catch.
-                                        _sZadnapom = _objDataTable.Rows(_nStevec1).Item("fontc" & _nColWidth).ToString
-                                        Dim _sPodatki() As String = Split(_sZadnapom, ";")
+                                        Dim _sPodatki() As String = Split(_objDataTable.Rows(_nStevec1).Item("fontc" & _nStolpec).ToString, ";")
                                         If _sPodatki(2) = "True" Then _fbstyle = _fbstyle Or FontStyle.Bold
                                         If _sPodatki(3) = "True" Then _fbstyle = _fbstyle Or FontStyle.Italic
                                         If _sPodatki(4) = "True" Then _fbstyle = _fbstyle Or FontStyle.Underline
@@ -139,10 +136,9 @@ Partial Module Exporti_KNJ
                                         ' and the width is then scaled like the positions. For
                                         ' example, 20 mm gives 20 * 2.835 * 1.32 = 74.84.
                                         _nWidth = CDec(xxx.Width * 2.835 * _nFaktorHTML)
-                                        _nCurrentX = _objDataTable.Rows(_nStevec1).Item("cxc" & _nColWidth).ToString * 2.835 * _nFaktorHTML
-                                        _nCurrentXPom = _nTempCY
+                                        _nCurrentX = _objDataTable.Rows(_nStevec1).Item("cxc" & _nStolpec).ToString * 2.835 * _nFaktorHTML
 
-                                        Call _TekstHTML(_objWriter, _sTemper, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _objDataTable.Rows(_nStevec1).Item("fontc" & _nColWidth).ToString, _nHeight, _nWidth, Nothing, Nothing, _objDataTable.Rows(_nStevec1).Item("Porc" & _nColWidth).ToString, Nothing, _nRobovi, CInt(_nCurrentXPom))
+                                        Call _TekstHTML(_objWriter, _sTemper, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _objDataTable.Rows(_nStevec1).Item("fontc" & _nStolpec).ToString, _nHeight, _nWidth, Nothing, Nothing, _objDataTable.Rows(_nStevec1).Item("Porc" & _nStolpec).ToString, Nothing, _nRobovi, CInt(_nCurrentX2))
                                     End If
                                 End If
                             End If
@@ -150,18 +146,18 @@ Partial Module Exporti_KNJ
                         Else
                             If _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/LINE/" Then
                                 _nCurrentX = _objDataTable.Rows(_nStevec1).Item("cxc1").ToString * 2.835 * _nFaktorHTML
-                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nTempCY, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
+                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nCurrentX2, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
                                 ' Each single rule pushes every later row down by 1.9845, and this
                                 ' offset is never reset.
                                 _nUkupniHoribreak = _nUkupniHoribreak + 1.9845
                             ElseIf _objDataTable.Rows(_nStevec1)(_nStevec2).ToString = "/DLINE/" Then
                                 _nCurrentX = _objDataTable.Rows(_nStevec1).Item("cxc1").ToString * 2.835 * _nFaktorHTML
-                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nTempCY, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
-                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nTempCY, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
+                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nCurrentX2, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
+                                Call _CrtaHTML(_objWriter, _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nCurrentX2, _nHoribreak + _nPageStart + _nUkupniHoribreak - 5, _nRobovi)
                             ElseIf Mid(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, 1, 7) = "/SLIKA/" Then
 
                                 _nCurrentX = _objDataTable.Rows(_nStevec1).Item("cxc1").ToString * 2.835 * _nFaktorHTML
-                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _nTempCY, _nHeight)
+                                Call _SlikaHTML(_objWriter, Split(_objDataTable.Rows(_nStevec1)(_nStevec2).ToString, ";")(1), _nCurrentX, _nHoribreak + _nPageStart + _nUkupniHoribreak, _nCurrentX2, _nHeight)
                             End If
                         End If
 

@@ -121,7 +121,7 @@ Partial Module Exporti_KNJ
                     pdfGraphics.DrawLine(crayonT3, objRow("CXC" & 1), dRowDelta + 0.45, objRow("CurrentX2"), dRowDelta + 0.45)
                     pdfGraphics.DrawLine(crayonT3, objRow("CXC" & 1), dRowDelta + 0.95, objRow("CurrentX2"), dRowDelta + 0.95)
                     dRowDelta += 1.5
-                ElseIf Left(objRow("Col" & 1).ToString, 7).ToString = "/SLIKA/" Then
+                ElseIf Left(objRow("Col" & 1).ToString, 7) = "/SLIKA/" Then
                     'ce je slika je poznano kako je vrisana 11.6.2010
                     Arr = Split(objRow("Col" & 1), ";")
                     'izlušči ime
@@ -169,7 +169,7 @@ Partial Module Exporti_KNJ
                     ' The row advances by MaxHeight even when no picture was found, which leaves
                     ' blank space.
                     dRowDelta += objRow("MaxHeight")
-                ElseIf Left(objRow("Col1").ToString, 12).ToString = "/SLIKABLAGO/" Then
+                ElseIf Left(objRow("Col1").ToString, 12) = "/SLIKABLAGO/" Then
                     Arr = Split(objRow("Col" & 1), ";")
                     objImg = _VrniSlikoFromBlago(Arr(1), False)
                     If Not objImg Is Nothing Then

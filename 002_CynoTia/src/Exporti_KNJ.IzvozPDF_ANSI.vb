@@ -115,7 +115,7 @@ Partial Module Exporti_KNJ
                     _objPDF.PDFDrawLine(_objDR_DVA("CXC" & 1), _nMAXVRSTICA + 0.45, _objDR_DVA("CurrentX2"), _nMAXVRSTICA + 0.45)
                     _objPDF.PDFDrawLine(_objDR_DVA("CXC" & 1), _nMAXVRSTICA + 0.95, _objDR_DVA("CurrentX2"), _nMAXVRSTICA + 0.95)
                     _nMAXVRSTICA = _nMAXVRSTICA + 1.5
-                ElseIf Left(_objDR_DVA("Col" & 1).ToString, 7).ToString = "/SLIKA/" Then
+                ElseIf Left(_objDR_DVA("Col" & 1).ToString, 7) = "/SLIKA/" Then
                     aA = Split(_objDR_DVA("Col" & 1), ";")
                     ' The name is cut after its first dot and given "jpg", so "a.bmp" becomes
                     ' "a.jpg". A name with no dot becomes just "jpg".
@@ -180,7 +180,7 @@ Partial Module Exporti_KNJ
                     End If
                     ' Logo rows advance by MaxHeight, whatever the picture size.
                     _nMAXVRSTICA = _nMAXVRSTICA + _objDR_DVA("MaxHeight")
-                ElseIf Left(_objDR_DVA("Col1").ToString, 12).ToString = "/SLIKABLAGO/" Then
+                ElseIf Left(_objDR_DVA("Col1").ToString, 12) = "/SLIKABLAGO/" Then
                     aA = Split(_objDR_DVA("Col" & 1), ";")
                     aLogo = Left(aA(1), InStr(aA(1), ".")) & "jpg"
                     If Not File.Exists(aLogo) Then

@@ -195,10 +195,10 @@ Partial Module Exporti_KNJ
 
             ' Vrinem samo vsebino data grid view-ja:
             objRangeopis.InsertBefore(_sOpis)
-            CType(objRangeopis.Font, Microsoft.Office.Interop.Word.Font).Name = "Arial"
-            CType(objRangeopis.Font, Microsoft.Office.Interop.Word.Font).Size = 16
+            objRangeopis.Font.Name = "Arial"
+            objRangeopis.Font.Size = 16
             ' Word's COM interface uses -1 for True.
-            CType(objRangeopis.Font, Microsoft.Office.Interop.Word.Font).Bold = -1
+            objRangeopis.Font.Bold = -1
 
             ' Two paragraph marks leave a blank line after the title. The range is then collapsed
             ' to its end so that the table goes after that blank line.
@@ -228,7 +228,7 @@ Partial Module Exporti_KNJ
             '-------------
             For j = 1 To _objDGV.ColumnCount
                 objRange = objTable.Cell(1, j).Range
-                CType(objRange.Font, Microsoft.Office.Interop.Word.Font).Bold = -1
+                objRange.Font.Bold = -1
                 objRange.Text = _objDGV.Columns(j - 1).Name
                 objRangeopis.SetRange(objTable.Range.Start, objTable.Range.Start)
             Next

@@ -8,7 +8,7 @@ Partial Module Exporti_KNJ
         Dim _objWordDokumenat As Word.Document = New Word.Document
         Dim _Col As Integer
         Dim _Col2 As Integer
-        Dim _objPogForm As New Pocakaj
+        Dim _objPocakaj As New Pocakaj
         Dim objRange As Word.Range
 
         Dim _objDR As DataRow
@@ -42,9 +42,9 @@ Partial Module Exporti_KNJ
         Dim _Spc As Integer
 
         Try
-            _objPogForm.Show()
-            _objPogForm._sNaslov = "IZVOZ V WORD"
-            _objPogForm._Spremeni("1")
+            _objPocakaj.Show()
+            _objPocakaj._sNaslov = "IZVOZ V WORD"
+            _objPocakaj._Spremeni("1")
 
             _sOutputFileName = _sOutputFileName + ".doc"
             Dim _objFI As New FileInfo(_sOutputFileName)
@@ -231,9 +231,9 @@ Partial Module Exporti_KNJ
         Finally
             ' Runs on success and on failure, so the wait form is always closed.
             _objWordDokumenat = Nothing
-            _objPogForm.Close()
-            _objPogForm.Dispose()
-            _objPogForm = Nothing
+            _objPocakaj.Close()
+            _objPocakaj.Dispose()
+            _objPocakaj = Nothing
         End Try
     End Sub
 

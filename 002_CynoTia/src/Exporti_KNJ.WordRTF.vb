@@ -115,8 +115,8 @@ Partial Module Exporti_KNJ
         Dim sData As SizeF
 
         Try
-            Dim backcolor As System.Drawing.Color
             Dim forecolor As System.Drawing.Color
+            Dim backcolor As System.Drawing.Color
             Dim yRobg As Decimal
             Dim yRodn As Decimal
             Dim nColWidth As Decimal
@@ -264,8 +264,8 @@ Partial Module Exporti_KNJ
                             nColWidth = (1.1 * sData.Width * 56.7)
                         End If
 
-                        backcolor = System.Drawing.Color.Black
-                        forecolor = System.Drawing.Color.White
+                        forecolor = System.Drawing.Color.Black
+                        backcolor = System.Drawing.Color.White
 
                         ' Y is saved so that the Courier New 8 pt shift of 10 twips up affects
                         ' only this cell.
@@ -277,7 +277,7 @@ Partial Module Exporti_KNJ
                             End If
                         End If
 
-                        Call _TekstRtf(objFileStrem, sText, nRcurrentX, nRcurrentY1, fntItem, mDic.JeNul(_dr("MaxHeight") * 56.7, 0), nColWidth, forecolor, backcolor, _dr("PorC" & iCntLine).ToString, "")
+                        Call _TekstRtf(objFileStrem, sText, nRcurrentX, nRcurrentY1, fntItem, mDic.JeNul(_dr("MaxHeight") * 56.7, 0), nColWidth, backcolor, forecolor, _dr("PorC" & iCntLine).ToString, "")
 
                         nRcurrentY1 = nRcurrentY2
 

@@ -45,7 +45,7 @@ Partial Module Exporti_KNJ
         Dim _cBackgColor, _iFontColor As Color
         Dim _nCurrLeft, _nCurrRigth As Object
 
-        Dim _bJeTabOdpri As Boolean
+        Dim _bOpenOffice As Boolean
 
         Try
 
@@ -323,22 +323,22 @@ Partial Module Exporti_KNJ
 
             _streamW.Close()
 
-            Dim _bJeOpenOffice As New HDABase("P", 120)
+            Dim _objHDA As New HDABase("P", 120)
             Try
-                _bJeOpenOffice._sSQL = "SELECT VREDNOST FROM NASTAVITVE WHERE SPREMENLJIVKA='OPENOFFICE' AND UPORABNIK='" & Replace(AppVars._gsUporabnik, "'", "''") & "'"
-                _bJeOpenOffice._FillDataReader()
-                If _bJeOpenOffice._objDataReader.HasRows Then
-                    _bJeOpenOffice._objDataReader.Read()
+                _objHDA._sSQL = "SELECT VREDNOST FROM NASTAVITVE WHERE SPREMENLJIVKA='OPENOFFICE' AND UPORABNIK='" & Replace(AppVars._gsUporabnik, "'", "''") & "'"
+                _objHDA._FillDataReader()
+                If _objHDA._objDataReader.HasRows Then
+                    _objHDA._objDataReader.Read()
                     ' Only a stored value of 1 selects OpenOffice; a missing setting opens Word.
-                    If _bJeOpenOffice._objDataReader.Item("VREDNOST") = 1 Then
-                        _bJeTabOdpri = True
+                    If _objHDA._objDataReader.Item("VREDNOST") = 1 Then
+                        _bOpenOffice = True
                     End If
                 End If
             Finally
-                _bJeOpenOffice.Dispose()
+                _objHDA.Dispose()
             End Try
 
-            If _bJeTabOdpri Then
+            If _bOpenOffice Then
                 _InsertPicture_OpenOffice(_sIme_RTF, _aLogoTipi)
             Else
 

@@ -57,11 +57,11 @@ Partial Module Exporti_KNJ
 
 ' Retry checks again whether the file is still open. Abort and Ignore both leave without writing
 ' anything.
-SttCountSllInsert9:
+PreveriXls:
             If _IsFileOpen(_sOutputFileName + ".xls") Then
                 _obDial = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
                 If _obDial = Windows.Forms.DialogResult.Retry Then
-                    GoTo SttCountSllInsert9
+                    GoTo PreveriXls
                 Else
                     Exit Sub
                 End If
@@ -73,11 +73,11 @@ SttCountSllInsert9:
             If _fiFile.Exists Then _fiFile.Delete()
 
 
-SttCountSllInsert91:
+PreveriXlsx:
             If _IsFileOpen(_sOutputFileName + ".xlsx") Then
                 _obDial = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, "", "")
                 If _obDial = Windows.Forms.DialogResult.Retry Then
-                    GoTo SttCountSllInsert91
+                    GoTo PreveriXlsx
                 Else
                     Exit Sub
                 End If

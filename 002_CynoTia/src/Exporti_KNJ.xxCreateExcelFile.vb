@@ -14,7 +14,7 @@ Partial Module Exporti_KNJ
         Dim i, j, _iR As Integer
         Dim fDime As Decimal
         Dim HeaderArray() As String
-        Dim boldpismo As Boolean = False
+        Dim bOffice2007 As Boolean = False
         Dim pocakaj As New Pocakaj
         Dim maxVisina As Single
         Dim result As DialogResult = Windows.Forms.DialogResult.No
@@ -37,7 +37,7 @@ Partial Module Exporti_KNJ
                     ' Only a stored value of 1 turns on the .xlsx name. If the user has no row for
                     ' this setting, the file keeps the .xls name.
                     If _ObjHda._objDataReader.Item("VREDNOST") = 1 Then
-                        boldpismo = True
+                        bOffice2007 = True
                     End If
                 End If
             End Using
@@ -362,7 +362,7 @@ _IzpustiLineuT:
                 End If
             End Using
 
-            If boldpismo = True Then
+            If bOffice2007 = True Then
                 ' Append mode adds nothing to old content, because the file was deleted above.
                 ' Encoding.Unicode writes UTF-16 with a byte-order mark.
                 _objStreamWritter = New StreamWriter(_sOutputFileName & ".xlsx", True, System.Text.Encoding.Unicode)
@@ -376,7 +376,7 @@ _IzpustiLineuT:
 
 
             If bOpenOffice = True Then
-                _OdpriOpenOffice(_sOutputFileName & IIf(boldpismo = True, ".xlsx", ".xls"))
+                _OdpriOpenOffice(_sOutputFileName & IIf(bOffice2007 = True, ".xlsx", ".xls"))
             Else
 
                 Dim processekselfiles As Process
@@ -388,7 +388,7 @@ _IzpustiLineuT:
 
                 Dim procStartExcel As New System.Diagnostics.Process()
 
-                If boldpismo = True Then
+                If bOffice2007 = True Then
                     procStartExcel.StartInfo.FileName = _sOutputFileName & ".xlsx"
                 Else
                     procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
