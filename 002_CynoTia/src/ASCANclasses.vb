@@ -133,8 +133,7 @@ Module ASCANclasses
         Implements IComparer
 
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-            Dim int As Int32 = 0
-            Return int
+            Return 0
         End Function 'Compare
 
     End Class

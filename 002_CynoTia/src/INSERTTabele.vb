@@ -8,7 +8,7 @@ Module INSERTTabele
         Public _sSifra As String
         Public _sVrednost As String
 
-        Public Sub New(ByVal _Sifra As String, ByVal _Vrednost As String, Optional ByVal _bOvejci As TipOvejci = 3)
+        Public Sub New(ByVal _Sifra As String, ByVal _Vrednost As String, Optional ByVal _bOvejci As TipOvejci = TipOvejci.Brez)
             Me._sSifra = _Sifra
             If _bOvejci = TipOvejci.Niz Then
                 Me._sVrednost = "'" & mDic._VrniSQLNiz(_Vrednost) & "'"
@@ -48,7 +48,7 @@ Module INSERTTabele
         REM DOLOČANJE DATA SET
         Dim _DataTable As New DataTable
         REM DOLOČANJE SKALARJEV
-        Dim _MojImeTabele As String
+        Dim _MojImePolja As String
         Dim _moXType As System.Type
         Dim _lVrn As Long
 
@@ -110,14 +110,14 @@ Module INSERTTabele
             End If
 
             For i = 0 To _DataTable.Columns.Count - 1
-                _MojImeTabele = _DataTable.Columns(i).ColumnName
+                _MojImePolja = _DataTable.Columns(i).ColumnName
                 _moXType = _DataTable.Columns(i).DataType
 
                 If _sPrviDel <> "" Then
                     _sPrviDel &= ", "
                 End If
                 REM NAMESTO _Ascan je moje rešitev.
-                i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, 0)
+                i2 = ASCANclasses._ASCAN(_aPolje, _MojImePolja.ToUpper, 0)
                 If i2 <> -1 Then
                     If _aPolje(i2)._sVrednost = "True" Or _aPolje(i2)._sVrednost = "False" Then
                         If _aPolje(i2)._sVrednost = "False" Then
@@ -167,7 +167,7 @@ Module INSERTTabele
         Dim i2 As Integer
         Dim i As Integer
         REM DOLOČANJE SKALARJEV
-        Dim _MojImeTabele As String
+        Dim _MojImePolja As String
         Dim _moXType As System.Type
 
         Static _sImeTabeleStatic As String = ""
@@ -176,16 +176,16 @@ Module INSERTTabele
         If _xInfoStruc.Count > 0 And _sImeTabeleStatic = _sImeTabele Then
             Dim _iPrejsnji As Integer = -1
             For i = 0 To _xInfoStruc.Count - 1
-                _MojImeTabele = _xInfoStruc(i)._SsIFRA
-                _moXType = _xInfoStruc(i)._XtYPE
+                _MojImePolja = _xInfoStruc(i)._sSifra
+                _moXType = _xInfoStruc(i)._xType
                 If _sPrviDel <> "" Then
                     _sPrviDel &= ", "
                 End If
                 REM NAMESTO _Ascan je moje rešitev.
                 If _bZaporedjeVBazi = True Then
-                    i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, _iPrejsnji + 1)
+                    i2 = ASCANclasses._ASCAN(_aPolje, _MojImePolja.ToUpper, _iPrejsnji + 1)
                 Else
-                    i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, 0)
+                    i2 = ASCANclasses._ASCAN(_aPolje, _MojImePolja.ToUpper, 0)
                 End If
                 If i2 <> -1 Then
                     _sPrviDel = _sPrviDel & _aPolje(i2)._sVrednost
@@ -213,16 +213,16 @@ Module INSERTTabele
 
                 For i = 0 To CType(HDABaza._objDataReader.FieldCount - 1, Integer)
                     _xInfoStruc.Add(New _MojInsStruc(HDABaza._objDataReader.GetName(i), HDABaza._objDataReader.GetFieldType(i)))
-                    _MojImeTabele = HDABaza._objDataReader.GetName(i)
+                    _MojImePolja = HDABaza._objDataReader.GetName(i)
                     _moXType = HDABaza._objDataReader.GetFieldType(i)
                     If _sPrviDel <> "" Then
                         _sPrviDel &= ", "
                     End If
                     REM NAMESTO _Ascan je moje rešitev.
                     If _bZaporedjeVBazi = True Then
-                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, _iPrejsnji + 1)
+                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImePolja.ToUpper, _iPrejsnji + 1)
                     Else
-                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImeTabele.ToUpper, 0)
+                        i2 = ASCANclasses._ASCAN(_aPolje, _MojImePolja.ToUpper, 0)
                     End If
                     If i2 <> -1 Then
                         _sPrviDel = _sPrviDel & _aPolje(i2)._sVrednost

@@ -296,7 +296,7 @@ Partial Module Ostalo
                     _objHDA._sSQL = "SELECT k.Konto, SUM(k.Breme) AS Breme, SUM(k.Dobro) AS Dobro, SUM(k.Breme)-SUM(k.Dobro) AS Saldo" & _sOd & " ORDER BY k.Konto"
                 End If
                 _objHDA._InitializeCommand()
-                _objHDA._AddParameter("@l", "NVARCHAR", -1, CStr(_gsLetoGK))
+                _objHDA._AddParameter("@l", "NVARCHAR", -1, _gsLetoGK)
                 _objHDA._AddParameter("@s", "NVARCHAR", -1, _sSifraS)
                 _objHDA._AddParameter("@a", "NVARCHAR", -1, IIf(_sTip = "K", "A", "P"))
                 _objHDA._FillDataReaderParam()

@@ -157,8 +157,7 @@ Partial Module Ostalo
                     _PrintDialog1.ShowHelp = True
 
 
-                    Dim _DialogResult1 As DialogResult = _PrintDialog1.ShowDialog()
-                    If _DialogResult1 = DialogResult.OK Then
+                    If _PrintDialog1.ShowDialog() = DialogResult.OK Then
 
                         Dim _PrintOvojnicaBrezSifreStranke As New _PrintOvojnicaBrezSifreStranke
                         ' Only the printer name is taken from the dialog.

@@ -436,12 +436,12 @@ Partial Public Class SifrantF3Parcialno
     ''' </summary>
     Private Sub _objDataGridView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles _objDataGridView.KeyDown
         Select Case e.KeyValue
-            Case 27
+            Case Keys.Escape
                 _bEscPress = True
                 Me.Tag = "Esc"
                 Me.Close()
                 e.SuppressKeyPress = True
-            Case 13
+            Case Keys.Enter
                 Me.Tag = "Enter"
                 ' With NOLIT set, in BLAGO, in a "Dodaten" search mode with non-empty text, Enter
                 ' runs that search and the dialog stays open. The combo text must match one of the
@@ -466,7 +466,7 @@ Partial Public Class SifrantF3Parcialno
 
             ' Backspace and Delete both remove the last character of the search text, wherever the
             ' caret is. The key is suppressed so the grid does not act on it.
-            Case 8, 46
+            Case Keys.Back, Keys.Delete
                 If Not String.IsNullOrEmpty(ToolStripTextBox1.Text) Then
                     ToolStripTextBox1.Text = ToolStripTextBox1.Text.Substring(0, _
                         ToolStripTextBox1.Text.Length - 1)
@@ -474,7 +474,7 @@ Partial Public Class SifrantF3Parcialno
                 e.SuppressKeyPress = True
             ' F4 re-reads the current row from the database and writes the values into the grid
             ' row in place. The list is not reloaded, and only BLAGO and STRANKE are handled.
-            Case 115                    'F4 dodaten popravek
+            Case Keys.F4                    'F4 dodaten popravek
                 ' SuppressKeyPress and Handled must be set before e is cleared, because nothing
                 ' after this line uses e.
                 e.SuppressKeyPress = True

@@ -83,13 +83,13 @@ Partial Public Class SifrantF3Parcialno
                     If UCase(_objSifrantF3._sSifrant) = "BLAGO" And _sOpisTag.ToUpper = "POGOJPREG" Then Exit Sub
 
                     If UCase(_objSifrantF3._sSifrant) = "STRANKE" And _sOpisTag.ToUpper = "KARTICE" Then
-                        Dim _sSifraBlaga As String = ""
+                        Dim _sStranka As String = ""
                         If _objSifrantF3._objDataGridView._Position <> -1 Then
-                            _sSifraBlaga = _objSifrantF3._objDataGridView._CurrentRowDR("sifra")
+                            _sStranka = _objSifrantF3._objDataGridView._CurrentRowDR("sifra")
                         End If
 
-                        If _sSifraBlaga <> "" Then
-                            Call _Kartice_Grid(Nothing, "", "STRANKE", "", False, False, _sSifraBlaga, False, False, False, False)
+                        If _sStranka <> "" Then
+                            Call _Kartice_Grid(Nothing, "", "STRANKE", "", False, False, _sStranka, False, False, False, False)
                         Else
                             Call _MojMsg(_Prevedi("Kartica artikla ne obstaja!"), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End If

@@ -373,31 +373,31 @@ Partial Public Class SifrantF3Parcialno
         Select Case e.KeyValue
             ' The key is suppressed so the caret in the text box stays put while the grid row
             ' moves.
-            Case 40 'spustica
+            Case Keys.Down 'spustica
                 e.SuppressKeyPress = True
                 _objDataGridView._Position += 1
 
-            Case 38 'puscica
+            Case Keys.Up 'puscica
                 e.SuppressKeyPress = True
                 _objDataGridView._Position -= 1
 
             ' Focus moves to the grid first so the sent key pages the grid rather than the text
             ' box.
-            Case 34 'PageDown
+            Case Keys.PageDown 'PageDown
                 _objDataGridView.Focus()
                 My.Computer.Keyboard.SendKeys("{PGDN}")
-            Case 33 'PageUp
+            Case Keys.PageUp 'PageUp
                 _objDataGridView.Focus()
                 My.Computer.Keyboard.SendKeys("{PGUP}")
-            Case 13 ' Enter, samo zapre okno
+            Case Keys.Enter ' Enter, samo zapre okno
                 ' Tag lets the caller tell confirmation ("Enter") apart from cancel ("ESC").
                 Me.Tag = "Enter"
                 Me.Close()
                 e.SuppressKeyPress = True
             ' F4 is deliberately ignored here.
-            Case 115 ' F4
+            Case Keys.F4 ' F4
                 Exit Select
-            Case 27
+            Case Keys.Escape
                 _bEscPress = True ' da se ksingvepodatke lahko poklice direkt 
                 Me.Tag = "ESC"
                 Me.Close()

@@ -8,7 +8,7 @@ Module SifrantPrintanje
 
       Dim _nStCopy, _nStrIn As Integer
       Dim _sTitle As String = ""
-      Dim _sImeTabele As String
+      Dim _sBesedilo As String
       Dim _objSetPosDT As New DataTable
       Dim _sPrnName As String
       Dim _objSifPosDT As New DataTable
@@ -23,9 +23,9 @@ Module SifrantPrintanje
       Dim _nMaxHeight, _nMax As Double
       Dim _nSirinaTeksta As Double
       Dim _nFontStyle As FontStyle
-      Dim _nRobVrh As Single = 12.0
+      Dim _nRobLevi As Single = 12.0
+      Dim _nRobVrh As Single = 9.0
       Dim _nRobSpodnji As Single = 9.0
-      Dim _nRobLevi As Single = 9.0
       Dim _nRobDesni As Single = 9.0
       Dim _nSirStrani As Double = 210 'A4 format papirja;
       Dim _nDolStrani As Single = 297 'A4 format papirja;
@@ -199,9 +199,9 @@ Module SifrantPrintanje
 
          _objGraphics = _objForm.CreateGraphics
          _objGraphics.PageUnit = GraphicsUnit.Millimeter
-         _nRobVrh = 12.0
+         _nRobLevi = 12.0
+         _nRobVrh = 9.0
          _nRobSpodnji = 9.0
-         _nRobLevi = 9.0
          _nRobDesni = 9.0
          Using _objHDA As New HDABase("P", 120)
             _objHDA._sSQL = "select * from nastavitve where uporabnik='" & Replace(AppVars._gsUporabnik, "'", "''") & "' and (UPPER(spremenljivka)='ROB_LEVO' or UPPER(spremenljivka)='ROB_DESNO' or UPPER(spremenljivka)='ROB_ZGORAJ' or UPPER(spremenljivka)='ROB_SPODAJ' or UPPER(spremenljivka)='T_PAPERSIZE' ) "
@@ -209,31 +209,31 @@ Module SifrantPrintanje
             If _objHDA._objDataReader.HasRows Then
                Do While _objHDA._objDataReader.Read
                   If _objHDA._objDataReader("spremenljivka").ToString.ToUpper = "ROB_LEVO" Then
-                     _nRobVrh = Int(_objHDA._objDataReader("vrednost"))
+                     _nRobLevi = Int(_objHDA._objDataReader("vrednost"))
                   ElseIf _objHDA._objDataReader("spremenljivka").ToString.ToUpper = "ROB_DESNO" Then
                      _nRobDesni = Int(_objHDA._objDataReader("vrednost"))
                   ElseIf _objHDA._objDataReader("spremenljivka").ToString.ToUpper = "ROB_ZGORAJ" Then
-                     _nRobSpodnji = Int(_objHDA._objDataReader("vrednost"))
+                     _nRobVrh = Int(_objHDA._objDataReader("vrednost"))
                   ElseIf _objHDA._objDataReader("spremenljivka").ToString.ToUpper = "ROB_SPODAJ" Then
-                     _nRobLevi = Int(_objHDA._objDataReader("vrednost"))
+                     _nRobSpodnji = Int(_objHDA._objDataReader("vrednost"))
                   End If
                Loop
             End If
          End Using
-         _nSirStrani = _nSirStrani - (_nRobDesni + _nRobVrh)
-         _nDolStrani = _nDolStrani - (_nRobSpodnji + _nRobLevi)
+         _nSirStrani = _nSirStrani - (_nRobDesni + _nRobLevi)
+         _nDolStrani = _nDolStrani - (_nRobVrh + _nRobSpodnji)
          If _sSifrant = "STRANKE" Or _sSifrant = "BLAGO" Then
             _nYsir = _nDolStrani
             _nDolStrani = _nSirStrani
             _nSirStrani = _nYsir
          End If
 
-         _nCurrentYsir = _nRobSpodnji
+         _nCurrentYsir = _nRobVrh
          ' Izpis Glave
          If _objTmpDT.Rows.Count > 0 Then
 
             'Glava SQL(Header)
-            _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobVrh, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
+            _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobLevi, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
 
          End If
 
@@ -260,9 +260,9 @@ Module SifrantPrintanje
 
                   'napolnimo HBDT polja con vrednostmi iz HBT
                   _nStrIn += 1
-                  _sImeTabele = _objFindDR(_objSifPosDR("polje").ToString).ToString
+                  _sBesedilo = _objFindDR(_objSifPosDR("polje").ToString).ToString
 
-                  _nSirinaTeksta = _TextWidth(_objGraphics, _sImeTabele, _objFont)
+                  _nSirinaTeksta = _TextWidth(_objGraphics, _sBesedilo, _objFont)
                   _nMax = _nSirStrani * (_objSifPosDR("procent") / 100)
 
                   _sOblikaArray(2) = _objSifPosDR("PORAVNAVA").ToString
@@ -282,17 +282,17 @@ Module SifrantPrintanje
                   Dim _sRezultat As String
                   Dim _bPrvaVrstica As Boolean = False
                   Dim _bSkrajsaj As Boolean = False
-                  If _nSirinaTeksta > _nMax And InStr(1, _sImeTabele, vbCrLf) = 0 Then
+                  If _nSirinaTeksta > _nMax And InStr(1, _sBesedilo, vbCrLf) = 0 Then
                      If Not _bVečVrstic Then
                         _sVrstica = ""
                         _sRezultat = ""
                         _bPrvaVrstica = True
                         _nZadnjiPresledek = 0
                         _nZacetek = 0
-                        For _nZnak As Integer = 1 To Len(_sImeTabele)
-                           If _TextWidth(_objGraphics, RTrim(_sVrstica & Mid(_sImeTabele, _nZnak, 1)), _objFont) <= _nMax Then
-                              _sVrstica &= Mid(_sImeTabele, _nZnak, 1)
-                              If Mid(_sImeTabele, _nZnak, 1) = " " Then _nZadnjiPresledek = _nZnak
+                        For _nZnak As Integer = 1 To Len(_sBesedilo)
+                           If _TextWidth(_objGraphics, RTrim(_sVrstica & Mid(_sBesedilo, _nZnak, 1)), _objFont) <= _nMax Then
+                              _sVrstica &= Mid(_sBesedilo, _nZnak, 1)
+                              If Mid(_sBesedilo, _nZnak, 1) = " " Then _nZadnjiPresledek = _nZnak
                            Else
                               If _bSkrajsaj And UCase(_sOblikaArray(2)) = "L" Then
                                  _sVrstica = _Left(_sVrstica, _sVrstica.Length - 1) & "»"
@@ -322,7 +322,7 @@ Module SifrantPrintanje
                                  _bPrvaVrstica = False
                               End If
                               If _nZnak > 1 Then
-                                 _sVrstica = Mid(_sImeTabele, _nZnak, 1)
+                                 _sVrstica = Mid(_sBesedilo, _nZnak, 1)
                                  _nZacetek = _nZnak
                               Else
                                  _sVrstica = ""
@@ -331,18 +331,18 @@ Module SifrantPrintanje
                            End If
                         Next
                         _sRezultat &= _sVrstica
-                        _sImeTabele = _sRezultat
-                        _nSirinaTeksta = _TextWidth(_objGraphics, _sImeTabele, _objFont)
+                        _sBesedilo = _sRezultat
+                        _nSirinaTeksta = _TextWidth(_objGraphics, _sBesedilo, _objFont)
                      End If
                   Else
-                     If InStr(1, _sImeTabele, vbCrLf) > 0 Then
-                        If _nMaxHeight < _TextHeight(_objGraphics, Left(_sImeTabele, InStr(1, _sImeTabele, vbCrLf) - 1), _objFont) Then _nMaxHeight = _TextHeight(_objGraphics, Left(_sImeTabele, InStr(1, _sImeTabele, vbCrLf) - 1), _objFont)
-                        If _TextHeight(_objGraphics, _sImeTabele, _objFont) + _nCurrentYsir > _nDolStrani Then
+                     If InStr(1, _sBesedilo, vbCrLf) > 0 Then
+                        If _nMaxHeight < _TextHeight(_objGraphics, Left(_sBesedilo, InStr(1, _sBesedilo, vbCrLf) - 1), _objFont) Then _nMaxHeight = _TextHeight(_objGraphics, Left(_sBesedilo, InStr(1, _sBesedilo, vbCrLf) - 1), _objFont)
+                        If _TextHeight(_objGraphics, _sBesedilo, _objFont) + _nCurrentYsir > _nDolStrani Then
                            _nVelFonta = CInt(_objFont.Size)
                            Do While _nVelFonta - 0.5 >= 8
                               _nVelFonta = CInt(_nVelFonta - 0.5)
                               Dim _objManjsiFont As New Font(_objFont.Name, _nVelFonta, _nFontStyle)
-                              If _TextHeight(_objGraphics, _sImeTabele, _objManjsiFont) + _nCurrentYsir <= _nDolStrani Then
+                              If _TextHeight(_objGraphics, _sBesedilo, _objManjsiFont) + _nCurrentYsir <= _nDolStrani Then
                                  _bVečVrstic = True
                                  _objHiBrowseDR("FontC" & Trim(Str(_nStrIn))) = Replace(_objSifPosDR("oblika").ToString, ";8;", ";" & _objManjsiFont.Size & ";")
                                  _objManjsiFont.Dispose()
@@ -356,8 +356,8 @@ Module SifrantPrintanje
                      End If
                   End If
 
-                  _objHiBrowseDR("COL" & Trim(Str(_nStrIn))) = _sImeTabele
-                  If _nMaxHeight < _TextHeight(_objGraphics, _sImeTabele, _objFont) Then _nMaxHeight = _TextHeight(_objGraphics, _sImeTabele, _objFont)
+                  _objHiBrowseDR("COL" & Trim(Str(_nStrIn))) = _sBesedilo
+                  If _nMaxHeight < _TextHeight(_objGraphics, _sBesedilo, _objFont) Then _nMaxHeight = _TextHeight(_objGraphics, _sBesedilo, _objFont)
 
                   'END vrstice v female horizontalno, ko gledamo v HBT...
 
@@ -370,11 +370,11 @@ Module SifrantPrintanje
 
                ' kontrola višine pred dodajanjem vrstice
                If _nCurrentYsir + _nMaxHeight > _nDolStrani Then
-                  _nCurrentYsir = _nRobSpodnji
+                  _nCurrentYsir = _nRobVrh
                   _nPage += 1
 
                   'Glava SQL(Header)
-                  _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobVrh, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
+                  _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobLevi, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
 
                End If
                _objHiBrowseDR("CurrentX2") = 0
@@ -390,29 +390,29 @@ Module SifrantPrintanje
 
                ' kontrola višine pri prehodu na nov odstavek
                If _nCurrentYsir > _nDolStrani Then
-                  _nCurrentYsir = _nRobSpodnji
+                  _nCurrentYsir = _nRobVrh
                   _nPage += 1
 
                   'Glava SQL(Header)
-                  _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobVrh, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
+                  _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobLevi, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
 
                End If
 
                If _sSifrant = "STRANKE" Then
                   _objHiBrowseDR = _objHiBrowseDT.NewRow
-                  _sImeTabele = ""
+                  _sBesedilo = ""
                   _objHiBrowseDR("COL1") = ""
                   _objHiBrowseDR("CXC1") = 91.2
                   _objHiBrowseDR("pORC1") = "C"
                   _objHiBrowseDR("FontC1") = "Arial;12;True;False;False;16777215;0;142,4;"
                   _objHiBrowseDR("maxcol") = 1
-                  _objHiBrowseDR("maxHeight") = _TextHeight(_objGraphics, _sImeTabele, _objFont)
+                  _objHiBrowseDR("maxHeight") = _TextHeight(_objGraphics, _sBesedilo, _objFont)
                   _objHiBrowseDR("CurrentX2") = 0
                   _objHiBrowseDR("CurrentY2") = 0
                   _objHiBrowseDR("CurrentY") = _nCurrentYsir
                   _objHiBrowseDR("page") = _nPage
                   _objHiBrowseDR("oznaci") = 1
-                  _objHiBrowseDR("MaxHeightCRLF") = _TextHeight(_objGraphics, _sImeTabele, _objFont)
+                  _objHiBrowseDR("MaxHeightCRLF") = _TextHeight(_objGraphics, _sBesedilo, _objFont)
 
                   _objHiBrowseDT.Rows.Add(_objHiBrowseDR)
                   _objHiBrowseDT.AcceptChanges()
@@ -441,11 +441,11 @@ Module SifrantPrintanje
 
                   ' kontrola višine pri prehodu na nov odstavek
                   If _nCurrentYsir > _nDolStrani Then
-                     _nCurrentYsir = _nRobSpodnji
+                     _nCurrentYsir = _nRobVrh
                      _nPage += 1
 
                      'Glava SQL(Header)
-                     _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobVrh, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
+                     _SifrantHeaderPrintanje(_objHiBrowseDT, _objTmpDT, _objGraphics, _nRobLevi, _nCurrentYsir, _nPage, _sTitle, _nSirStrani, _objSifPosDT)
 
                   End If
 
@@ -744,7 +744,7 @@ Module SifrantPrintanje
          Dim _objColumn As DataColumn
          Dim _nStCol As Integer
          Dim _objTypeString As Type = Type.GetType("System.String")
-         Dim _objTypeDecimal As Type = Type.GetType("System.Single")
+         Dim _objTypeSingle As Type = Type.GetType("System.Single")
          Dim _objTypeChar As Type = Type.GetType("System.Char")
          Dim _objTypeSByte As Type = Type.GetType("System.SByte")
          Dim _objTypeInt As Type = Type.GetType("System.Int16")
@@ -756,7 +756,7 @@ Module SifrantPrintanje
             _objColumn = New DataColumn("Col" & _nStCol, _objTypeString)
             _objHiBrowseDT.Columns.Add(_objColumn)
 
-            _objColumn = New DataColumn("CXC" & _nStCol, _objTypeDecimal)
+            _objColumn = New DataColumn("CXC" & _nStCol, _objTypeSingle)
             _objHiBrowseDT.Columns.Add(_objColumn)
 
             _objColumn = New DataColumn("PorC" & _nStCol, _objTypeChar)
@@ -769,16 +769,16 @@ Module SifrantPrintanje
          _objColumn = New DataColumn("MaxCol", _objTypeSByte)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
-         _objColumn = New DataColumn("MaxHeight", _objTypeDecimal)
+         _objColumn = New DataColumn("MaxHeight", _objTypeSingle)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
-         _objColumn = New DataColumn("CurrentX2", _objTypeDecimal)
+         _objColumn = New DataColumn("CurrentX2", _objTypeSingle)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
-         _objColumn = New DataColumn("CurrentY2", _objTypeDecimal)
+         _objColumn = New DataColumn("CurrentY2", _objTypeSingle)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
-         _objColumn = New DataColumn("CurrentY", _objTypeDecimal)
+         _objColumn = New DataColumn("CurrentY", _objTypeSingle)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
          _objColumn = New DataColumn("Page", _objTypeInt)
@@ -787,7 +787,7 @@ Module SifrantPrintanje
          _objColumn = New DataColumn("Oznaci", _objTypeBoolean)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
-         _objColumn = New DataColumn("MaxHEightCRLF", _objTypeDecimal)
+         _objColumn = New DataColumn("MaxHEightCRLF", _objTypeSingle)
          _objHiBrowseDT.Columns.Add(_objColumn)
 
          _objColumn = New DataColumn("Status", _objTypeString)
