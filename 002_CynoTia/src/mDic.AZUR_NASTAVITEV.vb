@@ -110,7 +110,7 @@ Partial Module mDic
                         Else
                             sOpis = objHiTextN._Opis
                             ' The stored type is N when _Poravnava is 1 and S otherwise.
-                            If objHiTextN._Poravnava = 1 Then
+                            If objHiTextN._Poravnava = HiText.Poravnave.Right Then
                                 sVrednostS = "N"
                             Else
                                 sVrednostS = "S"

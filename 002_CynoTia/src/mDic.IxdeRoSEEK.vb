@@ -119,7 +119,7 @@ Partial Module mDic
         Dim L As Long
         Dim o2, o1 As Object
         Dim _bIshi As Boolean
-        Dim romeo As DataRowView
+        Dim drvVrstica As DataRowView
         Dim _sPoljeSort As String
 
         If _objDataGridview.SortOrder.ToString = "None" Then
@@ -156,24 +156,24 @@ Partial Module mDic
             ' Setting Position moves the grid's current row, so every probe is visible while
             ' searching.
             bs.Position = L
-            romeo = bs(L)
+            drvVrstica = bs(L)
 
             Select Case _objDataGridview.SortedColumn.ValueType.Name
                 Case "String", "Memo"
                     ' Both sides are upper-cased, so case is ignored.
-                    o2 = romeo(_sPoljeSort).ToString.ToUpper
+                    o2 = drvVrstica(_sPoljeSort).ToString.ToUpper
                     o1 = Isci.ToUpper
                 Case "Boolean"
-                    o2 = JeNul(romeo(_sPoljeSort), False)
+                    o2 = JeNul(drvVrstica(_sPoljeSort), False)
                     o1 = CBool(Isci)
                 Case "DateTime"
                     ' Empty cells and search text that is not a date both become 3 Jan 1900, so
                     ' they compare as equal.
-                    o2 = JeNul(romeo(_sPoljeSort), #1/3/1900#)
+                    o2 = JeNul(drvVrstica(_sPoljeSort), #1/3/1900#)
                     o1 = CDate(IIf(IsDate(Isci), Isci, #1/3/1900#))
                 Case Else
                     ' Empty cells and non-numeric search text both count as 0.
-                    o2 = CDbl(JeNul(romeo(_sPoljeSort), 0))
+                    o2 = CDbl(JeNul(drvVrstica(_sPoljeSort), 0))
                     o1 = CDbl(IIf(IsNumeric(Isci), Isci, "0"))
             End Select
 
@@ -182,69 +182,69 @@ Partial Module mDic
                 Case "String", "Memo"
                     If (String.Compare(o1, o2) > 0) Then
                         If (cSortUredu = "ASCENDING") Then
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         Else
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         End If
                     ElseIf (String.Compare(o1, o2) < 0) Then
                         If (cSortUredu = "ASCENDING") Then
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         Else
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         End If
                     Else
-                        li = CInt(bs.Position)
+                        li = bs.Position
                         lo = li
                     End If
                 Case "Boolean"
                     If (CBool(o1).CompareTo(CBool(o2)) > 0) Then
                         If (cSortUredu = "ASCENDING") Then
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         Else
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         End If
                     ElseIf (CBool(o1).CompareTo(CBool(o2)) < 0) Then
                         If (cSortUredu = "ASCENDING") Then
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         Else
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         End If
                     Else
-                        li = CInt(bs.Position)
+                        li = bs.Position
                         lo = li
                     End If
                 Case "DateTime"
                     If (CDate(o1) > CDate(o2)) Then
                         If (cSortUredu = "ASCENDING") Then
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         Else
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         End If
                     ElseIf (CDate(o1) < CDate(o2)) Then
                         If (cSortUredu = "ASCENDING") Then
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         Else
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         End If
                     Else
-                        li = CInt(bs.Position)
+                        li = bs.Position
                         lo = li
                     End If
                 Case Else
                     If (o1 > o2) Then
                         If (cSortUredu = "ASCENDING") Then
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         Else
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         End If
                     ElseIf (o1 < o2) Then
                         If (cSortUredu = "ASCENDING") Then
-                            li = CInt(bs.Position)
+                            li = bs.Position
                         Else
-                            lo = CInt(bs.Position)
+                            lo = bs.Position
                         End If
                     Else
-                        li = CInt(bs.Position)
+                        li = bs.Position
                         lo = li
                     End If
             End Select

@@ -200,7 +200,7 @@ Partial Module mDic
             If .Columns.Count > 0 Then
                 For i = 0 To aDGVC.Count - 1
 
-                    Dim objCBoxColumn As RTBDataGridViewcolumn
+                    Dim objRTBColumn As RTBDataGridViewcolumn
                     If _VARGLOB("RTB_DGV_STOLPEC", "L", Nothing, False) Then
 
                         ' The swap works by position i, so it relies on grid column i being OPIS.
@@ -208,20 +208,20 @@ Partial Module mDic
                         If aDGVC.Item(i)._sDataField.ToString.ToUpper = "OPIS" And _sDicTabela <> "OBRINT" Then
 
 
-                            objCBoxColumn = New RTBDataGridViewcolumn
+                            objRTBColumn = New RTBDataGridViewcolumn
 
                             ' Naming the new column OPIS keeps the lookups by data field below
                             ' working.
-                            objCBoxColumn.Name = "OPIS"
-                            objCBoxColumn.Visible = False
+                            objRTBColumn.Name = "OPIS"
+                            objRTBColumn.Visible = False
 
-                            objCBoxColumn.ValueType = .Columns.Item(i).ValueType
-                            objCBoxColumn.SortMode = .Columns.Item(i).SortMode
-                            objCBoxColumn.DataPropertyName = .Columns.Item(i).DataPropertyName
+                            objRTBColumn.ValueType = .Columns.Item(i).ValueType
+                            objRTBColumn.SortMode = .Columns.Item(i).SortMode
+                            objRTBColumn.DataPropertyName = .Columns.Item(i).DataPropertyName
 
 
                             .Columns.RemoveAt(i)
-                            .Columns.Insert(i, objCBoxColumn)
+                            .Columns.Insert(i, objRTBColumn)
                         End If
                     End If
 

@@ -177,7 +177,7 @@ Partial Module mDic
                     Else
                         sInsert = _objHitext._sDataField & "='" & FormatDateTime(CType(_objHitext._Vsebina, Date), DateFormat.ShortTime) & "'"
                     End If
-                ElseIf _objHitext._Poravnava = 1 Then
+                ElseIf _objHitext._Poravnava = HiText.Poravnave.Right Then
                     If _objHitext._Vsebina.ToString = "" Then
                         sInsert = _objHitext._sDataField & "= 0"
                     Else

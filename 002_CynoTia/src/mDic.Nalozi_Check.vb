@@ -15,7 +15,6 @@ Partial Module mDic
         Dim _stP As Integer
 
         Dim _objHorizontal As Integer
-        Dim _sTag As String
         Dim _dtChek As New DataTable
 
         Try
@@ -106,8 +105,7 @@ Partial Module mDic
                     _CB.Name = _drChk(_i).Item("TIP").ToString.ToUpper
                     _CB.Size = New System.Drawing.Size(90, 17)
                     ' The Tag is "FORMULA:DATAFIELD", with only the formula part upper-cased.
-                    _sTag = _drChk(_i).Item("formula").ToString.ToUpper & ":" & _drChk(_i).Item("DATAFIELD").ToString
-                    _CB.Tag = _sTag
+                    _CB.Tag = _drChk(_i).Item("formula").ToString.ToUpper & ":" & _drChk(_i).Item("DATAFIELD").ToString
                     ' Tab order is counted within the group box, starting at 1.
                     _CB.TabIndex = j + 1
                     _CB.TabStop = True
@@ -160,7 +158,6 @@ Partial Module mDic
         Dim _iHorizontal As Integer
         Dim _stP As Integer
 
-        Dim _sTag As String
         Dim _arrObjCombo As New ArrayList
 
         Dim I, j As Integer
@@ -255,8 +252,7 @@ Partial Module mDic
                 _ComboBox.Location = New Point(LEFT + _Label.Width, top)
                 _ComboBox.Name = _drCmb("TIP").ToString.ToUpper
                 _ComboBox.Size = New System.Drawing.Size((_drCmb("sirinavnosa")), _Label.Height)
-                _sTag = _drCmb("formula").ToString.ToUpper & ":" & _drCmb("DATAFIELD").ToString
-                _ComboBox.Tag = _sTag
+                _ComboBox.Tag = _drCmb("formula").ToString.ToUpper & ":" & _drCmb("DATAFIELD").ToString
                 ' Tab order follows ZAPST, the same order the rows are read in.
                 _ComboBox.TabIndex = _drCmb("ZAPST")
                 _ComboBox.TabStop = True

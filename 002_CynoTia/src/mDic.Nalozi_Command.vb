@@ -291,10 +291,9 @@ Partial Module mDic
     ''' </summary>
     Sub _Nalozi_Option(ByVal _sTip As String, ByVal _sTabela As String, ByVal _objForma As Form, Optional ByVal _sTipFr As String = "", Optional ByRef _objPanel As Panel = Nothing)
 
-        Dim Federal As GroupBox
+        Dim _objOkvir As GroupBox
         Dim _opt As RadioButton
         Dim i, _Velopt, _iy, _ix, _ixMAX, _iTab As Integer
-        Dim _sVal As String
         Dim _Tabela_H As New DataTable
         Dim _Dr_H() As DataRow
         Dim _tOpt As New ArrayList
@@ -308,11 +307,11 @@ Partial Module mDic
                 _dba._FillDataTable(_Tabela_H)
             End Using
             _Dr_H = _Tabela_H.Select
-            Federal = Nothing
+            _objOkvir = Nothing
             _opt = Nothing
             _ixMAX = 0
             If UBound(_Dr_H) >= 0 Then
-                Federal = New GroupBox
+                _objOkvir = New GroupBox
                 If _Dr_H(0)("LEFT") = 0 Then
                     ' Unset coordinates default to 50,13, scaled by _gnVelikostFonta.
                     _ix = 50
@@ -324,17 +323,17 @@ Partial Module mDic
                 Else
                     _iy = _Dr_H(0)("top")
                 End If
-                Federal.Location = New System.Drawing.Point(_ix * _gnVelikostFonta, _iy * _gnVelikostFonta)
-                Federal.Font = (New Font("Arial", (9), FontStyle.Bold, GraphicsUnit.Point, CType(238, Byte)))
-                Federal.Name = "GroupBox"
+                _objOkvir.Location = New System.Drawing.Point(_ix * _gnVelikostFonta, _iy * _gnVelikostFonta)
+                _objOkvir.Font = (New Font("Arial", (9), FontStyle.Bold, GraphicsUnit.Point, CType(238, Byte)))
+                _objOkvir.Name = "GroupBox"
                 If _objPanel IsNot Nothing Then
-                    Federal.TabIndex = _objPanel.Controls.Count + 1
+                    _objOkvir.TabIndex = _objPanel.Controls.Count + 1
                 Else
-                    Federal.TabIndex = _objForma.Controls.Count + 1
+                    _objOkvir.TabIndex = _objForma.Controls.Count + 1
                 End If
 
-                Federal.TabStop = False
-                Federal.Text = _Prevedi(_Dr_H(0)("oPIS").ToString)
+                _objOkvir.TabStop = False
+                _objOkvir.Text = _Prevedi(_Dr_H(0)("oPIS").ToString)
 
                 _Dr_H = Nothing
                 _Tabela_H.Clear()
@@ -387,14 +386,13 @@ Partial Module mDic
                     _opt.Name = _Dr_H(i)("TIP").ToString.ToUpper
                     _opt.Size = New System.Drawing.Size(90, 17)
                     ' The tag holds "FORMULA:DATAFIELD", with the formula in upper case.
-                    _sVal = _Dr_H(i)("formula").ToString.ToUpper + ":" + _Dr_H(i)("DATAFIELD").ToString
-                    _opt.Tag = _sVal
+                    _opt.Tag = _Dr_H(i)("formula").ToString.ToUpper + ":" + _Dr_H(i)("DATAFIELD").ToString
                     _opt.TabIndex = _iTab + 1
                     _opt.TabStop = True
                     _opt.UseVisualStyleBackColor = True
                     If _ixMAX < _ix + _opt.Text.Length * 8.25 Then _ixMAX = _ix + _opt.Text.Length * 8.25
                     _tOpt.Add(_opt)
-                    Federal.Controls.Add(_tOpt(_Velopt))
+                    _objOkvir.Controls.Add(_tOpt(_Velopt))
                     _Velopt += 1
                     _iTab += 1
                 Next i
@@ -408,22 +406,22 @@ Partial Module mDic
 
                 End If
                 If _Velopt > 8 Then _iHeight = _iHeight - _Velopt
-                Federal.Height = _iHeight * _gnVelikostFonta
+                _objOkvir.Height = _iHeight * _gnVelikostFonta
 
                 ' The group is at least as wide as the estimated caption width.
-                If _ixMAX < Federal.Text.Length * 8.25 Then _ixMAX = Federal.Text.Length * 8.25
-                Federal.Width = _ixMAX * _gnVelikostFonta
+                If _ixMAX < _objOkvir.Text.Length * 8.25 Then _ixMAX = _objOkvir.Text.Length * 8.25
+                _objOkvir.Width = _ixMAX * _gnVelikostFonta
                 If _objPanel IsNot Nothing Then
-                    _objPanel.Controls.Add(Federal)
+                    _objPanel.Controls.Add(_objOkvir)
                 Else
-                    _objForma.Controls.Add(Federal)
+                    _objForma.Controls.Add(_objOkvir)
                 End If
             End If
         Catch myException As Exception
             _HisLog(myException.Message & "/" & myException.ToString, False)
         Finally
             _Dr_H = Nothing
-            Federal = Nothing
+            _objOkvir = Nothing
             _opt = Nothing
             _Tabela_H.Clear()
             _Tabela_H.Dispose()

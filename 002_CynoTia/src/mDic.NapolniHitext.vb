@@ -11,7 +11,7 @@ Partial Module mDic
     ''' filled.
     ''' </summary>
     Public Sub _NapolniHitext(ByRef _objHitext As HiText, ByRef _objPodDR As DataRow, ByVal _bJeZapis As Boolean, ByVal _sTabeladic As String, ByVal _sVrednostKey As String)
-        Dim _sNovaSifra, _sTable, _sPolje, _sMaxZap, _sFieldDataType As String, _sMsg, _sname As String
+        Dim _sNovaSifra, _sTable, _sPolje, _sMaxZap, _sDataField As String, _sMsg, _sname As String
         Dim _sVrnipolja As Array
         Dim _i As Integer
         Dim _objDBtype As System.Type
@@ -35,7 +35,7 @@ Partial Module mDic
             ' becomes characters 3 and 4 of _gsLetoGK (ABCD gives CD). A value shorter than 4
             ' characters throws, and the Catch below handles it.
             _sTable = _sTable.ToUpper.Replace("<<_GSLETOGK>>", _gsLetoGK.Substring(2, 2))
-            _sFieldDataType = _objHitext._sDataField.ToString
+            _sDataField = _objHitext._sDataField.ToString
             ' USER and USERN are checked first, so they win over any table or record value.
             If _sNaslov.ToUpper = "USER" Then
                 _objHitext._Vsebina = _gsUporabnik
@@ -53,7 +53,7 @@ Partial Module mDic
             ElseIf _sTable = "COMMON_DIALOG_OPEN" Then
                 If _bJeZapis Then
                     If _jePoljeDROW(_objHitext._sDataField, _objPodDR) Then
-                        _objHitext._Vsebina = _objPodDR.Item(_sFieldDataType).ToString
+                        _objHitext._Vsebina = _objPodDR.Item(_sDataField).ToString
                     Else
                         _objHitext._Vsebina = _sNaslov
                     End If
@@ -63,34 +63,34 @@ Partial Module mDic
             ElseIf _sTable = "" Then
                 If _bJeZapis Then
                     If _objHitext._sDataField <> "" Then
-                        If _jePoljeDROW(_sFieldDataType, _objPodDR) Then
+                        If _jePoljeDROW(_sDataField, _objPodDR) Then
                             ' An empty database value gives an empty field instead of a formatting
                             ' error.
                             If _objHitext._JeUra Or _objHitext._JeDatum Then
-                                If _objPodDR(_sFieldDataType).ToString <> "" Then
+                                If _objPodDR(_sDataField).ToString <> "" Then
                                     If _objHitext._JeUra Then
-                                        _objHitext._Vsebina = FormatDateTime(_objPodDR(_sFieldDataType), DateFormat.ShortTime)
+                                        _objHitext._Vsebina = FormatDateTime(_objPodDR(_sDataField), DateFormat.ShortTime)
                                     Else
-                                        _objHitext._Vsebina = FormatDateTime(_objPodDR(_sFieldDataType), DateFormat.ShortDate)
+                                        _objHitext._Vsebina = FormatDateTime(_objPodDR(_sDataField), DateFormat.ShortDate)
                                     End If
                                 Else
                                     _objHitext._Vsebina = ""
                                 End If
-                            ElseIf _objHitext._Poravnava = 2 Then
-                                If JeNul(_objPodDR(_sFieldDataType), False) = True Then
+                            ElseIf _objHitext._Poravnava = HiText.Poravnave.CheckBox Then
+                                If JeNul(_objPodDR(_sDataField), False) = True Then
                                     _objHitext._uConCheckBox.Checked = True
                                 Else
                                     _objHitext._uConCheckBox.Checked = False
                                 End If
-                            ElseIf (_objHitext._Poravnava = 1) Then
+                            ElseIf (_objHitext._Poravnava = HiText.Poravnave.Right) Then
                                 ' An empty numeric value shows as 0.
-                                If _objPodDR(_sFieldDataType).ToString <> "" Then
-                                    _objHitext._Vsebina = CDbl(_objPodDR(_sFieldDataType))
+                                If _objPodDR(_sDataField).ToString <> "" Then
+                                    _objHitext._Vsebina = CDbl(_objPodDR(_sDataField))
                                 Else
                                     _objHitext._Vsebina = 0
                                 End If
                             Else
-                                _objHitext._Vsebina = _objPodDR(_sFieldDataType).ToString
+                                _objHitext._Vsebina = _objPodDR(_sDataField).ToString
                             End If
                         End If
                     Else
@@ -249,16 +249,16 @@ Partial Module mDic
                 Else
                     ' Existing record: date and time values are set raw, without formatting. Other
                     ' fields use the first name before ";".
-                    If _sFieldDataType <> "" Then
+                    If _sDataField <> "" Then
                         Dim _bProblem As Boolean = True
                         If _objHitext._JeUra Or _objHitext._JeDatum Then
-                            If _objPodDR(_sFieldDataType).ToString <> "" Then
-                                _objHitext._Vsebina = _objPodDR(_sFieldDataType)
+                            If _objPodDR(_sDataField).ToString <> "" Then
+                                _objHitext._Vsebina = _objPodDR(_sDataField)
                             Else
                                 _objHitext._Vsebina = ""
                             End If
                         Else
-                            _sPolje = Split(_sFieldDataType, ";")(0)
+                            _sPolje = Split(_sDataField, ";")(0)
                             _objHitext._Vsebina = _objPodDR(_sPolje).ToString
                         End If
                         _objHitext._ulblOpisSifre.Text = "STAR"
@@ -269,8 +269,8 @@ Partial Module mDic
             Else
                 If _bJeZapis Then
                     ' Data fields starting with "Y_" are not filled.
-                    If _sFieldDataType <> "" And Left(_sFieldDataType, 2) <> "Y_" Then
-                        _sPolje = Split(_sFieldDataType, ";")(0)
+                    If _sDataField <> "" And Left(_sDataField, 2) <> "Y_" Then
+                        _sPolje = Split(_sDataField, ";")(0)
                         Dim _bProblem As Boolean = True
                         If _objPodDR(_sPolje).ToString <> "" Then
                             _objHitext._Vsebina = _objPodDR(_sPolje).ToString

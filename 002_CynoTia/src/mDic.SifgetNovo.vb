@@ -326,7 +326,7 @@ Partial Module mDic
                                 ' The description is refreshed only for left alignment, a code
                                 ' list not starting with "_", no XKEY, and a visible label. If the
                                 ' code is not found, the label keeps its old text.
-                                If _objHiText._Poravnava = 0 And _
+                                If _objHiText._Poravnava = HiText.Poravnave.Left And _
                                         _objHiText._Sifrant <> "" And _
                                         _objHiText._VrniOpis <> "" And _
                                         Not _objHiText._Sifrant.StartsWith("_") And _

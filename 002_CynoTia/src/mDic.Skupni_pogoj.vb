@@ -122,22 +122,22 @@ Partial Module mDic
                     End If
                 End If
 
-                Dim bBoj As Boolean = False
+                Dim bIzkljucen As Boolean = False
                 '30.09.2016
 
                 If _sK <> "" Then
                     For ii = 0 To _like.Length - 1
                         If IsNumeric(_like(ii)) AndAlso i = _like(ii) Then
-                            bBoj = True
+                            bIzkljucen = True
                             Exit For
                         End If
                     Next
 
                 End If
 
-                If _sVredn <> "" And bBoj = False Then
+                If _sVredn <> "" And bIzkljucen = False Then
                     If InStr(1, _sPog, _sVredn) <> 0 And _HiText._Vsebina <> "" And Not (_HiText._JeDatum And InStr(_HiText._Vsebina, ".") <> 0) Then
-                        If _HiText._Poravnava = 1 Then
+                        If _HiText._Poravnava = HiText.Poravnave.Right Then
                             If CDbl(_HiText._Vsebina) <> 0 Then
                                 _sSqlpogoj = _sSqlpogoj & IIf(_sSqlpogoj <> "", " AND ", "  ") & Replace(Replace(_sPog, _sVredn, _SqlNiz(_HiText._Vsebina)), ",", ".")
                             End If

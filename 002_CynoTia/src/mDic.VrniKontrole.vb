@@ -199,7 +199,7 @@ Partial Module mDic
                     ' Numeric defaults in right-aligned fields without a code table are formatted
                     ' to the field's decimal count. For example, "5" with 2 decimals becomes
                     ' "5.00" in the current culture.
-                    If (IsNumeric(sVredn)) And (HiText._Poravnava = 1) And (HiText._Sifrant = "") Then
+                    If (IsNumeric(sVredn)) And (HiText._Poravnava = Global.CynoTia.HiText.Poravnave.Right) And (HiText._Sifrant = "") Then
                         If IsNumeric(sVredn) Then
                             HiText._Vsebina = FormatNumber(sVredn, HiText._SteviloDecimalk)
                         Else
@@ -224,7 +224,7 @@ Partial Module mDic
                             Else
                                 HiText._Vsebina = ""
                             End If
-                        ElseIf HiText._Poravnava = 2 Then
+                        ElseIf HiText._Poravnava = Global.CynoTia.HiText.Poravnave.CheckBox Then
                             ' Check-style fields (alignment 2) are false for "" or "0" and true
                             ' for any other value.
                             If sVredn = "" Or sVredn = "0" Then
@@ -246,16 +246,15 @@ Partial Module mDic
                                     HiText._Vsebina = odaUporabnik._objDataReader.Item(0)
                                 End If
                             End Using
-                        ElseIf HiText._Poravnava = 2 And sVredn.ToString = "-1" Then
+                        ElseIf HiText._Poravnava = Global.CynoTia.HiText.Poravnave.CheckBox And sVredn.ToString = "-1" Then
                             HiText._Vsebina = True
                         ElseIf InStr(HiText._Init, "</HiText") <> 0 Then
                             HiText._Vsebina = ""
                         ElseIf sStaraVred.ToUpper.Contains("VARGLOB;") Then
-                            Dim glob = AppVars._VARGLOB(sStaraVred.ToUpper.Replace("VARGLOB;", ""), "S", Nothing, False)
-                            HiText._Vsebina = glob
+                            HiText._Vsebina = AppVars._VARGLOB(sStaraVred.ToUpper.Replace("VARGLOB;", ""), "S", Nothing, False)
                         Else
                             ' Right-aligned fields with a code table always start empty.
-                            If (HiText._Poravnava = 1) And (HiText._Sifrant <> "") Then
+                            If (HiText._Poravnava = Global.CynoTia.HiText.Poravnave.Right) And (HiText._Sifrant <> "") Then
                                 HiText._Vsebina = ""
                             Else
                                 HiText._Vsebina = sVredn.ToString
@@ -263,7 +262,7 @@ Partial Module mDic
                                 ' with a non-empty value, a code table not starting with "_" and a
                                 ' single description column. The query is SELECT opis FROM table
                                 ' WHERE field='value'.
-                                If HiText._Poravnava = 0 And HiText._Sifrant <> "" And sVredn.ToString <> "" And HiText._Sifrant.StartsWith("_") = False And InStr(HiText._VrniOpis, ";") = 0 Then
+                                If HiText._Poravnava = Global.CynoTia.HiText.Poravnave.Left And HiText._Sifrant <> "" And sVredn.ToString <> "" And HiText._Sifrant.StartsWith("_") = False And InStr(HiText._VrniOpis, ";") = 0 Then
                                     Dim ops As String = ""
                                     Using odaSifrant As New HDABase("P", 120)
                                         odaSifrant._sSQL = "SELECT " + HiText._VrniOpis + " FROM " + HiText._Sifrant +

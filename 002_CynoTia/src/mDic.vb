@@ -218,9 +218,9 @@ Partial Module mDic
                     If _NAST(y).Item("DataField").ToString = "KONEC_MAIL" Then rtbRtbOpombe.Name = "RichTextBox2" Else rtbRtbOpombe.Name = "RichTextBox"
 
                     rtbRtbOpombe.Multiline = True
-                    rtbRtbOpombe.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    rtbRtbOpombe.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                                     Or System.Windows.Forms.AnchorStyles.Left) _
-                                    Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                                    Or System.Windows.Forms.AnchorStyles.Right
 
                     rtbRtbOpombe.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular)
                     contextMenu1 = New System.Windows.Forms.ContextMenu()
@@ -260,10 +260,7 @@ Partial Module mDic
                     End With
 
                     If _sTabela = "GLAVA" Or _sTabela = "BLAGO" Or _sTabela = "BLAGO_GR" Or _sTabela = "BLAGO_ENOST" Then
-                        Dim objS1 As Type
-
-                        objS1 = _objForma.GetType
-                        If objS1.Name.ToString = "SifrantF4" Then
+                        If _objForma.GetType.Name = "SifrantF4" Then
                             If bUporTab = True Then
                                 If _NAST(y).Item("DataField").ToString = "KONEC_MAIL" Then
                                     rtbRtbOpombe.Anchor = AnchorStyles.Top Or AnchorStyles.Left
@@ -387,7 +384,7 @@ Partial Module mDic
                             ElseIf _oTmpNumberFormat.Substring(0, 1) = ">" Then
                                 If _oTmpNumberFormat.ToString <> ">" Then ._NumberFormat = _oTmpNumberFormat.ToString
                                 ' A bare ">" only forces upper case and sets no format string.
-                                ._uTextBox.CharacterCasing = 1 'velike crke
+                                ._uTextBox.CharacterCasing = CharacterCasing.Upper 'velike crke
                                 If _NAST(y).Item("defaultvrednost").ToString <> "" Then
                                     ._Init = _NAST(y).Item("defaultvrednost").ToString
                                 End If
@@ -450,7 +447,7 @@ Partial Module mDic
                                     ._Vsebina = ""
                                 End If
                             Else
-                                If ._Poravnava = 1 Then
+                                If ._Poravnava = HiText.Poravnave.Right Then
                                     If _NAST(y).Item("SIFRANT").ToString = "" Then
                                         ._Init = FormatNumber(0, ._SteviloDecimalk)
                                     End If
@@ -486,7 +483,7 @@ Partial Module mDic
 
                         _izstalce = 0
 
-                        If _NAST(y).Item("maxdolzina").ToString <> "" And Not ._Poravnava = 3 Then
+                        If _NAST(y).Item("maxdolzina").ToString <> "" And Not ._Poravnava = HiText.Poravnave.Full Then
                             If _NAST(y).Item("NASTDOLZINA").ToString <> "" Then
                                 _izstalce = _VARGLOB(_NAST(y).Item("NASTDOLZINA").ToString, "N", Nothing, False)
                             Else
@@ -526,7 +523,7 @@ Partial Module mDic
                                 End If
                             End If
                         Else
-                            If ._Poravnava = 3 Then
+                            If ._Poravnava = HiText.Poravnave.Full Then
                                 .Height = _NAST(y).Item("Height")
 
 
@@ -649,7 +646,7 @@ Partial Module mDic
                             .TabStop = False
                         End If
 
-                        If ._Poravnava = 3 Then 'FULL ALIGN rtb
+                        If ._Poravnava = HiText.Poravnave.Full Then 'FULL ALIGN rtb
                             .Height = _NAST(y).Item("Height") + 5
                             ._uTextBox.Height = _NAST(y).Item("Height")
 
@@ -729,7 +726,7 @@ Partial Module mDic
                     If _sTipFiltra = "Dok_Polje2" Then 'spodnja vrstica
                         dTop = (_objPanel.Height - 22)
                     Else
-                        If objHiText._Poravnava = 3 Then
+                        If objHiText._Poravnava = HiText.Poravnave.Full Then
                             dTop = (22 * (_NAST(y).Item("TOP") - 1) + (2 * _NAST(y).Item("TOP")))
                         Else
                             dTop = (22 * (_NAST(y).Item("TOP") - 1) + (2 * _NAST(y).Item("TOP")))
@@ -763,12 +760,12 @@ Partial Module mDic
 
 
                     If _NAST(y).Item("DataField").ToString = "BESEDILO" Then
-                        objHiText._uTextBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
-                                    Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                        objHiText._uTextBox.Anchor = (System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                                    Or System.Windows.Forms.AnchorStyles.Right
 
-                        objHiText.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                        objHiText.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                                    Or System.Windows.Forms.AnchorStyles.Left) _
-                                    Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                                    Or System.Windows.Forms.AnchorStyles.Right
                     End If
 
                     objHiText._PremakniElemente()
@@ -776,9 +773,9 @@ Partial Module mDic
                     ' Setting the anchor again after _PremakniElemente makes all four sides the
                     ' final anchor, whatever that call left.
                     If _NAST(y).Item("DataField").ToString = "BESEDILO" Then
-                        objHiText.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                        objHiText.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                                     Or System.Windows.Forms.AnchorStyles.Left) _
-                                    Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                                    Or System.Windows.Forms.AnchorStyles.Right
                     End If
 
                     _aKontrole.Add(objHiText)
