@@ -363,7 +363,7 @@ Public Class HiBrowseIzpisPoDICu
     ''' returned unchanged.
     ''' </summary>
     Private Function IzlociMPiko(ByVal cNiz As String) As String
-        Dim nOklepaj As Integer
+        Dim nZadnjaPika As Integer
         Dim cNizzSven As String = ""
 
         If Len(cNiz) < 12 Then
@@ -372,8 +372,8 @@ Public Class HiBrowseIzpisPoDICu
 
         Else
             If InStr(1, cNiz, ".") > 0 And InStr(1, cNiz, ",") > 0 Then
-                nOklepaj = InStrRev(cNiz, ".")
-                cNizzSven = Replace(Left(cNiz, nOklepaj - 1), ".", "") + Right(cNiz, Len(cNiz) - nOklepaj + 1)
+                nZadnjaPika = InStrRev(cNiz, ".")
+                cNizzSven = Replace(Left(cNiz, nZadnjaPika - 1), ".", "") + Right(cNiz, Len(cNiz) - nZadnjaPika + 1)
             Else
                 cNizzSven = cNiz
             End If
@@ -427,7 +427,7 @@ Public Class HiBrowseIzpisPoDICu
         Dim _oFooteLogoImage As System.Drawing.Image = Nothing
         Dim _bySlikaPodpis As SByte() = Nothing
         Dim _arPozOdseka_Text() As POZICIJATEXTA
-        Dim _Idx As Long
+        Dim _nBarvaOzadja As Long
         Dim _nIdx As Integer
         Dim _nSirinaZaOdbit As Single
         Dim _objZapWritHB As DataRow
@@ -883,10 +883,10 @@ Public Class HiBrowseIzpisPoDICu
                         _objFont = New System.Drawing.Font(CType(_objNIZ(10), String), _nFSize, _ofontStyle)
                         ' Background defaults to white; a colour spec starting with "CS" leaves it
                         ' white here.
-                        _Idx = 16777215  ' -- white     RGB (&HFF, &HFF, &HFF)
+                        _nBarvaOzadja = 16777215  ' -- white     RGB (&HFF, &HFF, &HFF)
                         If _objNIZ(5) <> "" Then
                             If (SplosneFinP._Left(CType(_objNIZ(5), String), 2) <> "CS") Then
-                                _Idx = _VrniBarvo(_sNiz, CType(_objNIZ(5), String))
+                                _nBarvaOzadja = _VrniBarvo(_sNiz, CType(_objNIZ(5), String))
                             End If
                         End If
 
@@ -896,7 +896,7 @@ Public Class HiBrowseIzpisPoDICu
                         ' Specs starting with F_ take their colour from _VrniBarvoPoZeljiStranke;
                         ' the number is still formatted when a format is given.
                         If _sPluTmp.ToString.StartsWith("F_") Then
-                            _Idx = _VrniBarvoPoZeljiStranke(_sPluTmp)
+                            _nBarvaOzadja = _VrniBarvoPoZeljiStranke(_sPluTmp)
                             'Na poseben način prikaži negativna števila
                             If Not ((JeNul(_objNIZ(3), "") = "") Or (Trim(_sNiz) = "")) Then
                                 If IsNumeric(_sNiz) Then _sNiz = Format(CType(_sNiz, Double), _objNIZ(3))
@@ -910,7 +910,7 @@ Public Class HiBrowseIzpisPoDICu
                                 '
                                 '   Tukaj oblikujemo pozitivno in negativno število
                                 '
-                                If Not _sPluTmp.StartsWith("CS") Then _Idx = _VrniBarvo(_sNiz, _objNIZ(5))
+                                If Not _sPluTmp.StartsWith("CS") Then _nBarvaOzadja = _VrniBarvo(_sNiz, _objNIZ(5))
                                 If IsNumeric(_sNiz) Then _sNiz = Format(CType(_sNiz, Double), _objNIZ(3))
                             End If
                         End If
@@ -1213,7 +1213,7 @@ Public Class HiBrowseIzpisPoDICu
                         ' width;field 6 of the spec. Field 1 must stay the size, because the
                         ' passes below rewrite that field. Background and foreground are Win32
                         ' colour values, with white being 16777215.
-                        _objZapWritHB("FontC" & _nIdxCTRL) = _objNIZ(17) & _objNIZ(10).ToString & ";" & IIf(_arPozOdseka_Text(_nIdxCTRL).nFSizeIZP <> _arPozOdseka_Text(_nIdxCTRL).nFSizeDIC, _arPozOdseka_Text(_nIdxCTRL).nFSizeIZP, _objFont.Size) & ";" & _objNIZ(13) & ";" & _objNIZ(14) & ";" & _objNIZ(15) & ";" & _Idx & ";" & System.Drawing.ColorTranslator.ToWin32(_colorFonta) & _objNIZ(18) & ";" & _nSirinaDIC & ";" & _objNIZ(19)
+                        _objZapWritHB("FontC" & _nIdxCTRL) = _objNIZ(17) & _objNIZ(10).ToString & ";" & IIf(_arPozOdseka_Text(_nIdxCTRL).nFSizeIZP <> _arPozOdseka_Text(_nIdxCTRL).nFSizeDIC, _arPozOdseka_Text(_nIdxCTRL).nFSizeIZP, _objFont.Size) & ";" & _objNIZ(13) & ";" & _objNIZ(14) & ";" & _objNIZ(15) & ";" & _nBarvaOzadja & ";" & System.Drawing.ColorTranslator.ToWin32(_colorFonta) & _objNIZ(18) & ";" & _nSirinaDIC & ";" & _objNIZ(19)
 
 
                     Next  '_nIdxCTRL
@@ -1838,7 +1838,7 @@ Public Class HiBrowseIzpisPoDICu
                     ' when _bCheckBox is set.
                     If UCase(Mid(_sNiz, 10, 5)) = "OPIS_" Then
                         If _objHiText._Index = Split(_sNiz, ";")(2) Then
-                            If _objHiText._Poravnava = 2 Then
+                            If _objHiText._Poravnava = HiText.Poravnave.CheckBox Then
                                 If _objHiText._bCheckBox = True Then
                                     _sVALUE = _objHiText._uConCheckBox.Text
                                 Else
@@ -1871,7 +1871,7 @@ Public Class HiBrowseIzpisPoDICu
                         ' index 3.
                         If _objHiText._Index = CType(Mid(_sNiz, 15, IIf(Len(_sNiz) = 16, 2, 1)), Integer) Then
                             'Izpiši samo opis šifranta brez vsebine polja
-                            If _objHiText._Poravnava = 2 Then '2 - Checkbox
+                            If _objHiText._Poravnava = HiText.Poravnave.CheckBox Then
                                 If _objHiText._bCheckBox = True Then
                                     _sVALUE = _objHiText._uConCheckBox.Text
                                 Else
@@ -2252,7 +2252,6 @@ Public Class HiBrowseIzpisPoDICu
     ''' a test is given.
     ''' </summary>
     Private Function _VrniBarvo(ByVal cNiz As String, ByVal _sBarvaPogoj As String) As Long
-        Dim _cNIz As String
         Dim _cNizArr As String() = Split(_sBarvaPogoj, ":")
         Dim _cNizArgb As String()
         Dim _objNbarva As System.Drawing.Color
@@ -2267,9 +2266,8 @@ Public Class HiBrowseIzpisPoDICu
                                                             CType(_cNizArgb(1), Integer),
                                                             CType(_cNizArgb(2), Integer))
             Else         'Potem moramo dolociti še interval
-                _cNIz = _cNizArr(1)
 
-                Select Case _cNIz
+                Select Case _cNizArr(1)
                     Case "<"
                         If CDbl(cNiz) < CDbl(_cNizArr(2)) Then
                             _objNbarva = System.Drawing.Color.FromArgb(CType(_cNizArgb(0), Integer),

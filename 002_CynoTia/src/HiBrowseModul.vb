@@ -51,9 +51,7 @@ Module HiBrowseModul
 
     Function _TextWidth(ByRef _objFormGraphics As Graphics, ByVal _sNiz As String, ByVal _objDrawFont As Font) As Single
         Dim _objStrSiz As SizeF
-        Dim _nX As Single = 0.0
-        Dim _nY As Single = 0.0
-        Dim _objPoint As New PointF(_nX, _nY)
+        Dim _objPoint As New PointF(0, 0)
         ' GenericTypographic drops the padding MeasureString adds by default, so widths fit the
         ' glyphs tightly. Trailing spaces are not counted.
         Dim objFormat As StringFormat = StringFormat.GenericTypographic
@@ -67,9 +65,7 @@ Module HiBrowseModul
 
     Function _TextHeight(ByRef _objFormGraphics As Graphics, ByVal _sNiz As String, ByVal _objDrawFont As Font) As Single
         Dim _objStrSiz As SizeF
-        Dim _nX As Single = 0.0
-        Dim _nY As Single = 0.0
-        Dim _objPoint As New PointF(_nX, _nY)
+        Dim _objPoint As New PointF(0, 0)
         Dim objFormat As StringFormat = StringFormat.GenericTypographic
 
         _objFormGraphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
@@ -95,9 +91,7 @@ Module HiBrowseModul
 
     Function _TextWidthRTF(ByRef _objFormGraphics As Graphics, ByVal _sNiz As String, ByVal _objDrawFont As Font) As Single
         Dim _objStrSiz As SizeF
-        Dim _nX As Single = 0.0
-        Dim _nY As Single = 0.0
-        Dim _objPoint As New PointF(_nX, _nY)
+        Dim _objPoint As New PointF(0, 0)
         Dim objFormat As StringFormat = StringFormat.GenericTypographic
         ' GenericTypographic alone ignores trailing spaces. This flag counts them, so "ab " is
         ' measured wider than "ab".
@@ -112,9 +106,7 @@ Module HiBrowseModul
 
     Function _TextHeightRTF(ByRef _objFormGraphics As Graphics, ByVal _sNiz As String, ByVal _objDrawFont As Font) As Single
         Dim _objStrSiz As SizeF
-        Dim _nX As Single = 0.0
-        Dim _nY As Single = 0.0
-        Dim _objPoint As New PointF(_nX, _nY)
+        Dim _objPoint As New PointF(0, 0)
         Dim objFormat As StringFormat = StringFormat.GenericTypographic
         ' Trailing spaces are counted here too. An empty string measures 0 high, unlike
         ' _TextHeight.

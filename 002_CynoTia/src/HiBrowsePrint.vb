@@ -85,9 +85,7 @@ Partial Public Class HiBrowsePrint
             ' 도움말 버튼
             Me._objPrintDialog1.ShowHelp = True
 
-            Dim _objMyDioBox As DialogResult = Me._objPrintDialog1.ShowDialog()
-
-            If _objMyDioBox = DialogResult.OK Then
+            If Me._objPrintDialog1.ShowDialog() = DialogResult.OK Then
 
                 Me._nFromPage = Me._objPrintDialog1.PrinterSettings.FromPage
                 Me._nToPage = Me._objPrintDialog1.PrinterSettings.ToPage

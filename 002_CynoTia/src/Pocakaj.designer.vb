@@ -12,9 +12,8 @@ Partial Class Pocakaj
 
 
         Dim ret As Long
-        Dim cmdne As String = "Close AVIFile"
         ' Close AVI file
-        ret = mciSendString(cmdne, Nothing, 0, 0)
+        ret = mciSendString("Close AVIFile", Nothing, 0, 0)
 
         MyBase.Dispose(disposing)
     End Sub

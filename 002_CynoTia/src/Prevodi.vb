@@ -12,26 +12,26 @@ Module Prevodi
                 ' The "&" mnemonic markers are dropped from the lookup key, but an untranslated
                 ' result keeps them.
                 Dim _sSlo As String = Replace(_sKaj, "&", "")
-                Dim objClass As New System.Data.DataTable
-                Using objclass3 As New HDABase("P", 120)
+                Dim objSlovarDT As New System.Data.DataTable
+                Using objHDA As New HDABase("P", 120)
                     ' Single quotes are doubled so the values stay inside the SQL string literals.
-                    objclass3._sSQL = "SELECT * FROM slovar WHERE slobeseda='" & Replace(_sSlo, "'", "''") & "' and tip='" & Replace(_gsTipPrevoda, "'", "''") & "'"
-                    objclass3._FillDataTable(objClass)
+                    objHDA._sSQL = "SELECT * FROM slovar WHERE slobeseda='" & Replace(_sSlo, "'", "''") & "' and tip='" & Replace(_gsTipPrevoda, "'", "''") & "'"
+                    objHDA._FillDataTable(objSlovarDT)
                 End Using
-                If objClass.Rows.Count > 0 Then
+                If objSlovarDT.Rows.Count > 0 Then
                     ' An empty translation marks a word registered but not yet translated.
-                    If objClass.Rows(0).Item("prebeseda").ToString <> "" Then
-                        _sVrni = objClass.Rows(0).Item("prebeseda").ToString
+                    If objSlovarDT.Rows(0).Item("prebeseda").ToString <> "" Then
+                        _sVrni = objSlovarDT.Rows(0).Item("prebeseda").ToString
                     End If
                 Else
                     _HoceInserta = True
                 End If
-                objClass = Nothing
+                objSlovarDT = Nothing
                 ' The length limit is measured on the text before "&" is removed.
                 If _HoceInserta And Len(_sKaj) <= 100 Then
-                    Using objclass3 As New HDABase("P", 120)
-                        objclass3._sSQL = "insert into slovar (slobeseda,tip, prebeseda) values('" & Replace(_sSlo, "'", "''") & "','" & Replace(_gsTipPrevoda, "'", "''") & "','')"
-                        objclass3._ExecuteStoredProcedure()
+                    Using objHDA As New HDABase("P", 120)
+                        objHDA._sSQL = "insert into slovar (slobeseda,tip, prebeseda) values('" & Replace(_sSlo, "'", "''") & "','" & Replace(_gsTipPrevoda, "'", "''") & "','')"
+                        objHDA._ExecuteStoredProcedure()
                     End Using
                 End If
             End If       'If _gsTipPrevoda <> "" Then
@@ -51,14 +51,14 @@ Module Prevodi
         Try
             If _gsTipPrevoda <> "" Then
                 Dim _sSlo As String = Replace(_sKaj, "&", "")
-                Using objclass3 As New HDABase("P", 120)
-                    objclass3._sSQL = "SELECT * FROM slovar WHERE prebeseda='" & Replace(_sSlo, "'", "''") & "' and tip='" & Replace(_gsTipPrevoda, "'", "''") & "'"
-                    objclass3._FillDataReader()
-                    If objclass3._objDataReader.HasRows Then
+                Using objHDA As New HDABase("P", 120)
+                    objHDA._sSQL = "SELECT * FROM slovar WHERE prebeseda='" & Replace(_sSlo, "'", "''") & "' and tip='" & Replace(_gsTipPrevoda, "'", "''") & "'"
+                    objHDA._FillDataReader()
+                    If objHDA._objDataReader.HasRows Then
                         ' When several rows match, only the first one read is used.
-                        objclass3._objDataReader.Read()
-                        If objclass3._objDataReader.Item("SLObeseda").ToString <> "" Then
-                            _sVrni = objclass3._objDataReader.Item("SLObeseda").ToString
+                        objHDA._objDataReader.Read()
+                        If objHDA._objDataReader.Item("SLObeseda").ToString <> "" Then
+                            _sVrni = objHDA._objDataReader.Item("SLObeseda").ToString
                         End If
                     Else
                         _HoceInserta = True

@@ -108,7 +108,7 @@ Partial Public Class SifrantF4
                         hisHTL.Focus()
                         Exit Sub
                     End If
-                    If hisHTL._bObvezno = True And hisHTL._Poravnava = 1 And hisHTL._sDataField.ToUpper = "VALUTA" And _sSifrant = "STRANKE" Then
+                    If hisHTL._bObvezno = True And hisHTL._Poravnava = HiText.Poravnave.Right And hisHTL._sDataField.ToUpper = "VALUTA" And _sSifrant = "STRANKE" Then
                         If hisHTL._Vsebina = 0 Then
                             mDic._MojMsg(Prevodi._Prevedi("Polje ") & Replace(hisHTL._Opis, ":", "") & Prevodi._Prevedi(" mora imeti vrednost RAZLIČNO od nič!"), "Opozorilo!", _
                              MessageBoxButtons.OK, MessageBoxIcon.Error, _
@@ -524,7 +524,7 @@ Partial Public Class SifrantF4
                     ElseIf Not hisHTL Is Nothing Then
                         sVrednost = hisHTL._Vsebina
 
-                        If (hisHTL._Poravnava = 0 Or hisHTL._Poravnava = 3) And hisHTL._JeDatum = False And hisHTL._JeUra = False Then
+                        If (hisHTL._Poravnava = HiText.Poravnave.Left Or hisHTL._Poravnava = HiText.Poravnave.Full) And hisHTL._JeDatum = False And hisHTL._JeUra = False Then
 
                             sSQL = sSQL & "'" & mDic._VrniSQLNiz(sVrednost.ToString) & "'"
                             _NapolniPoljeDR(drBrez, hisHTL._sDataField, sVrednost)
@@ -548,7 +548,7 @@ Partial Public Class SifrantF4
 
                             End If
 
-                        ElseIf hisHTL._Poravnava = 2 Then
+                        ElseIf hisHTL._Poravnava = HiText.Poravnave.CheckBox Then
 
                             If CBool(sVrednost) Then
 

@@ -106,10 +106,8 @@ Module ZipIxdero
             For Each strFileName As String In strFileNames
                 'new IO file input stream
                 fileSteamInput = New FileInputStream(strFileName)
-                'new zip output stream
-                Dim zipStreamOutput As New ZipEntry(strFileName.Substring(strFileName.LastIndexOf("\") + 1))
                 'Gets the next file in the Zipped stream
-                zippedStreamOutput.putNextEntry(zipStreamOutput)
+                zippedStreamOutput.putNextEntry(New ZipEntry(strFileName.Substring(strFileName.LastIndexOf("\") + 1)))
                 'New file IO
                 Dim abyteFileContents As SByte() = New SByte(1024) {}
                 Dim intNumberOfBytesRead As Integer
