@@ -371,13 +371,13 @@ Partial Module Knjigovodstvo
 
 
                         Next
-                        Dim foo As New JPackage.JClass
+                        Dim oIzracun As New JPackage.JClass
                         ' Substituted values carry the current culture's decimal comma, so commas
                         ' become dots before evaluation. Val returns 0 for a result it cannot read
                         ' as a number, and the result is rounded to 2 decimals.
-                        cVredn = _Round(Val(foo.Evaluate((Replace(Replace(sFormula, ",", "."), "--", "-")))), 2).ToString
+                        cVredn = _Round(Val(oIzracun.Evaluate((Replace(Replace(sFormula, ",", "."), "--", "-")))), 2).ToString
 
-                        foo = Nothing
+                        oIzracun = Nothing
 
                         Using dba As New HDABase("P", 120)
                             With dba

@@ -247,8 +247,8 @@ Partial Module Knjigovodstvo
                         If _cGlobalna = "GLOBALNA+VRSTA" Then
                             If polje._sDataField.ToString <> "" And UCase(polje._sDataField.ToString) <> "SKUPINA" Then
                                 tiputvar = polje.Tag
-                                If polje._Poravnava = 2 Then tiputvar = "L"
-                                If polje._Poravnava = 1 Then tiputvar = "N"
+                                If polje._Poravnava = HiText.Poravnave.CheckBox Then tiputvar = "L"
+                                If polje._Poravnava = HiText.Poravnave.Right Then tiputvar = "N"
                                 If tiputvar = Nothing Then tiputvar = "S"
                                 AppVars._VARGLOB(spremenljivka, tiputvar, polje._Vsebina, True)
                             End If

@@ -190,9 +190,9 @@ Partial Module Knjigovodstvo
 
                     If _bDodaj Then
                         If _dSklicSaldo = _dSklicDob Then  ' ko dobrim vse zapreti
-                            If _iMaxZamuda < (_dMinValFa - _dDatumFa).Days Then _iMaxZamuda = CInt((_dMinValFa - _dDatumFa).Days)
+                            If _iMaxZamuda < (_dMinValFa - _dDatumFa).Days Then _iMaxZamuda = (_dMinValFa - _dDatumFa).Days
                         Else
-                            If _iMaxZamuda < (Date.Now.Date - _dDatumFa).Days Then _iMaxZamuda = CInt((Date.Now.Date - _dDatumFa).Days) ' najstarejsa faktura
+                            If _iMaxZamuda < (Date.Now.Date - _dDatumFa).Days Then _iMaxZamuda = (Date.Now.Date - _dDatumFa).Days ' najstarejsa faktura
                         End If
 
                         _dTotalZamude = _dTotalZamude + _dSklicZamude + (_dSklicSaldo - _dSklicDob) * (Date.Now.Date - _dDatumFa).Days
@@ -255,9 +255,9 @@ Partial Module Knjigovodstvo
 
             If _bDodaj Then
                 If _dSklicSaldo = _dSklicDob Then  ' ko dobrim vse zapreti
-                    If _iMaxZamuda < (_dMinValFa - _dDatumFa).Days Then _iMaxZamuda = CInt((_dMinValFa - _dDatumFa).Days)
+                    If _iMaxZamuda < (_dMinValFa - _dDatumFa).Days Then _iMaxZamuda = (_dMinValFa - _dDatumFa).Days
                 Else
-                    If _iMaxZamuda < (Date.Now.Date - _dDatumFa).Days Then _iMaxZamuda = CInt((Date.Now.Date - _dDatumFa).Days) ' najstarejsa faktura
+                    If _iMaxZamuda < (Date.Now.Date - _dDatumFa).Days Then _iMaxZamuda = (Date.Now.Date - _dDatumFa).Days ' najstarejsa faktura
                 End If
 
                 _dTotalZamude = _dTotalZamude + _dSklicZamude + (_dSklicSaldo - _dSklicDob) * (Date.Now.Date - _dDatumFa).Days

@@ -221,10 +221,10 @@ Partial Module Knjigovodstvo
                   oMojCmd = New INSERTTabele._MojInsObj("konto", DTTEm.Rows(ivr)("Konto"), INSERTTabele.TipOvejci.Niz)
                   D2.Add(oMojCmd)
 
-                  oMojCmd = New INSERTTabele._MojInsObj("Analitika", CStr(DTTEm.Rows(ivr)("analitika").ToString), INSERTTabele.TipOvejci.Niz)
+                  oMojCmd = New INSERTTabele._MojInsObj("Analitika", DTTEm.Rows(ivr)("analitika").ToString, INSERTTabele.TipOvejci.Niz)
                   D2.Add(oMojCmd)
 
-                  oMojCmd = New INSERTTabele._MojInsObj("Projekt", CStr(DTTEm.Rows(ivr)("projekt").ToString), INSERTTabele.TipOvejci.Niz)
+                  oMojCmd = New INSERTTabele._MojInsObj("Projekt", DTTEm.Rows(ivr)("projekt").ToString, INSERTTabele.TipOvejci.Niz)
                   D2.Add(oMojCmd)
 
                   ' A positive balance (debit exceeds credit) is closed by crediting it, a

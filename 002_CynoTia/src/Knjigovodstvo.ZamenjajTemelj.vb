@@ -3,10 +3,10 @@ Imports HTOOLS.HConst
 Partial Module Knjigovodstvo
 
     Sub _ZamenjajTemelj()
-        Dim txcmd As New DataTable
+        Dim dtCilj As New DataTable
         Dim dtZam As New DataTable
         Dim Leto, letoN, Obdobje, ObdobjeNova, Obdobje1, i, ObdobjeTemp, NastPodjetja, konc As Integer
-        Dim imeStaraT, imeNovat, imeStaraTSQL, imeNovatSQL As String
+        Dim imeNovat, imeStaraT, imeNovatSQL, imeStaraTSQL As String
         Dim dt As New DataTable
         Dim Zap As Double
         Dim KsnjAS As New KnjSplosna
@@ -92,16 +92,14 @@ Partial Module Knjigovodstvo
                 letoN = CInt(_VAR("LetoNovaT", KsnjAS, Nothing))
                 Obdobje1 = CInt(_VAR("ObdobjeStaraTZ", KsnjAS, Nothing))
                 ObdobjeNova = CInt(_VAR("ObdobjeNovaTZ", KsnjAS, Nothing))
-                ' imeNovat is built from the Stara fields and is the source journal, while
-                ' imeStaraT is built from the Nova fields and is the target. A '#' becomes a space
-                ' before use, and the SQL copies double any apostrophe so the name fits inside a
-                ' quoted literal.
-                imeNovat = _VAR("OznakaStaraT", KsnjAS, Nothing) & "_" & _VAR("StevilkaStaraT", KsnjAS, Nothing)
-                imeStaraT = _VAR("OznakaNovaT", KsnjAS, Nothing) & "_" & _VAR("StevilkaNovaT", KsnjAS, Nothing)
-                imeNovat = Replace(imeNovat, "#", " ")
+                ' A '#' becomes a space before use, and the SQL copies double any apostrophe so
+                ' the name fits inside a quoted literal.
+                imeStaraT = _VAR("OznakaStaraT", KsnjAS, Nothing) & "_" & _VAR("StevilkaStaraT", KsnjAS, Nothing)
+                imeNovat = _VAR("OznakaNovaT", KsnjAS, Nothing) & "_" & _VAR("StevilkaNovaT", KsnjAS, Nothing)
                 imeStaraT = Replace(imeStaraT, "#", " ")
-                imeNovatSQL = Replace(imeNovat, "'", "''")
+                imeNovat = Replace(imeNovat, "#", " ")
                 imeStaraTSQL = Replace(imeStaraT, "'", "''")
+                imeNovatSQL = Replace(imeNovat, "'", "''")
                 ' Radio button 1 works on posted journals in Knj, otherwise on open journals in
                 ' KnjX.
                 If _VrniVred_RadionButton(1, "P_RadioButton1", KsnjAS) Then
@@ -110,38 +108,38 @@ Partial Module Knjigovodstvo
                     Using adp As New HDABase("P", 120)
                         ' The posted journal is moved only if KnjX has no rows under the source
                         ' key or the target key, and a single hit blocks the whole rename.
-                        adp._sSQL = "SELECT * FROM Knjx WHERE (Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "') " _
-                            & "Or (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "')"
+                        adp._sSQL = "SELECT * FROM Knjx WHERE (Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "') " _
+                            & "Or (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "')"
                         adp._FillDataTable(dtZam)
                     End Using
                     If dtZam.Rows.Count = 0 Then
 
-                        txcmd = New DataTable
+                        dtCilj = New DataTable
                         Using al2 As New HDABase("P", 120)
                             ' Posted rows already under the target key decide between a plain move
                             ' and a merge.
-                            al2._sSQL = "SELECT * FROM Knj where Leto=" & letoN & " And Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "'"
-                            al2._FillDataTable(txcmd)
+                            al2._sSQL = "SELECT * FROM Knj where Leto=" & letoN & " And Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "'"
+                            al2._FillDataTable(dtCilj)
                         End Using
                         ' With no posted entries under the target key, the source is moved by
                         ' changing its year, period and name in place.
-                        If txcmd.Rows.Count = 0 Then
+                        If dtCilj.Rows.Count = 0 Then
 
                             Using al As New HDABase("P", 120)
-                                al._sSQL = "UPDATE Knj SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeStaraTSQL & "' " _
-                                    & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'"
+                                al._sSQL = "UPDATE Knj SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeNovatSQL & "' " _
+                                    & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'"
                                 al._ExecuteStoredProcedure()
                             End Using
                             ' Right(Leto, 2) shows the year as two digits, for example 2024 as 24.
-                            _MojMsg("Zamenjava temeljnice " & imeNovat & " iz obdobja " & Obdobje.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
-                            txcmd = Nothing
+                            _MojMsg("Zamenjava temeljnice " & imeStaraT & " iz obdobja " & Obdobje.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                            dtCilj = Nothing
                         Else
                             'Temeljnica na novoprivzetem obdobju že obstaja.(Obseg Obdobje in le_ednakim imenom). Le-ta se tukaj ne dodaja, ampak jo je lahko dodati samo v tem obdobju z rednim posnemanjem
                             ' Uporabnik lahko dodajanje prekliče
-                            If _MojMsg("Temeljnica z imenom " & imeStaraT & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. Želite na to temeljnico dodati vknjižbe iz stare temeljnice.? ", "Knj", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "") = Windows.Forms.DialogResult.Yes Then
+                            If _MojMsg("Temeljnica z imenom " & imeNovat & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. Želite na to temeljnico dodati vknjižbe iz stare temeljnice.? ", "Knj", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "") = Windows.Forms.DialogResult.Yes Then
                                 'Jaz naj začnem od zadnejga zapisa v temeljnici, ki ji menjam ime.od tega zapisa naprej, potem posnemam vknjižbe v novo(obstoječo) temeljnico. Na mestu, de je zadnji 
                                 'vrstni red. Na ta način nimam kolidiranja z vrstnim redom.
-                                Zap = _Izvedi_SQL("SELECT MAX(Zap) FROM Knj WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'")
+                                Zap = _Izvedi_SQL("SELECT MAX(Zap) FROM Knj WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'")
                                 Using al3 As New HDABase("P", 120)
                                     ' First merge step: this shifts the target journal's entries
                                     ' up by the source's highest Zap so the two sets keep distinct
@@ -149,15 +147,15 @@ Partial Module Knjigovodstvo
                                     ' become 13 to 17, and the source keeps its own numbers. It
                                     ' must run before the move below, because once moved the
                                     ' source rows match the target key and would be shifted too.
-                                    al3._sSQL = "UPDATE knj SET zap=zap+" & Zap & " WHERE Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "'"
+                                    al3._sSQL = "UPDATE knj SET zap=zap+" & Zap & " WHERE Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "'"
                                     al3._ExecuteStoredProcedure()
                                 End Using
                                 Using al As New HDABase("P", 120)
-                                    al._sSQL = "UPDATE Knj SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeStaraTSQL & "' " _
-                                        & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'"
+                                    al._sSQL = "UPDATE Knj SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeNovatSQL & "' " _
+                                        & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'"
                                     al._ExecuteStoredProcedure()
                                 End Using
-                                _MojMsg("Zamenjava temeljnice " & imeNovat & " iz obdobja " & Obdobje & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                                _MojMsg("Zamenjava temeljnice " & imeStaraT & " iz obdobja " & Obdobje & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
                             End If
                         End If
                         dtZam = Nothing
@@ -167,41 +165,41 @@ Partial Module Knjigovodstvo
                     ObdobjeNova += 1
                 Else
                     Obdobje = Obdobje1
-                    txcmd = New DataTable
+                    dtCilj = New DataTable
                     Using al2 As New HDABase("P", 120)
                         ' Here only the target key is checked, and only in KnjX; Knj is not
                         ' consulted when moving an open journal.
-                        al2._sSQL = "SELECT * FROM Knjx where Leto=" & letoN & " And Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "'"
-                        al2._FillDataTable(txcmd)
+                        al2._sSQL = "SELECT * FROM Knjx where Leto=" & letoN & " And Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "'"
+                        al2._FillDataTable(dtCilj)
                     End Using
-                    If txcmd.Rows.Count = 0 Then
+                    If dtCilj.Rows.Count = 0 Then
                         'Zamenjam imeni
                         Using al As New HDABase("P", 120)
-                            al._sSQL = "UPDATE KnjX SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeStaraTSQL & "' " _
-                                & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje1 & " AND Temeljnica='" & imeNovatSQL & "'"
+                            al._sSQL = "UPDATE KnjX SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeNovatSQL & "' " _
+                                & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje1 & " AND Temeljnica='" & imeStaraTSQL & "'"
                             al._ExecuteStoredProcedure()
                         End Using
-                        _MojMsg("Zamenjava temeljnice " & imeNovat & " iz obdobja " & Obdobje1.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
-                        txcmd = Nothing
+                        _MojMsg("Zamenjava temeljnice " & imeStaraT & " iz obdobja " & Obdobje1.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                        dtCilj = Nothing
                     Else
                         'Temeljnica na novoprivzetem obdobju že obstaja.(Obseg Obdobje in le_ednakim imenom). Le-ta se tukaj ne dodaja, ampak jo je lahko dodati samo v tem obdobju z rednim posnemanjem
                         ' Uporabnik lahko dodajanje prekliče
-                        If _MojMsg("Temeljnica z imenom " & imeStaraT & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. Želite na to temeljnico dodati vknjižbe iz stare temeljnice.? ", "Knj", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "") = Windows.Forms.DialogResult.Yes Then
+                        If _MojMsg("Temeljnica z imenom " & imeNovat & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. Želite na to temeljnico dodati vknjižbe iz stare temeljnice.? ", "Knj", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "") = Windows.Forms.DialogResult.Yes Then
                             'Jaz naj začnem od zadnejga zapisa v temeljnici, ki ji menjam ime.od tega zapisa naprej, potem posnemam vknjižbe v novo(obstoječo) temeljnico. Na mestu, de je zadnji 
                             'vrstni red. Na ta način nimam kolidiranja z vrstnim redom.
-                            Zap = _Izvedi_SQL("SELECT MAX(Zap) FROM KnjX WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'")
+                            Zap = _Izvedi_SQL("SELECT MAX(Zap) FROM KnjX WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'")
                             Using al3 As New HDABase("P", 120)
                                 ' This is the same shift as for posted journals, done in KnjX, and
                                 ' it has to precede the move for the same reason.
-                                al3._sSQL = "UPDATE knjX SET zap=zap+" & Zap & " WHERE Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "'"
+                                al3._sSQL = "UPDATE knjX SET zap=zap+" & Zap & " WHERE Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "'"
                                 al3._ExecuteStoredProcedure()
                             End Using
                             Using al As New HDABase("P", 120)
-                                al._sSQL = "UPDATE KnjX SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeStaraTSQL & "' " _
-                                    & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje1 & " AND Temeljnica='" & imeNovatSQL & "'"
+                                al._sSQL = "UPDATE KnjX SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", Temeljnica='" & imeNovatSQL & "' " _
+                                    & "WHERE Leto=" & Leto & " AND Obdobje=" & Obdobje1 & " AND Temeljnica='" & imeStaraTSQL & "'"
                                 al._ExecuteStoredProcedure()
                             End Using
-                            _MojMsg("Zamenjava temeljnice " & imeNovat & " iz obdobja " & Obdobje1.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                            _MojMsg("Zamenjava temeljnice " & imeStaraT & " iz obdobja " & Obdobje1.ToString & "/" & Right(Leto, 2) & " je zaključena.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
                         End If
                     End If
                     dtZam = Nothing
@@ -214,14 +212,12 @@ Partial Module Knjigovodstvo
                 letoN = CInt(_VAR("LetoNovaT", KsnjAS, Nothing))
                 Obdobje1 = CInt(_VAR("ObdobjeStaraTZ", KsnjAS, Nothing))
                 ObdobjeNova = CInt(_VAR("ObdobjeNovaTZ", KsnjAS, Nothing))
-                ' The naming is the same as in the rename, with imeNovat as the source and
-                ' imeStaraT as the target.
-                imeNovat = _VAR("OznakaStaraT", KsnjAS, Nothing) & "_" & _VAR("StevilkaStaraT", KsnjAS, Nothing)
-                imeStaraT = _VAR("OznakaNovaT", KsnjAS, Nothing) & "_" & _VAR("StevilkaNovaT", KsnjAS, Nothing)
-                imeNovat = Replace(imeNovat, "#", " ")
+                imeStaraT = _VAR("OznakaStaraT", KsnjAS, Nothing) & "_" & _VAR("StevilkaStaraT", KsnjAS, Nothing)
+                imeNovat = _VAR("OznakaNovaT", KsnjAS, Nothing) & "_" & _VAR("StevilkaNovaT", KsnjAS, Nothing)
                 imeStaraT = Replace(imeStaraT, "#", " ")
-                imeNovatSQL = Replace(imeNovat, "'", "''")
+                imeNovat = Replace(imeNovat, "#", " ")
                 imeStaraTSQL = Replace(imeStaraT, "'", "''")
+                imeNovatSQL = Replace(imeNovat, "'", "''")
                 ' CDate throws if the field does not hold a valid date, which happens before
                 ' anything is written.
                 Datkn = CDate(_VAR("DatumKnjizenja", KsnjAS, Nothing))
@@ -233,28 +229,28 @@ Partial Module Knjigovodstvo
                 Using adp As New HDABase("P", 120)
                     ' Copying goes ahead only when KnjX holds neither the source key nor the
                     ' target key, and any match stops with the "already open" message.
-                    adp._sSQL = "SELECT * FROM Knjx WHERE (Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "') " _
-                        & "Or (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "')"
+                    adp._sSQL = "SELECT * FROM Knjx WHERE (Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "') " _
+                        & "Or (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "')"
                     adp._FillDataTable(dtZam)
                 End Using
                 If dtZam.Rows.Count = 0 Then
 
-                    txcmd = New DataTable
+                    dtCilj = New DataTable
                     'Preverimo, ali ni na temeljnici, na katero kopiramo, kakšnega zapisa
                     Using al2 As New HDABase("P", 120)
                         ' The target period must also have no posted entries under the target
                         ' name, so copying never merges.
-                        al2._sSQL = "SELECT * FROM Knj where (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeStaraTSQL & "')"
-                        al2._FillDataTable(txcmd)
+                        al2._sSQL = "SELECT * FROM Knj where (Leto=" & letoN & " AND Obdobje=" & ObdobjeNova & " AND Temeljnica='" & imeNovatSQL & "')"
+                        al2._FillDataTable(dtCilj)
                     End Using
-                    If txcmd.Rows.Count = 0 Then
+                    If dtCilj.Rows.Count = 0 Then
 
                         Using al As New HDABase("P", 120)
                             ' Copying every column with SELECT * needs Knj and KnjX to keep the
                             ' same columns in the same order. The posted rows in Knj stay
                             ' untouched.
                             al._sSQL = "INSERT INTO KnjX SELECT * FROM Knj WHERE " _
-                                & "Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'"
+                                & "Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'"
                             al._ExecuteStoredProcedure()
 
                             ' This update matches on the source key, so it rewrites only the rows
@@ -263,15 +259,15 @@ Partial Module Knjigovodstvo
                             ' plus the new booking and DUR dates, and their Zap values are kept
                             ' from the source.
                             al._sSQL = "UPDATE KnjX SET Leto=" & letoN & ", Obdobje=" & ObdobjeNova & ", " _
-                                & "Temeljnica='" & imeStaraTSQL & "', Knjizeno=" & _PretvoriV_SQLDatum(Datkn, False) & ", " _
+                                & "Temeljnica='" & imeNovatSQL & "', Knjizeno=" & _PretvoriV_SQLDatum(Datkn, False) & ", " _
                                 & "DUR=" & _PretvoriV_SQLDatum(DatDUR, False) & "  WHERE " _
-                                & "Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeNovatSQL & "'"
+                                & "Leto=" & Leto & " AND Obdobje=" & Obdobje & " AND Temeljnica='" & imeStaraTSQL & "'"
                             al._ExecuteStoredProcedure()
                         End Using
-                        _MojMsg("Kopiranje temeljnice " & imeNovat & " iz obdobja " & Obdobje.ToString & "/" & Right(Leto, 2) & " je zaključeno. Poglej odprte temeljnice!", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
-                        txcmd = Nothing
+                        _MojMsg("Kopiranje temeljnice " & imeStaraT & " iz obdobja " & Obdobje.ToString & "/" & Right(Leto, 2) & " je zaključeno. Poglej odprte temeljnice!", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                        dtCilj = Nothing
                     Else
-                        _MojMsg("Temeljnica z imenom " & imeStaraT & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. ", "Knj", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
+                        _MojMsg("Temeljnica z imenom " & imeNovat & " v obdobju " & ObdobjeNova & "/" & letoN & " že obstaja. ", "Knj", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")
                     End If
                 Else
                     _MojMsg("Taka temeljnica je že odprta!", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1, "", "")

@@ -213,7 +213,7 @@ Partial Module Knjigovodstvo
             For i = 0 To a.Length - 1
                 myText = CType(a(i), HiText)
                 If myText._bObvezno Then
-                    If myText._Poravnava = 1 Then
+                    If myText._Poravnava = HiText.Poravnave.Right Then
                         If myText._Vsebina = 0 Then
                             mDic._MojMsg("Polje " & Replace(myText._Opis, ":", "") & " mora imeti vrednost!", "Pozor!", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Replace(myText._Opis, ":", ""), "")
                             myText.Focus()
@@ -227,7 +227,7 @@ Partial Module Knjigovodstvo
                         End If
                     End If
                 End If
-                If myText._Poravnava = 1 Then 'Ali je stevilka
+                If myText._Poravnava = HiText.Poravnave.Right Then 'Ali je stevilka
                     If Not IsNumeric(myText._Vsebina) Then  'Ali je stevilka
                         mDic._MojMsg("Napačen podatek!  Vrednost " & Replace(myText._Opis, ":", "") & " mora biti številka!", _
                           "Opozorilo!", MessageBoxButtons.OK, MessageBoxIcon.Error, _

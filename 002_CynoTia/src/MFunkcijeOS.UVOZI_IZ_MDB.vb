@@ -6,7 +6,7 @@ Imports CynoTia.HDA
 Partial Module MFunkcijeOS
 
     Public Sub UVOZI_IZ_MDB()
-        Dim MDBConnection As New DataTable
+        Dim dtMDB As New DataTable
         Dim objTemp As New DataTable
         Dim OID As KnjSplosna
         Dim objPosodobi As New PocakajTekst
@@ -30,15 +30,15 @@ Partial Module MFunkcijeOS
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from amskupine"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik)
                     bBeriOK = False
-                    MDBConnection.Clear()
+                    dtMDB.Clear()
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -48,7 +48,7 @@ Partial Module MFunkcijeOS
                     End If
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [amskupine] ([SifraAM], [OpisAM], [Stopnja],[KontoB],[KontoD]) " & _
                         " VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraAM.ToString) & "'," & _
@@ -63,19 +63,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'grupeos
             objPosodobi._objlblTekoce.Text = "Uvažam grupeos"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from grupeos"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -83,7 +83,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT [grupeos]  ([SifraGR],[OpisGR]) " & _
                         " VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraGR.ToString) & "'," & _
@@ -95,18 +95,18 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             objPosodobi._objlblTekoce.Text = "Uvažam grupeos1"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from grupes1"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -114,7 +114,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [grupes1]  ([Sifra],[Naziv]) " & _
                         "  VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Sifra.ToString) & "'," & _
@@ -126,19 +126,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'kjedi
             objPosodobi._objlblTekoce.Text = "Uvažam kjedi"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from kjedi"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -146,7 +146,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [kjedi] ([SifraDI],[SifraSM],[SifraNH],[Tip],[Datum],[Kosi]) " & _
                         " VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraDI.ToString) & "'," & _
@@ -162,7 +162,7 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             objTabele.Clear()
             objTabele = New DataTable
             'konte
@@ -184,12 +184,12 @@ Partial Module MFunkcijeOS
                 For Each objVrstica As DataRow In objTemp.Rows
                     'preden ju prebereer morem vedet da ko vstopam v prebivani tabel obstoja v mssql
                     If objVrstica("TABLE_TYPE").ToString = "TABLE" And objVrstica("TABLE_NAME").ToString.ToUpper.Contains("KONTO") And objVrstica("TABLE_NAME").ToString.Length = 7 Then
-                        MDBConnection.Clear()
+                        dtMDB.Clear()
                         Using objCom As HDABase = New HDABase("A", 120)
                             Try
                                 'najprej preberem tabel iz mdb
                                 objCom._sSQL = "select * from " & objVrstica("TABLE_NAME").ToString
-                                objCom._FillDataTable(MDBConnection)
+                                objCom._FillDataTable(dtMDB)
                             Catch ex As Exception
                                 MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                             End Try
@@ -222,13 +222,13 @@ Partial Module MFunkcijeOS
                         End Using
                         'počistim vse vrstce iz tabele ce ze so kaj zapisali
                         objPosodobi._objTrak.Value = 0
-                        objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+                        objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
                         Using objPisi As HDABase = New HDABase("P", 120)
                             Try
                                 objPisi._sSQL = "delete from [" & objVrstica("TABLE_NAME").ToString & "] "
                                 If bBeriOK Then objPisi._ExecuteStoredProcedure()
                                 bBeriOK = True
-                                For Each objVrstica2 As DataRow In MDBConnection.Rows
+                                For Each objVrstica2 As DataRow In dtMDB.Rows
                                     objPisi._sSQL = "INSERT INTO [" & objVrstica("TABLE_NAME").ToString & "] ([Konto],[Naziv],[Tip],[Nacin],[Prenos],[DDV],[Deviza]) " & _
                                     " VALUES(" & _
                                     "'" & _VrniSQLNiz(objVrstica2!Konto.ToString) & "'," & _
@@ -248,20 +248,20 @@ Partial Module MFunkcijeOS
                         End Using
                     End If
                 Next
-                MDBConnection.Clear()
+                dtMDB.Clear()
             End If
             'kontoamort
             objPosodobi._objlblTekoce.Text = "Uvažam KONTOAMORT"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from kontoamort"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -269,7 +269,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [KontoAmort]  ([konto],[kontoAM],[KontoPopNab]) " & _
                         " VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!konto.ToString) & "'," & _
@@ -282,19 +282,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'nacin konta
             objPosodobi._objlblTekoce.Text = "Uvažam NAČIN KONTA"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from nacinkonta"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -302,7 +302,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [nacinkonta] ([Nacin],[Opis])  " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Nacin.ToString) & "'," & _
@@ -314,19 +314,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'nahajalisca
             objPosodobi._objlblTekoce.Text = "Uvažam NAHAJALIŠČA"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from nahajalisca"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -334,7 +334,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [nahajalisca] ([SifraNH],[OpisNH],[StrMes]) " & _
                         " VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraNH.ToString) & "'," & _
@@ -347,19 +347,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'obrdi
             objPosodobi._objlblTekoce.Text = "Uvažam obračun DI"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from obrdi"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -367,7 +367,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [obrdi]  ([Leto],[SifraDI],[Amort1],[Amort2],[Amort3],[Amort4],[Amort5],[Amort6],[Amort7],[Amort8]," & _
                         "[Amort9],[Amort10],[Amort11],[Amort12],[Kosi1],[Kosi2],[Kosi3],[Kosi4],[Kosi5],[Kosi6],[Kosi7],[Kosi8],[Kosi9],[Kosi10],[Kosi11],[Kosi12]) VALUES(" & _
                         objVrstica!Leto & "," & _
@@ -405,19 +405,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'obros
             objPosodobi._objlblTekoce.Text = "Uvažam amortizacijske OBRAČUN OS"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from obros"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -425,7 +425,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [obros]  ([Leto],[SifraOS],[Amort1],[Amort2],[Amort3],[Amort4],[Amort5],[Amort6]," & _
                         "[Amort7],[Amort8],[Amort9],[Amort10],[Amort11],[Amort12],[TipAm]) VALUES(" & _
                         objVrstica!Leto & "," & _
@@ -451,19 +451,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'proginf
             objPosodobi._objlblTekoce.Text = "Uvažam PROGINF"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from proginf"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -471,7 +471,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [proginf] ([Sifra],[Naziv1],[Naziv2],[Naslov],[Posta],[Kraj],[DUR],[Davcna]," & _
                         "[Regst],[Mat_st],[EMSO],[sifdejav],[tel],[fax],[email],[racun],[sklic_racun],[SifraDavcKontrol],[elekt_pr]," & _
                         "[PotPrenos],[Dodatno]) VALUES(" & _
@@ -504,19 +504,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'registerdi
             objPosodobi._objlblTekoce.Text = "Uvažam REGISTER DI"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from registerdi"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -524,7 +524,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [RegisterDI] ([SifraDI],[NazivDI1],[NazivDI2],[DatPridob],[DatAktiv],[Proizvajalec]" & _
                         ",[Stranka],[Racun],[GrupaDI],[Konto],[AMSkupina],[NabVrednost],[Kosi],[Enota],[Aktivno],[StrMes]) " & _
                         "VALUES('" & _VrniSQLNiz(objVrstica!SifraDI.ToString) & "'," & _
@@ -552,19 +552,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'registeros
             objPosodobi._objlblTekoce.Text = "Uvažam REGISTER OS"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from registeros"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
 
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
@@ -575,7 +575,7 @@ Partial Module MFunkcijeOS
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
-                For Each objVrstica As DataRow In MDBConnection.Rows
+                For Each objVrstica As DataRow In dtMDB.Rows
                     Try
                         objPisi._sSQL = "INSERT INTO [RegisterOS] ([SifraOS],[NazivOS1],[NazivOS2],[DatPridob],[DatAktiv]," & _
                         "[Proizvajalec],[Stranka],[Racun],[GrupaOS],[StrMes],[Nahajalisce],[Konto],[AMSkupina],[NabVrednost]," & _
@@ -613,26 +613,26 @@ Partial Module MFunkcijeOS
                     objPosodobi._objTrak.Value += 1
                 Next
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'sektor
             objPosodobi._objlblTekoce.Text = "Uvažam SEKTOR"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from sektor"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from sektor"
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [SEKTOR]([Sifra],[Naziv]) VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Sifra.ToString) & "'," & _
                         "'" & _VrniSQLNiz(objVrstica!Naziv.ToString) & "')"
@@ -643,7 +643,7 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'stranke
             objTabele.Clear()
             objTabele = New DataTable
@@ -656,20 +656,20 @@ Partial Module MFunkcijeOS
                 Using objCom As HDABase = New HDABase("A", 120)
                     Try
                         objCom._sSQL = "select * from stranke"
-                        objCom._FillDataTable(MDBConnection)
+                        objCom._FillDataTable(dtMDB)
                     Catch ex As Exception
                         MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                     End Try
                 End Using
                 objPosodobi._objTrak.Value = 0
-                objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+                objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
                 Using objPisi As HDABase = New HDABase("P", 120)
                     Try
                         'ziherknet vse iz poprec. tabel
                         objPisi._sSQL = "delete from stranke"
                         If bBeriOK Then objPisi._ExecuteStoredProcedure()
                         bBeriOK = True
-                        For Each objVrstica As DataRow In MDBConnection.Rows
+                        For Each objVrstica As DataRow In dtMDB.Rows
                             objPisi._sSQL = "INSERT INTO [Stranke] ([SIFRA],[PLACNIK],[NAZIV1],[naziv2],[Naslov],[POSTA],[KRAJ]," & _
                            "[RACUN],[Sklic],[Valuta],[Telefon],[Fax],[ProcRabata],[Dejavnost],[Skupina],[Opombe]," & _
                            "[Izjava],[Pogodba],[Davcnast],[Drzava],[Email],[Kontaktna],[Zavezanec],[Cenik],[Deviza]," & _
@@ -724,20 +724,20 @@ Partial Module MFunkcijeOS
                         MessageBox.Show(ex.Message, _gsUporabnik)
                     End Try
                 End Using
-                MDBConnection.Clear()
+                dtMDB.Clear()
             End If
             'STROSKOVNAMESTA
             objPosodobi._objlblTekoce.Text = "Uvažam STROŠKOVNA MESTA"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from stroskovnamesta"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -745,7 +745,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [StroskovnaMesta] ([SifraSM],[OpisSM]) " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraSM.ToString) & "'," & _
@@ -757,19 +757,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'tip
             objPosodobi._objlblTekoce.Text = "Uvažam TIP"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from tip"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -777,7 +777,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [Tip] ([Tip],[Naziv],[Nacin]) " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Tip.ToString) & "'," & _
@@ -790,26 +790,26 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'TIPCENE
             objPosodobi._objlblTekoce.Text = "Uvažam TIP CENE"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from tipcene"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
                     objPisi._sSQL = "delete from tipcene"
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [TIPCENE] ([TipCene],[Opis],[Tip]) " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!TipCene.ToString) & "'," & _
@@ -822,19 +822,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'TIPKONTA
             objPosodobi._objlblTekoce.Text = "Uvažam amortizacijske TIP KONTA"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from tipkonta"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -842,7 +842,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [TIPKONTA] ([Tip],[Opis])  " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Tip.ToString) & "'," & _
@@ -855,19 +855,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'tipstrank
             objPosodobi._objlblTekoce.Text = "Uvažam TIP STRANK"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from tipstrank"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -875,7 +875,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [TIPSTRANK] ([Sifra],[Naziv])  " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Sifra.ToString) & "'," & _
@@ -888,7 +888,7 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             objTabele.Clear()
             objTabele = New DataTable
             Using objTest As HDABase = New HDABase("P", 120)
@@ -901,13 +901,13 @@ Partial Module MFunkcijeOS
                 Using objCom As HDABase = New HDABase("A", 120)
                     Try
                         objCom._sSQL = "select * from uporabnik"
-                        objCom._FillDataTable(MDBConnection)
+                        objCom._FillDataTable(dtMDB)
                     Catch ex As Exception
                         MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                     End Try
                 End Using
                 objPosodobi._objTrak.Value = 0
-                objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+                objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
                 Using objPisi As HDABase = New HDABase("P", 120)
                     Try
                         'ziherknet vse iz poprec. tabel
@@ -915,7 +915,7 @@ Partial Module MFunkcijeOS
                         If bBeriOK Then objPisi._ExecuteStoredProcedure()
                         bBeriOK = True
 
-                        For Each objVrstica As DataRow In MDBConnection.Rows
+                        For Each objVrstica As DataRow In dtMDB.Rows
                             objPisi._sSQL = "INSERT INTO [Uporabnik] ([Uporabnik],[User],[Password],[Naziv],[Prijavljen],[Skupina]) " & _
                             " VALUES(" & _
                             "'" & _VrniSQLNiz(objVrstica!Uporabnik.ToString) & "'," & _
@@ -931,20 +931,20 @@ Partial Module MFunkcijeOS
                         MessageBox.Show(ex.Message, _gsUporabnik)
                     End Try
                 End Using
-                MDBConnection.Clear()
+                dtMDB.Clear()
             End If
             'VRSTADAVKA
             objPosodobi._objlblTekoce.Text = "Uvažam VRSTA DAVKA"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from VRSTADAVKA"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -952,7 +952,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [VRSTADAVKA] ([Vrsta],[Opis])  " & _
                         "VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!Vrsta.ToString) & "'," & _
@@ -965,19 +965,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'zgodovinadi
             objPosodobi._objlblTekoce.Text = "Uvažam ZGODOVINA DI"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from zgodovinadi"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -985,7 +985,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [ZgodovinaDI] ([SifraDI],[DatSpremembe],[Opis],[Tip],[Kosi],[Nabavna],[PopNabavna]," & _
                         "[Uporabnik]) VALUES(" & _
                         "'" & _VrniSQLNiz(objVrstica!SifraDI.ToString) & "'," & _
@@ -1004,19 +1004,19 @@ Partial Module MFunkcijeOS
                     MessageBox.Show(ex.Message, _gsUporabnik)
                 End Try
             End Using
-            MDBConnection.Clear()
+            dtMDB.Clear()
             'zgodovinaos
             objPosodobi._objlblTekoce.Text = "Uvažam ZGODOVINA OS"
             Using objCom As HDABase = New HDABase("A", 120)
                 Try
                     objCom._sSQL = "select * from zgodovinaos"
-                    objCom._FillDataTable(MDBConnection)
+                    objCom._FillDataTable(dtMDB)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, _gsUporabnik) : bBeriOK = False
                 End Try
             End Using
             objPosodobi._objTrak.Value = 0
-            objPosodobi._objTrak.Maximum = MDBConnection.Rows.Count
+            objPosodobi._objTrak.Maximum = dtMDB.Rows.Count
             Using objPisi As HDABase = New HDABase("P", 120)
                 Try
                     'ziherknet vse iz poprec. tabel
@@ -1024,7 +1024,7 @@ Partial Module MFunkcijeOS
                     If bBeriOK Then objPisi._ExecuteStoredProcedure()
                     bBeriOK = True
 
-                    For Each objVrstica As DataRow In MDBConnection.Rows
+                    For Each objVrstica As DataRow In dtMDB.Rows
                         objPisi._sSQL = "INSERT INTO [ZgodovinaOS] ([SifraOS],[DatSpremembe],[Opis],[Tip],[Nabavna],[PopNabavna]," & _
                         "[Uporabnik],[StrMes],[NabavnaOslab],[PopNabavnaOslab],[NabavnaOkrep],[PopNabavnaOkrep],[ProcentPrevred]," & _
                         "[ObdKonecAm],[LetoKonecAm]) " & _

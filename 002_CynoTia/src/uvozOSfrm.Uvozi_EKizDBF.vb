@@ -24,17 +24,13 @@ Partial Public Class uvozOSfrm
                 _hdbcDBFJet._FillDataReader()
 
                 If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                    Dim _objaCommand As HDABase
                     While _hdbcDBFJet._objDataReaderOleDB.Read()
-                        ' _objaCommand refers to _hdbcSQL, so the _sSQL set through it is what
-                        ' _hdbcSQL runs next.
-                        _objaCommand = _hdbcSQL
                         ' Padding the name to 80 keeps both Substring calls valid for short names.
                         ' A 50-character name gives NAZIV1 its first 40 characters and NAZIV2 the
                         ' last 10. Text beyond 80 characters is dropped. The comma in procrabata
                         ' is replaced because a decimal comma would split the value into two SQL
                         ' values. DRZAVA is always written empty.
-                        _objaCommand._sSQL = "INSERT INTO STRANKE(SIFRA,PLACNIK,NAZIV1,NAZIV2,NASLOV,POSTA,KRAJ,RACUN,SKLIC,VALUTA,TELEFON,FAX,PROCRABATA,DEJAVNOST,SKUPINA,OPOMBE,IZJAVA,POGODBA,DAVCNAST,DRZAVA,EMAIL,KONTAKTNA,ZAVEZANEC,CENIK,DEVIZA,NAZIV3) VALUES('" & _
+                        _hdbcSQL._sSQL = "INSERT INTO STRANKE(SIFRA,PLACNIK,NAZIV1,NAZIV2,NASLOV,POSTA,KRAJ,RACUN,SKLIC,VALUTA,TELEFON,FAX,PROCRABATA,DEJAVNOST,SKUPINA,OPOMBE,IZJAVA,POGODBA,DAVCNAST,DRZAVA,EMAIL,KONTAKTNA,ZAVEZANEC,CENIK,DEVIZA,NAZIV3) VALUES('" & _
                             SplosneFinP._IsStevilka(_hdbcDBFJet._objDataReaderOleDB("sif_stran").ToString, 8) & "','" & _
                             SplosneFinP._IsStevilka(_hdbcDBFJet._objDataReaderOleDB("sif_placn").ToString, 8) & "','" & _
                             mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("naz_stran").ToString.PadRight(80).Substring(0, 40).Trim()) & "','" & _
@@ -72,10 +68,8 @@ Partial Public Class uvozOSfrm
                 _hdbcDBFJet._FillDataReader()
 
                 If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                    Dim _objaCommand As HDABase
                     While _hdbcDBFJet._objDataReaderOleDB.Read()
-                        _objaCommand = _hdbcSQL
-                        _objaCommand._sSQL = "INSERT INTO knjigapoek(zapstpo,Knjizeno,Opis,Izstavljeno,Konto,Racun,Stranka,Valuta,Placilo,Tarifa,delno,pri_odh,nac_pla,sklic_dob,sif_zvez,Leto,ddvpo,znesekpo) VALUES( " & _
+                        _hdbcSQL._sSQL = "INSERT INTO knjigapoek(zapstpo,Knjizeno,Opis,Izstavljeno,Konto,Racun,Stranka,Valuta,Placilo,Tarifa,delno,pri_odh,nac_pla,sklic_dob,sif_zvez,Leto,ddvpo,znesekpo) VALUES( " & _
                             _hdbcDBFJet._objDataReaderOleDB("zap").ToString & "," & _
                             mDic._PretvoriV_SQLDatum(_hdbcDBFJet._objDataReaderOleDB("d_knj").ToString, False) & ",'" & _
                             mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("opis").ToString) & "'," & _
@@ -103,12 +97,10 @@ Partial Public Class uvozOSfrm
                     _hdbcDBFJet._FillDataReader()
 
                     If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                        Dim _objaCommand As HDABase
                         While _hdbcDBFJet._objDataReaderOleDB.Read()
-                            _objaCommand = _hdbcSQL
                             ' This is the same mapping as the current-year ledger, but Leto is the
                             ' previous year.
-                            _objaCommand._sSQL = "INSERT INTO knjigapoek(zapstpo,Knjizeno,Opis,Izstavljeno,Konto,Racun,Stranka,Valuta,Placilo,Tarifa,delno,pri_odh,nac_pla,sklic_dob,sif_zvez,Leto,ddvpo,znesekpo) VALUES( " & _
+                            _hdbcSQL._sSQL = "INSERT INTO knjigapoek(zapstpo,Knjizeno,Opis,Izstavljeno,Konto,Racun,Stranka,Valuta,Placilo,Tarifa,delno,pri_odh,nac_pla,sklic_dob,sif_zvez,Leto,ddvpo,znesekpo) VALUES( " & _
                                 _hdbcDBFJet._objDataReaderOleDB("zap").ToString & "," & _
                                 mDic._PretvoriV_SQLDatum(_hdbcDBFJet._objDataReaderOleDB("d_knj").ToString, False) & ",'" & _
                                 mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("opis").ToString) & "'," & _
@@ -252,11 +244,8 @@ Partial Public Class uvozOSfrm
                     _hdbcDBFJet._FillDataReader()
 
                     If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                        Dim _objaCommand As HDABase
-
                         While _hdbcDBFJet._objDataReaderOleDB.Read()
-                            _objaCommand = _hdbcSQL
-                            _objaCommand._sSQL = "INSERT INTO izhod(kaj,tip,info,infop,zapstizhod,dur,zddv,oprosti,izvoz,deviza,dznesek,zavn,zavv,konn,konv,osnzn,osnzv,osnkn,osnkv,namen,vrednost,praveop,opombe) VALUES(" & _
+                            _hdbcSQL._sSQL = "INSERT INTO izhod(kaj,tip,info,infop,zapstizhod,dur,zddv,oprosti,izvoz,deviza,dznesek,zavn,zavv,konn,konv,osnzn,osnzv,osnkn,osnkv,namen,vrednost,praveop,opombe) VALUES(" & _
                                                     "'I','" & _
                                                     IIf(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.Trim = "", "IR", mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.ToUpper)) & "'," & _
                                                     "'" & mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tip").ToString) & "'," & _
@@ -311,10 +300,8 @@ Partial Public Class uvozOSfrm
                     _hdbcDBFJet._FillDataReader()
 
                     If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                        Dim _objaCommand As HDABase
                         While _hdbcDBFJet._objDataReaderOleDB.Read()
-                            _objaCommand = _hdbcSQL
-                            _objaCommand._sSQL = "INSERT INTO vhod(kaj,tip,info,infop,zapstvhod,prejeto,DavcnoObdOB,dur,dosdob,zddv,brezddv,ddv,neodbit,domn,domv,uvozn,uvozv,tujn,tujv,pav,osnn,osnv,opombe,kodanamena) VALUES(" & _
+                            _hdbcSQL._sSQL = "INSERT INTO vhod(kaj,tip,info,infop,zapstvhod,prejeto,DavcnoObdOB,dur,dosdob,zddv,brezddv,ddv,neodbit,domn,domv,uvozn,uvozv,tujn,tujv,pav,osnn,osnv,opombe,kodanamena) VALUES(" & _
                               "'V','" & _
                               IIf(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.Trim = "", "PR", mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.ToUpper)) & "'," & _
                               "'" & mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tip").ToString) & "'," & _
@@ -365,10 +352,8 @@ Partial Public Class uvozOSfrm
                     _hdbcDBFJet._FillDataReader()
 
                     If _hdbcDBFJet._objDataReaderOleDB.HasRows Then
-                        Dim _objaCommand As HDABase
                         While _hdbcDBFJet._objDataReaderOleDB.Read()
-                            _objaCommand = _hdbcSQL
-                            _objaCommand._sSQL = "INSERT INTO vhod(kaj,tip,info,infop,zapstvhod,prejeto,DavcnoObdOB,dur,dosdob,zddv,brezddv,ddv,neodbit,EUN,EUV,ODBEUN,ODBEUV,pav,osnn,osnv,opombe,kodanamena) VALUES(" & _
+                            _hdbcSQL._sSQL = "INSERT INTO vhod(kaj,tip,info,infop,zapstvhod,prejeto,DavcnoObdOB,dur,dosdob,zddv,brezddv,ddv,neodbit,EUN,EUV,ODBEUN,ODBEUV,pav,osnn,osnv,opombe,kodanamena) VALUES(" & _
                               "'E','" & _
                               IIf(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.Trim = "", "PR", mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tipd").ToString.ToUpper)) & "'," & _
                               "'" & mDic._VrniSQLNiz(_hdbcDBFJet._objDataReaderOleDB("tip").ToString) & "'," & _

@@ -393,11 +393,10 @@ Partial Public Class uvozOSfrm
                                 ' An empty file inserts nothing and leaves POSTE empty.
                                 If _objData._objDataReaderOleDB.HasRows = True Then
                                     Do While _objData._objDataReaderOleDB.Read()
-                                        Dim NovDel As HDABase = myApp
                                         ' One INSERT is sent per DBF row. The DBF must have the
                                         ' columns stevilka and naziv, and the values must fit
                                         ' SIFRA nvarchar(10) and NAZIV nvarchar(34).
-                                        NovDel._sSQL = "INSERT INTO POSTE(SIFRA,NAZIV) VALUES('" & SplosneFinP._IsStevilka(_objData._objDataReaderOleDB.Item("stevilka").ToString, 10) & "','" & mDic._VrniSQLNiz(_objData._objDataReaderOleDB.Item("naziv").ToString) & "')"
+                                        myApp._sSQL = "INSERT INTO POSTE(SIFRA,NAZIV) VALUES('" & SplosneFinP._IsStevilka(_objData._objDataReaderOleDB.Item("stevilka").ToString, 10) & "','" & mDic._VrniSQLNiz(_objData._objDataReaderOleDB.Item("naziv").ToString) & "')"
                                         myApp._ExecuteStoredProcedure()
                                     Loop
                                 End If
