@@ -1,6 +1,6 @@
 Imports CynoTia
 
-''' <summary>The shared pieces nearly every job rests on: GLOBNAST settings and HDABase reads.</summary>
+''' <summary>The shared pieces nearly every menu item rests on: GLOBNAST settings and HDABase reads.</summary>
 <Collection("Baza")>
 Public Class AppVarsTests
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>The formula evaluation that the balance-sheet job and mDic._MyEval rest on.</summary>
+''' <summary>The formula evaluation that the balance sheet and mDic._MyEval rest on.</summary>
 Public Class FormulaTests
     <Fact>
     Public Sub Evaluate_TakesTheFormulaWithItsDecimalCommaTurnedToADot()

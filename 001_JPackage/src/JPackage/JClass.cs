@@ -22,21 +22,6 @@ namespace JPackage
             jScriptEngine = vsae;
         }
         
-        // Static initializer. No-op if there is no static initialization to perform
-        static JClass()
-        {
-        }
-
-        // Instance initializer. No-op if there is no instance initialization to do.
-        private void __explicit_init()
-        {
-        }
-
-        // Constructor
-        public JClass() {
-            this.__explicit_init();
-        }
-        
         [Microsoft.JScript.JSFunctionAttribute(Microsoft.JScript.JSFunctionAttributeEnum.HasStackFrame)]
         public virtual string Evaluate(string strExp)
         {
