@@ -164,6 +164,8 @@ Public Class OsnovnaSredstvaTests
     Public Sub Nalepke_OznaceneSredstvaNaTiskalnik()
         _Pripravi()
         Dim nPrej As Integer = _TiskalniskiPosli()
+        ' Another label layout keeps its own data source.
+        _Sql("DELETE FROM oblikeetiket WHERE opisetikete = 'NalepkaBlago'; INSERT INTO oblikeetiket (opisetikete, virpodatkov) VALUES ('NalepkaBlago', 'SELECT * FROM BLAGO')")
         _PritisniVDialogu(Sub(frm As Form)
                               Dim dgv As DataGridView = frm.Controls.Find("_objOSDIDGV", True)(0)
                               ' The grid reads its rows in blocks when it draws them.
@@ -175,6 +177,7 @@ Public Class OsnovnaSredstvaTests
         AppVars._MDIParent._IzvediMeni("IZPISNALEPK")
         Dim sVir As String = Knjigovodstvo._Izvedi_SQL("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaOS'")
         Assert.Matches("sifraos in \('(1','3|3','1)'\)", sVir)
+        Assert.Equal("SELECT * FROM BLAGO", _Sql("SELECT virpodatkov FROM oblikeetiket WHERE opisetikete = 'NalepkaBlago'"))
         Assert.Equal(nPrej + 1, _TiskalniskiPosli())
         ' No row chosen: nothing to print.
         _PritisniVDialogu(Sub(frm As Form) CType(frm.Controls.Find("_objOSDIDGV", True)(0), DataGridView).ClearSelection(), "Tiskaj označene")

@@ -152,7 +152,19 @@ Public Class PreglediTests
             Exporti_KNJ._WordRTF(sDat & ".rtf", dt)
             Assert.Contains("OBRAČUN SUPER RABATOV", File.ReadAllText(Path.Combine(AppVars._gsPotDoIzpisov, "T_HRTF" & AppVars._gsUporabnik & ".rtf"), enc1250))
             Exporti_KNJ._IzvozWordPredogled(sDat, dt)
-            Assert.Matches("Gradnje Kovač d\.o\.o\. +01\.01\.26 +31\.12\.26 +100,00", File.ReadAllText(sDat & ".doc"))
+            Dim sRazmik As String = "Gradnje Kovač d\.o\.o\.( +)01\.01\.26 +31\.12\.26 +100,00"
+            Dim nNavaden As Integer = Regex.Match(File.ReadAllText(sDat & ".doc"), sRazmik).Groups(1).Length
+            Assert.True(nNavaden > 0)
+            ' Bold text is measured bold, so less padding follows it; a font of name, size and bold only is enough.
+            Dim dtKrepko As DataTable = dt.Copy
+            For Each r As DataRow In dtKrepko.Rows
+                For Each c As DataColumn In dtKrepko.Columns
+                    If c.ColumnName.ToLower.StartsWith("fontc") AndAlso r(c).ToString.Split(";"c).Length > 2 Then r(c) = String.Join(";", r(c).ToString.Split(";"c).Take(2)) & ";True"
+                Next
+            Next
+            File.Delete(sDat & ".doc")
+            Exporti_KNJ._IzvozWordPredogled(sDat, dtKrepko)
+            Assert.InRange(Regex.Match(File.ReadAllText(sDat & ".doc"), sRazmik).Groups(1).Length, 1, nNavaden - 1)
             Exporti_KNJ._IzvozHTML(sDat, dt)
             Assert.Contains("214,50", File.ReadAllText(sDat & ".HTML"))
             Exporti_KNJ._izvozPDF(sDat & ".pdf", dt, False)
@@ -240,6 +252,11 @@ Public Class PreglediTests
                 Assert.Contains("filename=P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf", sPosta)
             Next
             Assert.Contains("Vijak M8x40 pocinkan", _BesediloPdf(Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf")))
+            ' Hidden addresses go out as blind copies, each on its own, and no recipient sees them.
+            Dim aPred As String() = Directory.GetFiles(sMapa, "*.eml")
+            Ostalo._PosljiOutLookExpress(Path.Combine(AppVars._gsPotDoIzpisov, "P_SIFRBLAG" & AppVars._gsUporabnik & ".pdf"), "Skrite kopije", "", "prva@primer.si;druga@primer.si", True)
+            Dim sSkrite As String = File.ReadAllText(Directory.GetFiles(sMapa, "*.eml").Except(aPred).Single)
+            Assert.DoesNotContain("primer.si", sSkrite)
         Finally
             _Sql("UPDATE NASTAVITVE SET VREDNOST='1' WHERE UPORABNIK=@p0 AND SPREMENLJIVKA='OFFICEOUTLOOK'", AppVars._gsUporabnik)
             frm.Close()

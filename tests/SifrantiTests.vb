@@ -34,6 +34,7 @@ Public Class SifrantiTests
         mDic._Sifget("BLAGO", "SIFRABLAGA", New HiDataGridView With {.Name = "_objDataGridView"}, "", False, False, "", False, False, False)
         Dim frm As SifrantF4 = Application.OpenForms.OfType(Of SifrantF4).Last
         Dim sPredlog As String = mDic._VAR("SIFRABLAGA", frm)
+        Dim sDrugi As String = ""
         Try
             Assert.Equal("4", Trim(sPredlog))
             _PritisniVDialogu("_OKButton", "_OKButton")
@@ -43,9 +44,25 @@ Public Class SifrantiTests
             frm._GumbShrani.PerformClick()
             Assert.Equal("Testni artikel", _Sql("SELECT NAZIV FROM BLAGO WHERE SIFRABLAGA=@p0", sPredlog))
             Assert.Equal("5", Trim(mDic._VAR("SIFRABLAGA", frm)))
+            ' The net price entered in F4, with no price field on the form: the article is saved at price 0.
+            frm.Close()
+            _Sql("UPDATE CYNOTIADIC.dbo.BLAGO SET DATAFIELD='CENIK2' WHERE TIP='F4_Polje' AND DATAFIELD='CENIK1'; INSERT INTO GLOBNAST (SPREMENLJIVKA, TIP, VREDNOST) VALUES ('VNOSPRODCENEF4', 'L', 'True')")
+            AppVars._gobjGlobnNastDT = Nothing
+            mDic._Sifget("BLAGO", "SIFRABLAGA", New HiDataGridView With {.Name = "_objDataGridView"}, "", False, False, "", False, False, False)
+            frm = Application.OpenForms.OfType(Of SifrantF4).Last
+            sDrugi = mDic._VAR("SIFRABLAGA", frm)
+            mDic._VAR("NAZIV", frm, "Artikel brez cene")
+            _PritisniVDialogu("<zapri>")
+            frm._GumbShrani.PerformClick()
+            Assert.Equal(0, _Odgovorjenih())
+            Assert.Equal(1, CInt(_Sql("SELECT count(*) FROM BLAGO WHERE SIFRABLAGA=@p0 AND NAZIV='Artikel brez cene' AND CENIK1=0", sDrugi)))
         Finally
             frm.Close()
-            _Sql("DELETE FROM BLAGO WHERE SIFRABLAGA=@p0; DELETE FROM BLAGOLOC WHERE SIFRABLAGAL=@p0; DELETE FROM BLAGNAZ WHERE SIFRABLAGA=@p0", sPredlog)
+            _Sql("UPDATE CYNOTIADIC.dbo.BLAGO SET DATAFIELD='CENIK1' WHERE TIP='F4_Polje' AND DATAFIELD='CENIK2'; DELETE FROM GLOBNAST WHERE SPREMENLJIVKA='VNOSPRODCENEF4'")
+            AppVars._gobjGlobnNastDT = Nothing
+            For Each s As String In {sPredlog, sDrugi}
+                _Sql("DELETE FROM BLAGO WHERE SIFRABLAGA=@p0; DELETE FROM BLAGOLOC WHERE SIFRABLAGAL=@p0; DELETE FROM BLAGNAZ WHERE SIFRABLAGA=@p0", s)
+            Next
         End Try
     End Sub
 

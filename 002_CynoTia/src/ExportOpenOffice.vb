@@ -112,9 +112,8 @@ Module ExportOpenOffice
     ' Overload the previous object with the same shape type
          MyShape        = ThisComponent.createInstance("com.sun.star.drawing.GraphicObjectShape")
 
-    ' Set wrap superposition options
-        MyShape.WrapFormat.Type          = 3
-        MyShape.WrapFormat.Side          = Microsoft.Office.Interop.Word.WdWrapSideType.wdWrapBoth
+    ' Set wrap superposition options: Surround THROUGHT (1 of com.sun.star.text.WrapTextMode)
+        MyShape.Surround                 = 1
 
     ' Position of default text object drawing ( 3, 5 are usually suitable
     ' values for superimposed text). 

@@ -121,14 +121,14 @@ Partial Module Exporti_KNJ
                                         Dim _fbstyle As FontStyle
                                         _fbstyle = FontStyle.Regular
 
-                                        ' The fontcN value must hold at least five ';' parts:
-                                        ' family, size, bold, italic and underline. With fewer
-                                        ' parts the index fails and the whole export ends in the
-                                        ' Catch.
+                                        ' The fontcN value must hold at least three ';' parts:
+                                        ' family, size and bold; a missing italic or underline
+                                        ' part counts as not set. With fewer parts the index
+                                        ' fails and the whole export ends in the Catch.
                                         Dim _sPodatki() As String = Split(_objDataTable.Rows(_nStevec1).Item("fontc" & _nStolpec).ToString, ";")
                                         If _sPodatki(2) = "True" Then _fbstyle = _fbstyle Or FontStyle.Bold
-                                        If _sPodatki(3) = "True" Then _fbstyle = _fbstyle Or FontStyle.Italic
-                                        If _sPodatki(4) = "True" Then _fbstyle = _fbstyle Or FontStyle.Underline
+                                        If UBound(_sPodatki) > 2 AndAlso _sPodatki(3) = "True" Then _fbstyle = _fbstyle Or FontStyle.Italic
+                                        If UBound(_sPodatki) > 3 AndAlso _sPodatki(4) = "True" Then _fbstyle = _fbstyle Or FontStyle.Underline
                                         _oFontDO = New Font(_sPodatki(0), CSng(CDbl(_sPodatki(1)) * _nFaktorHTML), _fbstyle)
                                         Dim xxx As SizeF = _objGrafikaHTML.MeasureString(_sTemper, _oFontDO)
                                         _oFontDO.Dispose()

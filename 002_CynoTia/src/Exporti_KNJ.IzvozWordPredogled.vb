@@ -71,7 +71,8 @@ Partial Module Exporti_KNJ
                 For _Col = 1 To _nKoliko
                     _Spc = 0
                     ' fontcN is split on ";" as name;size;bold;italic;underline. With fewer than
-                    ' three parts, no font is applied and no padding is computed.
+                    ' three parts, no font is applied and no padding is computed; a missing italic
+                    ' or underline part counts as not set.
                     _aDescription = Split(_objDR("fontc" & _Col).ToString, ";")
                     ' Keeps the previous column's text of this row; it is empty for the first
                     ' column.
@@ -83,10 +84,10 @@ Partial Module Exporti_KNJ
                     If _sDodatniStolpci <> "/LINE/" Then
                         If UBound(_aDescription) > 1 Then
                             _oFontStyle2 = New FontStyle
-                            _oFontStyle = _oFontStyle2 = Drawing.FontStyle.Regular
+                            _oFontStyle = Drawing.FontStyle.Regular
                             If _aDescription(2) Then _oFontStyle = _oFontStyle Or FontStyle.Bold
-                            If _aDescription(3) Then _oFontStyle = _oFontStyle Or FontStyle.Italic
-                            If _aDescription(4) Then _oFontStyle = _oFontStyle Or FontStyle.Underline
+                            If UBound(_aDescription) > 2 AndAlso _aDescription(3) Then _oFontStyle = _oFontStyle Or FontStyle.Italic
+                            If UBound(_aDescription) > 3 AndAlso _aDescription(4) Then _oFontStyle = _oFontStyle Or FontStyle.Underline
                             _objFont = New Font(_aDescription(0), CSng(_aDescription(1)), _oFontStyle)
 
                             If _objDR("PORC" & _Col).ToString = "D" Then
@@ -138,7 +139,7 @@ Partial Module Exporti_KNJ
                     Else
                         _bPrvic = True
                         _oFontStyle2 = New FontStyle
-                        _oFontStyle = _oFontStyle2 = Drawing.FontStyle.Regular
+                        _oFontStyle = Drawing.FontStyle.Regular
                         _objFont = New Font("Arial", 3, _oFontStyle)
                         OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString("_", _objFont))
                         _nVelBesedila = OriginalSize.Width

@@ -34,8 +34,9 @@ Partial Module Exporti_KNJ
 
                 If _ObjHda._objDataReader.HasRows Then
                     _ObjHda._objDataReader.Read()
-                    ' Only a stored value of 1 turns on the .xlsx name. If the user has no row for
-                    ' this setting, the file keeps the .xls name.
+                    ' Only a stored value of 1 turns the setting on. The HTML below is written
+                    ' under the .xls name either way, as a spreadsheet program refuses HTML named
+                    ' .xlsx.
                     If _ObjHda._objDataReader.Item("VREDNOST") = 1 Then
                         bOffice2007 = True
                     End If
@@ -365,7 +366,7 @@ _IzpustiLineuT:
             If bOffice2007 = True Then
                 ' Append mode adds nothing to old content, because the file was deleted above.
                 ' Encoding.Unicode writes UTF-16 with a byte-order mark.
-                _objStreamWritter = New StreamWriter(_sOutputFileName & ".xlsx", True, System.Text.Encoding.Unicode)
+                _objStreamWritter = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
             Else
                 _objStreamWritter = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
             End If
@@ -376,7 +377,7 @@ _IzpustiLineuT:
 
 
             If bOpenOffice = True Then
-                _OdpriOpenOffice(_sOutputFileName & IIf(bOffice2007 = True, ".xlsx", ".xls"))
+                _OdpriOpenOffice(_sOutputFileName & ".xls")
             Else
 
                 Dim processekselfiles As Process
@@ -389,7 +390,7 @@ _IzpustiLineuT:
                 Dim procStartExcel As New System.Diagnostics.Process()
 
                 If bOffice2007 = True Then
-                    procStartExcel.StartInfo.FileName = _sOutputFileName & ".xlsx"
+                    procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
                 Else
                     procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
                 End If

@@ -41,7 +41,7 @@ Partial Module Exporti_KNJ
             ' -------------------------------------------------------------------------------------
             Using _oDABase As New HDABase("P", 120)
                 ' Quotes in the user name are doubled so it stays inside the SQL literal; VREDNOST
-                ' = 1 selects the .xlsx extension.
+                ' = 1 turns the setting on.
                 _oDABase._sSQL = "SELECT VREDNOST FROM NASTAVITVE WHERE SPREMENLJIVKA='OFFICE2007' AND UPORABNIK='" & Replace(_gsUporabnik, "'", "''") & "'"
                 _oDABase._FillDataReader()
 
@@ -409,8 +409,9 @@ NaslednjaKolona:
                 End If
             End Using
 
-            ' A name that already ends in .xls or .xlsx is written as given; otherwise the
-            ' extension follows the OFFICE2007 setting. The content is HTML either way.
+            ' A name that already ends in .xls or .xlsx is written as given; otherwise it gets
+            ' .xls whatever the OFFICE2007 setting, as a spreadsheet program refuses HTML named
+            ' .xlsx. The content is HTML either way.
             If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
                 If _s_OpenExcelNovejsi Then
                     sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
@@ -421,7 +422,7 @@ NaslednjaKolona:
             Else
 
                 If _s_OpenExcelNovejsi Then
-                    sr = New StreamWriter(_sOutputFileName & ".xlsx", True, System.Text.Encoding.Unicode)
+                    sr = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
                 Else
                     sr = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
                 End If
@@ -431,7 +432,7 @@ NaslednjaKolona:
 
             If _bOdpriOO Then
                 If _Right(_sOutputFileName, 4).ToUpper <> ".XLS" And _Right(_sOutputFileName, 5).ToUpper <> ".XLSX" Then
-                    _sOutputFileName = _sOutputFileName & IIf(_s_OpenExcelNovejsi, ".xlsx", ".xls")
+                    _sOutputFileName = _sOutputFileName & ".xls"
                 End If
 
                 _OdpriOpenOffice(_sOutputFileName)
@@ -454,7 +455,7 @@ NaslednjaKolona:
                 If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
                     newProcess.StartInfo.FileName = _sOutputFileName
                 ElseIf _s_OpenExcelNovejsi Then
-                    newProcess.StartInfo.FileName = _sOutputFileName & ".xlsx"
+                    newProcess.StartInfo.FileName = _sOutputFileName & ".xls"
                 Else
                     newProcess.StartInfo.FileName = _sOutputFileName & ".xls"
                 End If

@@ -29,6 +29,9 @@ Public Class HDABaseACC
 
     Private _sTipBaze As String
 
+    ''' <summary>The main connection that a B or E instance puts back into the shared slot at dispose.</summary>
+    Private _objConnGlavna As OleDbConnection
+
     Private _disposed As Boolean = False
 
     ''' <summary>
@@ -52,11 +55,13 @@ Public Class HDABaseACC
                 AppVars._objConnIzpisi = New OleDbConnection("Provider=" & AppVars._gsProvider & ";Data Source=" & AppVars._gsIzpisi & ";")
             End If
         ElseIf (_sTipBaze = "B") Then
-            ' B and E always build a new connection into the same shared slot the main data uses,
-            ' replacing whatever object was there. The "" and P branch reuses any existing object
-            ' in that slot.
+            ' B and E build a new connection into the same shared slot the main data uses; the
+            ' main connection is kept aside and goes back into the slot when this instance is
+            ' disposed. The "" and P branch reuses any existing object in that slot.
+            _objConnGlavna = AppVars._objConnBaza
             AppVars._objConnBaza = New OleDbConnection("Provider=" & AppVars._gsProvider & ";Data Source=" & AppVars._gsDBF & ";Extended Properties=dBase IV;User ID=;Password=;")
         ElseIf (_sTipBaze = "E") Then
+            _objConnGlavna = AppVars._objConnBaza
             AppVars._objConnBaza = New OleDbConnection("Provider=" & AppVars._gsProvider & ";Data Source=" & AppVars._gsXLS & ";Extended Properties=Excel 8.0;")
         End If
 
@@ -67,7 +72,8 @@ Public Class HDABaseACC
         If Not Me._disposed Then
             If disposing Then
                 ' Only per-instance objects are released. The shared AppVars connections stay open
-                ' for other instances.
+                ' for other instances, except the DBF or Excel connection of a B or E instance,
+                ' which is closed and replaced by the main connection it displaced.
                 If Not _objDataReader Is Nothing Then
                     _objDataReader.Close()
                     _objDataReader = Nothing
@@ -79,6 +85,10 @@ Public Class HDABaseACC
                 If Not _cobjComm Is Nothing Then
                     _cobjComm.Dispose()
                     _cobjComm = Nothing
+                End If
+                If (_sTipBaze = "B") Or (_sTipBaze = "E") Then
+                    AppVars._objConnBaza.Close()
+                    AppVars._objConnBaza = _objConnGlavna
                 End If
             End If
         End If

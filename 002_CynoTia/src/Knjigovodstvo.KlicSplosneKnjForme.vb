@@ -23,6 +23,9 @@ Partial Module Knjigovodstvo
         Dim DT As New DataTable
         Dim LAST_LETO As String
 
+        LAST_LETO = InputBox(" NOVA BAZA ZA PRETEKLO LETO (baza mora biti predhodno že kreirana):", , Split(Split(AppVars._gsBaza, ";")(1), "=")(1) + Right(Str(Val(AppVars._gsLetoGK) - 1), 2))
+        If Trim(LAST_LETO) = "" Then Exit Sub
+
         Using MyDABase As New HDABase("D", 120)
             MyDABase._sSQL = "SELECT * FROM sys.objects WHERE type in (N'U')"
             MyDABase._FillDataTable(DT)
@@ -32,7 +35,7 @@ Partial Module Knjigovodstvo
         For PrenosLeto = 0 To DT.Rows.Count - 1
             Using MyDABase2 As New HDABase("P", 120)
                 Try
-                    MyDABase2._sSQL = "SELECT * INTO " & LAST_LETO & ".." & DT.Rows(PrenosLeto)("name") & " FROM " & DT.Rows(PrenosLeto)("name")
+                    MyDABase2._sSQL = "SELECT * INTO [" & Replace(LAST_LETO, "]", "]]") & "].." & DT.Rows(PrenosLeto)("name") & " FROM " & DT.Rows(PrenosLeto)("name")
                     MyDABase2._ExecuteStoredProcedure()
                 Finally
                 End Try

@@ -261,7 +261,7 @@ Partial Module MFunkcijeOS
         If _sqlstring <> "" Then
             Using _hda As HDABase = New HDABase("P", 120)
                 _hda._sSQL = " if exists (select * from oblikeetiket where opisetikete='NalepkaOS') " & _
-                 " update oblikeetiket set virpodatkov='" & Replace(_sqlstring, "'", "''") & "'"
+                 " update oblikeetiket set virpodatkov='" & Replace(_sqlstring, "'", "''") & "' where opisetikete='NalepkaOS'"
                 _hda._ExecuteStoredProcedure()
             End Using
 

@@ -334,11 +334,10 @@ Partial Module Ostalo
                 End If
             End If
 
-            If Not _sSkritiNaslovi = "" Then
-                ' The whole _sSkritiNaslovi string goes in as one CC recipient and is not split at
-                ' ";".
-                mMapi.AddRecipientCC(_sSkritiNaslovi)
-            End If
+            ' The hidden addresses are split at ";" and each goes in as a blind copy.
+            For Each naslov As String In Split(_sSkritiNaslovi, ";")
+                If Not Trim(naslov) = "" Then mMapi.AddRecipientBCC(Trim(naslov))
+            Next
             'neki tapki problemi zatoje treba ovako
             If Left(_sStrBodyPar, 5).ToUpper = "{\RTF" Then
                 ' MAPI gets the body as plain text, so RTF formatting is lost here. An HTML body

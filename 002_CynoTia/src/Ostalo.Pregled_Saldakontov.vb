@@ -19,7 +19,7 @@ Partial Module Ostalo
     ''' this function returns, because it reads that helper query by name.
     ''' </summary>
     Public Function _VrniSQLKartic(ByVal _objFrm As Object, ByVal sWhere As String, Optional ByVal _sSifraBlaga As String = "", Optional ByVal _sImeDica As String = "", Optional ByVal _sStaraBaza As String = "", Optional ByVal _bMaterialne As Boolean = False, Optional ByVal _bVse As Boolean = False) As String
-        Dim sSqlPogoj As String = ""
+        Dim sSqlPogoj As String = sWhere
         Dim _bHlp As Boolean
         Dim _sSQLunionOStale As String
         Dim _sSQLhelp As String

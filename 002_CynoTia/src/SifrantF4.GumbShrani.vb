@@ -604,8 +604,8 @@ Partial Public Class SifrantF4
                                 Else
                                     If CBool(AppVars._VARGLOB("VNOSPRODCENEF4", "L", Nothing, False)) = True Then
 
-                                        sSQL = sSQL & mDic._PretvoriV_SQLDbl(CDec(hisHTL._Vsebina)) & ""
-                                        _NapolniPoljeDR(drBrez, "CENIK1", mDic._PretvoriV_SQLDbl(CDec(hisHTL._Vsebina)))
+                                        sSQL = sSQL & mDic._PretvoriV_SQLDbl(CDec(mDic._VAR("CENIK1", Me))) & ""
+                                        _NapolniPoljeDR(drBrez, "CENIK1", mDic._PretvoriV_SQLDbl(CDec(mDic._VAR("CENIK1", Me))))
                                     Else
                                         sSQL = sSQL + "0"
                                         _NapolniPoljeDR(drBrez, "CENIK1", 0)

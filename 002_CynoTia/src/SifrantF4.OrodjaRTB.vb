@@ -754,7 +754,8 @@ Partial Public Class SifrantF4
     End Sub
 
     ''' <summary>
-    ''' The load buttons of both toolbars land here, and both fill the control named RichTextBox.
+    ''' The load buttons of both toolbars land here; the second toolbar's fills RichTextBox2, the
+    ''' first's RichTextBox.
     ''' </summary>
     Private Sub _objTSBDatoteka_Click(sender As System.Object, e As System.EventArgs) Handles _objTSBDatoteka_2.Click, _objTSBDatoteka.Click
         Dim _TInst() As Control
@@ -772,7 +773,7 @@ Partial Public Class SifrantF4
             ' The Rtf setter needs RTF markup, so a non-RTF file picked through the all-files
             ' filter makes it throw. The file is read with StreamReader's default UTF-8 decoding
             ' with byte-order-mark detection.
-            _TInst = Me.Controls.Find("RichTextBox", True)
+            _TInst = Me.Controls.Find(IIf(sender Is _objTSBDatoteka_2, "RichTextBox2", "RichTextBox"), True)
             If _TInst.Length > 0 Then
                 CType(_TInst(0), RichTextBox).Rtf = _MojFile.ReadToEnd
             End If
@@ -785,7 +786,8 @@ Partial Public Class SifrantF4
     End Sub
 
     ''' <summary>
-    ''' The save buttons of both toolbars land here, and both write the control named RichTextBox.
+    ''' The save buttons of both toolbars land here; the second toolbar's writes RichTextBox2, the
+    ''' first's RichTextBox.
     ''' </summary>
     Private Sub _objVDatoteko_Click(sender As System.Object, e As System.EventArgs) Handles _objVDatoteko.Click, _objVDatoteko_2.Click
         Dim _TInst() As Control
@@ -803,7 +805,7 @@ Partial Public Class SifrantF4
                 ' fails, the old file is gone and nothing replaces it.
                 System.IO.File.Delete(_Datoteka.FileName)
             End If
-            _TInst = Me.Controls.Find("RichTextBox", True)
+            _TInst = Me.Controls.Find(IIf(sender Is _objVDatoteko_2, "RichTextBox2", "RichTextBox"), True)
             If _TInst.Length > 0 Then
                 ' SaveFile with only a path always writes RTF, whatever extension or filter the
                 ' user chose.

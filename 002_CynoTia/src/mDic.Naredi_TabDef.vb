@@ -76,6 +76,10 @@ Partial Module mDic
                     Else
                         sql = Replace(sql, "<<pogoj>>", "")
                         sql = Replace(sql, "<<Wpogoj>>", "")
+                        sql = Replace(sql, "<<NIVO>>", "")
+                        sql = Replace(sql, "<<NIVOS>>", "")
+                        sql = Replace(sql, "<<ORDER>>", "")
+                        sql = Replace(sql, "<<HAVING>>", "")
                     End If
                 Else
                     sql = JeNul(sql, "")

@@ -651,6 +651,7 @@ Partial Module mDic
 
         Catch ex As Exception
             HLovilecNapak._HisLog(ex.Message & "/" & ex.ToString, False)
+            Throw
         Finally
 
             ch_P = Nothing

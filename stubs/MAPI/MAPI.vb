@@ -21,6 +21,10 @@ Namespace Global.SendFileTo
             _objSporocilo.CC.Add(email)
         End Sub
 
+        Public Sub AddRecipientBCC(ByVal email As String)
+            _objSporocilo.Bcc.Add(email)
+        End Sub
+
         ''' <summary>Sends without showing the mail client's window.</summary>
         Public Sub SendMailDirect(ByVal strSubject As String, ByVal strBody As String)
             Poslji(strSubject, strBody)
