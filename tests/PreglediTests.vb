@@ -159,7 +159,8 @@ Public Class PreglediTests
             Dim dtKrepko As DataTable = dt.Copy
             For Each r As DataRow In dtKrepko.Rows
                 For Each c As DataColumn In dtKrepko.Columns
-                    If c.ColumnName.ToLower.StartsWith("fontc") AndAlso r(c).ToString.Split(";"c).Length > 2 Then r(c) = String.Join(";", r(c).ToString.Split(";"c).Take(2)) & ";True"
+                    Dim aPisava() As String = r(c).ToString.Split(";"c)
+                    If c.ColumnName.ToLower.StartsWith("fontc") AndAlso aPisava.Length > 2 Then r(c) = aPisava(0) & ";" & aPisava(1) & ";True"
                 Next
             Next
             File.Delete(sDat & ".doc")

@@ -60,7 +60,6 @@ Partial Module Exporti_KNJ
             _objWordDokumenat.Range().Delete()
 
             Dim _nKoliko As Integer
-            Dim _oFontStyle2 As FontStyle
 
             For Each _objDR In _objDT.Rows
                 _oldaSpremenljivkaDodatniStolpci = Microsoft.VisualBasic.Space(_Spc)
@@ -83,7 +82,6 @@ Partial Module Exporti_KNJ
                     ' "/LINE/" is a marker for an underscore rule, not text to print.
                     If _sDodatniStolpci <> "/LINE/" Then
                         If UBound(_aDescription) > 1 Then
-                            _oFontStyle2 = New FontStyle
                             _oFontStyle = Drawing.FontStyle.Regular
                             If _aDescription(2) Then _oFontStyle = _oFontStyle Or FontStyle.Bold
                             If UBound(_aDescription) > 2 AndAlso _aDescription(3) Then _oFontStyle = _oFontStyle Or FontStyle.Italic
@@ -138,7 +136,6 @@ Partial Module Exporti_KNJ
                         End If
                     Else
                         _bPrvic = True
-                        _oFontStyle2 = New FontStyle
                         _oFontStyle = Drawing.FontStyle.Regular
                         _objFont = New Font("Arial", 3, _oFontStyle)
                         OriginalSize = _VEnotahStrani(_ObjG, _ObjG.MeasureString("_", _objFont))

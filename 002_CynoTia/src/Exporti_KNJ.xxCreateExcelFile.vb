@@ -14,7 +14,6 @@ Partial Module Exporti_KNJ
         Dim i, j, _iR As Integer
         Dim fDime As Decimal
         Dim HeaderArray() As String
-        Dim bOffice2007 As Boolean = False
         Dim pocakaj As New Pocakaj
         Dim maxVisina As Single
         Dim result As DialogResult = Windows.Forms.DialogResult.No
@@ -25,23 +24,6 @@ Partial Module Exporti_KNJ
 
         Try
 
-            Using _ObjHda As New HDABase("P")
-                ' Single quotes in the user name are doubled so the name stays inside the SQL
-                ' literal.
-                _ObjHda._sSQL = "SELECT VREDNOST FROM NASTAVITVE WHERE " & _
-                    "SPREMENLJIVKA='OFFICE2007' AND UPORABNIK='" & Replace(_gsUporabnik, "'", "''") & "'"
-                _ObjHda._FillDataReader()
-
-                If _ObjHda._objDataReader.HasRows Then
-                    _ObjHda._objDataReader.Read()
-                    ' Only a stored value of 1 turns the setting on. The HTML below is written
-                    ' under the .xls name either way, as a spreadsheet program refuses HTML named
-                    ' .xlsx.
-                    If _ObjHda._objDataReader.Item("VREDNOST") = 1 Then
-                        bOffice2007 = True
-                    End If
-                End If
-            End Using
             ' Retry checks the file again. Abort or Ignore leaves without writing anything.
             Do While _IsFileOpen(_sOutputFileName & ".xls") = True
                 result = _MojMsg(_Prevedi("Excel datoteka s tem imenom je že odprta! Zapri obstoječo datoteko!"), "Opozorilo", MessageBoxButtons.AbortRetryIgnore, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
@@ -363,13 +345,11 @@ _IzpustiLineuT:
                 End If
             End Using
 
-            If bOffice2007 = True Then
-                ' Append mode adds nothing to old content, because the file was deleted above.
-                ' Encoding.Unicode writes UTF-16 with a byte-order mark.
-                _objStreamWritter = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
-            Else
-                _objStreamWritter = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
-            End If
+            ' The HTML is written under the .xls name whatever the user's OFFICE2007 setting, as a
+            ' spreadsheet program refuses HTML named .xlsx. Append mode adds nothing to old content,
+            ' because the file was deleted above. Encoding.Unicode writes UTF-16 with a byte-order
+            ' mark.
+            _objStreamWritter = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
 
             _objStreamWritter.Write(sBuilder.ToString)
 
@@ -389,11 +369,7 @@ _IzpustiLineuT:
 
                 Dim procStartExcel As New System.Diagnostics.Process()
 
-                If bOffice2007 = True Then
-                    procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
-                Else
-                    procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
-                End If
+                procStartExcel.StartInfo.FileName = _sOutputFileName & ".xls"
                 ' Starting with a file name opens it in the program registered for its extension.
                 procStartExcel.Start()
                 procStartExcel.Dispose()

@@ -11,7 +11,6 @@ Partial Module Exporti_KNJ
     Public Sub xxx_CreateExcelFile(_sOutputFileName As String, _objDataTable As DataTable, Optional _objPodatkiDT As DataTable = Nothing)
 
 
-        Dim _s_OpenExcelNovejsi As Boolean ' dodano zaradi excel2007
         Dim _arFontCharacteristic() As String
         Dim _x As Integer, _y As Integer
         Dim _nCol As Integer
@@ -37,22 +36,6 @@ Partial Module Exporti_KNJ
 
 
         Try
-
-            ' -------------------------------------------------------------------------------------
-            Using _oDABase As New HDABase("P", 120)
-                ' Quotes in the user name are doubled so it stays inside the SQL literal; VREDNOST
-                ' = 1 turns the setting on.
-                _oDABase._sSQL = "SELECT VREDNOST FROM NASTAVITVE WHERE SPREMENLJIVKA='OFFICE2007' AND UPORABNIK='" & Replace(_gsUporabnik, "'", "''") & "'"
-                _oDABase._FillDataReader()
-
-                If _oDABase._objDataReader.HasRows Then
-                    _oDABase._objDataReader.Read()
-                    If _oDABase._objDataReader("VREDNOST") = 1 Then
-                        _s_OpenExcelNovejsi = True
-                    End If
-                End If
-            End Using
-
 
 PreveriXls:
             ' Retry checks the file again; Abort or Ignore leaves without writing anything.
@@ -413,19 +396,9 @@ NaslednjaKolona:
             ' .xls whatever the OFFICE2007 setting, as a spreadsheet program refuses HTML named
             ' .xlsx. The content is HTML either way.
             If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
-                If _s_OpenExcelNovejsi Then
-                    sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
-                Else
-                    sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
-                End If
-
+                sr = New StreamWriter(_sOutputFileName, False, System.Text.Encoding.Unicode)
             Else
-
-                If _s_OpenExcelNovejsi Then
-                    sr = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
-                Else
-                    sr = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
-                End If
+                sr = New StreamWriter(_sOutputFileName & ".xls", True, System.Text.Encoding.Unicode)
             End If
             sr.Write(_sBuilder_HTML.ToString)
             sr.Close()
@@ -454,8 +427,6 @@ NaslednjaKolona:
                 Dim newProcess As New System.Diagnostics.Process()
                 If _Right(_sOutputFileName, 4).ToUpper = ".XLS" Or _Right(_sOutputFileName, 5).ToUpper = ".XLSX" Then
                     newProcess.StartInfo.FileName = _sOutputFileName
-                ElseIf _s_OpenExcelNovejsi Then
-                    newProcess.StartInfo.FileName = _sOutputFileName & ".xls"
                 Else
                     newProcess.StartInfo.FileName = _sOutputFileName & ".xls"
                 End If
